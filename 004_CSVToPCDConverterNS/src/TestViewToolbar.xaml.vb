@@ -1,0 +1,6 @@
+''' <summary>
+''' Code-behind adds no members; the class comes from its XAML part.
+''' </summary>
+Public Class TestViewToolbar
+
+End Class

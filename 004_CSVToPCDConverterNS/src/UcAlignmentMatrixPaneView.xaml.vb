@@ -1,0 +1,6 @@
+''' <summary>
+''' Class name casing matches x:Class in the XAML, not the file name.
+''' </summary>
+Class UcALignmentMatrixPaneView
+
+End Class

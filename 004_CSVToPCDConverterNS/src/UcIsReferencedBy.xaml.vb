@@ -1,0 +1,6 @@
+''' <summary>
+''' Interaktionslogik für UcIsReferencedBy.xaml
+''' </summary>
+Public Class UcIsReferencedBy
+
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' Interaktionslogik für UcSectionCutPlanes.xaml
+''' </summary>
+Public Class UcSectionCutPlanes
+
+End Class

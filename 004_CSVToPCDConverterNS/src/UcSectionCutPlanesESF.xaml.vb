@@ -1,0 +1,6 @@
+''' <summary>
+''' Interaktionslogik für UcSectionCutPlanesESF.xaml 
+''' </summary>
+Public Class UcSectionCutPlanesESF
+
+End Class

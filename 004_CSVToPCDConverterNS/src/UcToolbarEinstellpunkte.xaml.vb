@@ -1,0 +1,7 @@
+''' <summary>
+''' Interaktionslogik für UcToolbarEinstellpunkte.xaml
+''' </summary>
+Partial Public Class UcToolbarEinstellpunkte
+    Inherits System.Windows.Controls.UserControl
+
+End Class

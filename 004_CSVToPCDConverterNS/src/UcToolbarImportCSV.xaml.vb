@@ -1,0 +1,6 @@
+Imports System.Windows.Controls
+
+Partial Public Class UcToolbarImportCSV
+    Inherits UserControl
+
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' Interaktionslogik für UcToolbarSectionCutPlanes.xaml
+''' </summary>
+Public Class UcToolbarSectionCutPlanes
+
+End Class

@@ -1,0 +1,48 @@
+Imports Common.Localization
+Namespace ViewModel
+''' <summary>
+''' Enumerations define a MessageSource property
+''' returning a MSourceEnumerationList holding localized display names.
+''' </summary>
+Public Interface ILocalizationService
+
+    ''' <summary>
+    ''' Returns the localized string for resourceKey in the current culture.
+    ''' </summary>
+    Function GetString(resourceKey As String) As String
+
+End Interface
+
+End Namespace
+
+Namespace ViewModel.Services
+
+Public Module EnumerationSourcesLocalization
+
+    ''' <summary>
+    ''' Defaults to the ResX service, so GetString works before any call to SetLocalizationService.
+    ''' </summary>
+    Private s_localizationService As ILocalizationService = New ResxLocalizationService()
+
+    Public ReadOnly Property LocalizationService As ILocalizationService
+        Get
+            Return s_localizationService
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Null is rejected, so s_localizationService is never Nothing. The replacement applies to
+    ''' every caller of this module.
+    ''' </summary>
+    Public Sub SetLocalizationService(localizationService As ILocalizationService)
+        ArgumentNullException.ThrowIfNull(localizationService, "localizationService")
+        s_localizationService = localizationService
+    End Sub
+
+    Public Function GetString(resourceKey As String) As String
+        Return s_localizationService.GetString(resourceKey)
+    End Function
+
+End Module
+
+End Namespace

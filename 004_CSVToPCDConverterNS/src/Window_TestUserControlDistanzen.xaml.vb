@@ -1,0 +1,6 @@
+''' <summary>
+''' Code-behind adds no members; the class comes from its XAML part.
+''' </summary>
+Public Class Window_TestUserControlDistanzen
+
+End Class

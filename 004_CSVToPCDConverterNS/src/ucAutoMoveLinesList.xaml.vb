@@ -1,0 +1,6 @@
+''' <summary>
+''' Code-behind for an auto-move view; its XAML holds only an empty Grid.
+''' </summary>
+Class ucAutoMoveLinesList
+
+End Class

@@ -1,0 +1,25 @@
+Option Explicit On
+Option Strict On
+Option Infer Off
+
+Imports System.Runtime.CompilerServices
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Media.Animation
+
+Imports CSVConverterViewModel
+Imports CSVToPCDConverter_VM
+
+''' <summary>
+''' Interaction logic for ucReadFromCommand.xaml
+''' </summary>
+Partial Public Class UcReadFromCommand
+
+    ''' <summary>
+    ''' Loads the XAML, whose only content is an empty Grid without named elements.
+    ''' </summary>
+    Sub New()
+        InitializeComponent()
+    End Sub
+
+End Class
