@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Windows.Threading
-Imports Common.ApplicationRestartWPF.Window_WaitForLaunch
 Imports Common.ApplicationRestartWPF.Presenter
 Imports System.Windows
 
@@ -86,6 +85,7 @@ Module ApplicationStarter
                 }
             Proc1.StartInfo = psinfo
             Proc1.Start()
+            iReturnCode = 0
             Trace.WriteLine($"{sMessage} {DateHelper.GetFormattedTimeSpan(dtmBeginProgram)}")
 
         Catch ex As Exception
