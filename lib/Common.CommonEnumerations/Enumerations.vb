@@ -1,0 +1,281 @@
+' Enumerations shared by the converter programs (company profiles, operations, insert positions, read modes).
+Namespace Common.CommonEnumerations
+
+    Public Enum ENUM_COMPANIES
+        UNBEKANNT
+        NoCompanySelected
+        ATLAS
+        AUDI
+        AUDI_HC_CSV_SORTING
+        AutoDetect
+        BAIC
+        BMW
+        BMW2010
+        BMW2012
+        BMW_GROUP
+        BMW_IPC_Comet
+        BMW_IPP
+        BMW_IPP4Doors
+        BMW_IPPExtended
+        BMW_IPPSublotList
+        BMW_LANROMEX
+        BMWCompany
+        BMWCused
+        BMWDECZ
+        BMWDEDM
+        BMWFupa
+        BMWGroup
+        BMWIpp
+        BMWVagIpp
+        Bradeto
+        BRC
+        BRP_HC_CSV_SORTING
+        BYD_CN
+        CADCOM
+        Chery
+        CHRYS
+        Chrysler
+        CMMLib
+        Continental
+        CONTINENTAL_TALDENIA
+        CoreView
+        CustomerExportIPDImportIPP
+        CYDEVEX
+        DAIM
+        DCX_BRACKET_CSV_SORTING
+        DCX_SHIFTED_CSV_SORTING
+        DEA
+        [DEFAULT]
+        DRAVANIX
+        eIPE
+        eLanromex
+        ELNOTEC
+        ELTAVEL
+        ENUM_MELMEMEX
+        EVLELIX
+        EVLELIX4000
+        EVLELIX_AG
+        FCA
+        FIAT
+        FiatCrisler
+        Fides
+        Filtration
+        Filtration_ChangPointInfoFromNumbering
+        FiltrationVorn
+        Firma_Evratro
+        FORDR06
+        Generic
+        GKN
+        GM
+        GROUP_NONE
+        Hexagon
+        Hexagon_AICON
+        Hexagon_BavAx
+        Honda
+        IAT
+        INSP
+        INSPLASER
+        Invalid
+        IPLAN
+        IPP
+        IPP_DMS
+        IPPInternalTest
+        IXDALIN
+        Ixdalor
+        IXVIVAN
+        Jaguar_IPP
+        JLR_HC_CSV_SORTING
+        Keine_Auswahl
+        LANROMEX
+        MBG
+        MBGIpp
+        MERCEDES
+        MERCEDES_HEAD_COVER_CSV_SORTING
+        None
+        NORRALOR
+        Not_Set
+        notset
+        Opel
+        OTHERS
+        PIAGGIO
+        PORSCHE
+        PRIRALOR
+        Prisarex
+        PSA
+        Quality_Press
+        RENAULT_CUV
+        RENAULT_IAI
+        Renishaw
+        Seat
+        SelroTia
+        SELROZO
+        Solmenix
+        STELLANTIS
+        Teldaria_IPP
+        Tellerix
+        TELRILIN
+        TELRILIN_BRA
+        TELRILIN_MEX
+        TELRILIN_PTA
+        Test
+        TorlaRia
+        Toyota
+        UNDEFINED
+        VAG
+        ValroNo
+        Valvivia_Ingo
+        VDA
+        Vetter_Rennera
+        VOLKSWAGEN
+        VolkswagenAutoeuropa
+        VW
+        VW50129
+        VW_BWM
+        VW_FAW
+        VW_IPP
+        VW_MEX
+        VW_Wob
+        VWA
+        VWBBPrueftechnik
+        VWGK
+        VWGtorvirix
+        WELRIREN_AT1
+        Zallevia
+        ZALRERIA
+        Zalvimex
+        ZALVIRIO
+        Zeiss_Standard
+        ZF
+    End Enum
+
+    Public Enum ENUM_CREATE_PRESENTERS
+        NO
+        YES
+    End Enum
+
+    Public Enum ENUM_CREATE_PRESENTERS_MODE
+        DO_NOT_CREATE
+        FeaturesAndOperationList_ExecutionOrder
+    End Enum
+
+    Public Enum ENUM_CSVFILE_TYPE
+        Renishaw_ModuScan
+        Renishaw_ModuSpec
+    End Enum
+
+    Public Enum ENUM_EINLESEMODUSVWMP
+        Feature
+        NACHARBEITEN
+        UpDate
+        VWMP_DAYMODE_AnalyseCaptures
+        ÖffneAlleAttachPPsImmer
+    End Enum
+
+    Public Enum ENUM_ERRORWARNING
+        ErrorWarnMsg_NONE
+        ErrorWarnMsg_WARNING
+        ErrorWarnMsg_ERROR
+    End Enum
+
+    Public Enum ENUM_INSERT_COMMAND_AT
+        NOT_DEFINED
+        AfterCurrentCmd
+        AfterX_RPS_PosMeas
+        BEGIN
+        INSERT_AT_BEGIN_OF_CMDS
+        INSERT_AT_END_OF_CMDS
+        INSERT_AT_LABEL
+        InsertionPointAsActive
+    End Enum
+
+    Public Enum ENUM_LANGUAGE
+        ENGLISH
+        GERMAN
+    End Enum
+
+    Public Enum ENUM_OPERATION
+        NONE
+        Unknown
+        Initial
+        Add2IsFictius
+        AdjustAxisAtRPS
+        ALIGNMENT
+        Analyze
+        AnalyzeToleranceComments
+        BMWExportIPPInspectionFile
+        Change
+        CNC_FEATURES_AND_ALIGNMENT
+        colFeatures_For_EachOF_ColOperation
+        COMPARE_CSVDATA
+        CompareTwoExternalInspectionFiles
+        CreateFeaturePPFromImportFile
+        eCompareInworkPlan
+        ExportToBMWIpp
+        FeaturesNeedsCOPModus
+        Find_Next_Operation
+        GewindeTexte_FILE
+        HAUPT_CSV_EINLESEN
+        HAUPT_FEATURE_REPLACE_BESTFIT
+        IMPORT
+        Import_InspectionFiles
+        IMPORT_IPP_DMS
+        Import_Num
+        ImportBMWCvsWithMeasurementResults
+        ImportDistancesToPlanesForALGCmd
+        ImportINS_AND_CVS_File_AND_CompareWithIpp
+        ImportIPP
+        ImportToIppDMS
+        ImportToIppDMSwithSelectedTemplate
+        INS_File_Changed
+        INS_FromFusion
+        INS_FromFusion_ShowVWMP
+        IPP_COMMENTLINE
+        IPPFIRSTFEATURES2IPD
+        IPPLASTFEATURES2IPD
+        IsRemoveAlignmentFromCSVFile
+        IsReplaceAlignmentFromCSVFile
+        MEASUREMENT_ROUTINE
+        MERGE_CSV_FILE_TO_AKTIV_PP_WITH_IPPDMSPRGNAME
+        MergeTwoIppFormattedFiles_WithGPN
+        MLPSHBestFit
+        MoveTo
+        OPEN_CSV_FILES_AT_START
+        OPEN_FILE_IN_AKTIVE_PP
+        Optimization_Translation_Rotation
+        PCDVersion
+        PreCompleted
+        printout_Best_Fit_Alignment
+        ReadCSVAndComparePCDAuto
+        Ready
+        REPLACE_FE_BY_PO_FOR_REPLACEFEATURE_IN_ALG
+        REPLACE_FE_BY_PO_FOR_REPLACEFEATURE_IN_INS
+        Replace_Popunkt_By_Feature_At_EINSTELLPUNKT
+        ResumeFromComment
+        ResumeIppDmsFromComment
+        S_COMPAREIPPEXTINT
+        S_COMPAREIPPTWOFILES
+        SelectCSVDIALOGIPPFile
+        SelectCSVDIALOGIPPFileONLYCALYPSO
+        ShowDifferenceOfTwoIppFormattedFiles
+        SKB_FILE
+        UPDATE_FROM_IPP_DMS
+        UPDATE_FROM_LOADED_OPR_ORDER
+        Updating
+        VEC
+        VERIFY_ALIGNMENT_FROMCSVFILE
+        Verify_All
+        VERIFY_NEWALIGNMENT_FROMCSVFILE
+        VerifyAll
+        WRITE_ALIGNMEMT
+        WRITE_TO_PCD
+        WriteCSVFeaturesToPartProgram
+        PNIMPORT
+        Write_NominalValues
+        OPERATION_WRITE_ALIGNMENT
+    End Enum
+
+    Public Enum ENUM_SPECIAL_FOLDER
+        ENUM_CSIDL_COMMON_DOCUMENTS
+    End Enum
+
+End Namespace
