@@ -913,6 +913,7 @@ Namespace PCDLRN
         Public Property PointTolerance As Double
         ''' <summary>No geometry: CAD and part frames coincide.</summary>
         Public ReadOnly Property CadToPartMatrix As New TransformMatrix
+        Public ReadOnly Property MachineToPartMatrix As New TransformMatrix
 
         ''' <summary>The features the alignment uses, in the order they were added, as (ID, role).</summary>
         Friend Features As New List(Of KeyValuePair(Of String, String))
