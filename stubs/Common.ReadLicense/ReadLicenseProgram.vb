@@ -5,7 +5,13 @@
 Module ReadLicenseProgram
 
     Function Main(args As String()) As Integer
-        Console.WriteLine("No licence: " & String.Join(" ", args))
+        Dim sLine As String = $"{DateTime.Now:yyyy-MM-dd HH:mm:ss} No licence: " & String.Join(" ", args)
+        Console.WriteLine(sLine)
+        Try
+            LogfileWriter.WriteLine(sLine)
+        Catch ex As Exception
+            Console.WriteLine("Log file not written: " & ex.Message)
+        End Try
         Return 0
     End Function
 
