@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.Runtime.CompilerServices
-Imports System.Text.RegularExpressions
 Imports PCDLRN
 Imports Common.BasisKlassen
 
@@ -93,7 +92,8 @@ Namespace Common.PCDWrapper
         Public Shared Function Create(_WPP As ClsPPWrapper, _Cmds As Commands, _Progress As IProgress(Of ClsStatusBarInfo), _CancellationToken As CancellationToken) As ClsCommandsWrapper
             Dim result As New ClsCommandsWrapper With {.Commands = _Cmds}
             Dim count As Integer = _Cmds.Count
-            Dim info As New ClsStatusBarInfo(count) With {.Message = If(_WPP?.Name, String.Empty)}
+            Dim info As ClsStatusBarInfo = Nothing
+            If _Progress IsNot Nothing Then info = New ClsStatusBarInfo(count) With {.Message = If(_WPP?.Name, String.Empty)}
             Dim alignmentID As String = String.Empty
             Dim groups As New Stack(Of String)
             For n As Integer = 1 To count
@@ -106,7 +106,7 @@ Namespace Common.PCDWrapper
                     .BelongingGroup = If(groups.Count > 0, groups.Peek(), String.Empty)}
                 result.Add(w)
                 If ClsGroupWrapper.IsBeginGroup(cmd) Then groups.Push(cmd.ID)
-                info.ReportProgressAbsoluteInUpdateInterval(_Progress, n, count)
+                info?.ReportProgressAbsoluteInUpdateInterval(_Progress, n, count)
             Next
             Return result
         End Function

@@ -122,6 +122,11 @@ Namespace Common.PCDWrapper
             MyBase.New(_Cmd, _Cmds)
         End Sub
 
+        ''' <summary>The command found through the identity.</summary>
+        Public Shared Narrowing Operator CType(_Uid As ClsUID) As Command
+            Return _Uid?.FindCommandFromUid()
+        End Operator
+
         ''' <summary>A wrapper of the command, kept by the callers that need one.</summary>
         Public Property WrappedCmd As ClsCommandWrapper
 
@@ -220,10 +225,11 @@ Namespace Common.PCDWrapper
         ''' </summary>
         Public Function RemoveCommandsInCollection(Optional _Progress As IProgress(Of ClsStatusBarInfo) = Nothing) As Integer
             Dim removed As Integer = 0
-            Dim info As New ClsStatusBarInfo(Count)
+            Dim info As ClsStatusBarInfo = Nothing
+            If _Progress IsNot Nothing Then info = New ClsStatusBarInfo(Count)
             For i As Integer = Count - 1 To 0 Step -1
                 If Me(i) IsNot Nothing AndAlso Me(i).Remove() Then removed += 1
-                info.ReportProgressAbsoluteInUpdateInterval(_Progress, Count - i, Count)
+                info?.ReportProgressAbsoluteInUpdateInterval(_Progress, Count - i, Count)
             Next
             Return removed
         End Function

@@ -1,0 +1,50 @@
+Imports PCDLRN
+Imports Common.PCDConnect.ViewModel
+
+''' <summary>Connecting to the (stand-in) host program and following its part programs.</summary>
+Public Class PCDConnectTests
+
+    <Fact>
+    Public Sub Switch_ConnectsToTheHost_AndTheActiveProgramIsSeen()
+        Dim seen As New List(Of Boolean)
+        Dim handler As ViewModel_PCDConnect.IsPPAccessibleEventEventHandler = Sub(b) seen.Add(b)
+        AddHandler ViewModel_PCDConnect.IsPPAccessibleEvent, handler
+        Try
+            Dim vm As New ViewModel_PCDConnect(True, False)
+            Assert.Null(vm.PCD)
+            vm.IsPCDConnectFromSwitch = True
+            Assert.NotNull(vm.PCD)
+            Assert.True(vm.IsFirstConnect)
+            Assert.False(vm.IsPPAccessible)
+
+            Dim pp = vm.PCD.PartPrograms.Add("C:\Programs\Door.PRG")
+            Assert.Same(pp, vm.ActivePartProgramm)
+            Assert.True(vm.IsPPAccessible)
+            Assert.Equal({True}, seen.ToArray())
+            Assert.Equal("C:\Programs\Door.PRG", vm.MessprogrammeView.Single().FullName)
+
+            ' A command added in the host marks the program as changed.
+            vm.MessprogrammeView(0).HasChange = False
+            Common.PCDConnect.PCDConnect.IsChangeOnPPDetected = False
+            pp.Commands.Add(OBTYPE.LABEL, True)
+            Assert.True(vm.MessprogrammeView(0).HasChange)
+            Assert.True(Common.PCDConnect.PCDConnect.IsChangeOnPPDetected)
+
+            vm.IsPCDConnectFromSwitch = False
+            Assert.Null(vm.PCD)
+            Assert.Null(vm.ActivePartProgramm)
+            Assert.Equal({True, False}, seen.ToArray())
+        Finally
+            RemoveHandler ViewModel_PCDConnect.IsPPAccessibleEvent, handler
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WithoutHostAllowed_TheSwitchMakesNoConnection()
+        Dim vm As New ViewModel_PCDConnect(False, True)
+        vm.IsPCDConnectFromSwitch = True
+        Assert.Null(vm.PCD)
+        Assert.False(vm.IsPPAccessible)
+    End Sub
+
+End Class
