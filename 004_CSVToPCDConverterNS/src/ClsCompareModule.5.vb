@@ -16,7 +16,6 @@ Imports CSVToPCDConverter_NS.ViewModel.ViewModel_CSVFeature
 Partial Public Class ClsCompareModule
     Implements INotifyPropertyChanged
 
-    Public Property FORMAT_COORD As String
 
     ''' <summary>
     ''' Sets IsChangeOn for K2005, K2006, K2434.

@@ -74,7 +74,6 @@ Partial Public Class ClsCompareModule
 
 #Region "Methods: IsChangeOn Methods"
 
-    Private Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
 #Region "Nested ClassMethods: IsChangeOn Methods"
 
 #Region "IJK Methods"

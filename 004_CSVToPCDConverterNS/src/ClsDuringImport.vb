@@ -5,7 +5,7 @@ Imports Common.BasisKlassen
 Imports Common.ProcessINSFile
 Imports Common.WpfCustomControlLib
 Imports CSVToPCDConverter_NS.ViewModel
-Imports ClsWritePCDCommands = Common.WriteToPCD.ClsWritePCDCommands
+Imports ClsWritePCDCommands = CSVToPCDConverter_NS.ClsWritePCDCommands
 Imports Common.ProcessINSFile.ProcessINSFile
 Imports PCDLRN
 Imports Common.Presentation.Services

@@ -192,7 +192,7 @@ Public Class ClsGiveMe
   End Function
 
 
-  Public Shared Function FeatureCmdFromAnyAttachedPP(VM_FeatAndOPR As ViewModel_FeatureAndOperation, sID As String, PCD As Application) As Command
+  Public Shared Function FeatureCmdFromAnyAttachedPP(VM_FeatAndOPR As ViewModel_FeatureAndOperation, sID As String, PCD As PCDLRN.Application) As Command
     FeatureCmdFromAnyAttachedPP = Nothing
     Try
       Dim AttachedPPs As ViewModel_AttachPPs = VM_FeatAndOPR.VM_CSVFeatures.VM_Funktionsmasse.VM_AttachPPs
@@ -226,7 +226,7 @@ Public Class ClsGiveMe
       DialogService.ShowError(ex.Message, sMethodName)
     End Try
   End Function
-  Public Shared Function FeatureCmdFromAnyAttachedPP(_FeatAndOPRView As ViewModel_FeatureAndOperation, sIDs As String(), _PCD As Application) As Command
+  Public Shared Function FeatureCmdFromAnyAttachedPP(_FeatAndOPRView As ViewModel_FeatureAndOperation, sIDs As String(), _PCD As PCDLRN.Application) As Command
     FeatureCmdFromAnyAttachedPP = Nothing
     Try
       ' IDs are tried in order. The first one found wins.
@@ -242,7 +242,7 @@ Public Class ClsGiveMe
       DialogService.ShowError(ex.Message, sMethodName)
     End Try
   End Function
-  Public Shared Function FeatureCmdFromAnyAttachedPP(VM_AttachPPs As ViewModel_AttachPPs, sID As String, PCD As Application) As Command
+  Public Shared Function FeatureCmdFromAnyAttachedPP(VM_AttachPPs As ViewModel_AttachPPs, sID As String, PCD As PCDLRN.Application) As Command
     FeatureCmdFromAnyAttachedPP = Nothing
     Try
       If (PCD Is Nothing) Then

@@ -21,7 +21,7 @@ Public Class ClsReplacePOVectorPointsForALGCommand
     Private ReadOnly SchreibeCSVFeature As ClsSchreibeCSVFeature
     Private ReadOnly WritePCDCommands As ClsWritePCDCommands
     Private i_CTS As Threading.CancellationTokenSource
-    Private i_PCD As Application = Nothing
+    Private i_PCD As PCDLRN.Application = Nothing
     Private i_Pp As PartProgram = Nothing
     Private i_Cmds As Commands = Nothing
     Private i_Cmd As Command = Nothing

@@ -322,7 +322,7 @@ Public Class ClsSingleWritePOVectorPointFromCommand
                             If Str_StandardpartSTDID <> "TELRILIN_ZZ" Then
                                 ' The ByRef parameter is typed as the base class, so the item goes
                                 ' in through a base-typed local and is cast back afterwards.
-                                Dim LocViewModel_MerkmalCSVFeaturePresenter As ViewModelBase_Feature = ViewModel4Write
+                                Dim LocViewModel_MerkmalCSVFeaturePresenter As ViewModel.ViewModelBase_Feature = ViewModel4Write
 
                                 Dim LocNextCmd As PCDLRN.Command = SchreibeTasterUndPOVektorPunkt(LocViewModel_MerkmalCSVFeaturePresenter, LocCSVFeature, i_Differenz_Vektor, i_Cmd, False)
 
@@ -640,7 +640,7 @@ Public Class ClsSingleWritePOVectorPointFromCommand
     ''' <summary>
     ''' Schreibt Taster und PO-Vektorpunkt und überträgt das Ergebnis in den Presenter.
     ''' </summary>
-    Public Function SchreibeTasterUndPOVektorPunkt(ByRef _BaseFeaturePresenter As ViewModelBase_Feature, LocCSVFeature As ProcessINSFile.ClsCSVFeature,
+    Public Function SchreibeTasterUndPOVektorPunkt(ByRef _BaseFeaturePresenter As ViewModel.ViewModelBase_Feature, LocCSVFeature As ProcessINSFile.ClsCSVFeature,
                                                    LocTipShankVector As WAI.Vektor3, ByRef Cmd As Command,
                                                    Optional ByVal IsNebenRPS As Boolean = False) As Command
         Dim i_NextCmd As Command

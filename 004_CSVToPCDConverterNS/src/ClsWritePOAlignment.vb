@@ -45,7 +45,6 @@ Partial Public Class ClsWritePOAlignment
 
     Private iFeatureCount As Integer
 
-    Private Const ConstClassName As String = "ClsWritePOAlignment"
 
     ''' <summary>
     ''' Service für Meldungsanzeigen (siehe CA 1303 - UI-Strings lokalisieren)

@@ -2,7 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports WindowDialogServices
 
-Partial Public Class q
+Partial Public Class UcStandardParts
     Inherits UserControl
 
     Private iIndex As Integer

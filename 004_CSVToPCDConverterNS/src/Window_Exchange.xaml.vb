@@ -5,7 +5,7 @@ Imports CSVToPCDConverter_NS.ViewModel
 ''' Dialog over the list of existing parts. After DialogResult is True, the caller reads
 ''' VM_SelectedNormteil.
 ''' </summary>
-Public Class u
+Public Class Window_Exchange
 
     ''' <summary>
     ''' Key definiert mit welchem Normteil verknüpft werden soll

@@ -1122,7 +1122,7 @@ Namespace ViewModel
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>
         Protected _CanClose As Boolean = True
 
-        Property CanClose As Boolean
+        Property CanClose As Boolean Implements AvalonDock.Presentation.ViewModel.IAvalonPane.CanClose
             Set(value As Boolean)
                 _CanClose = value
                 OnPropertyChanged(NameOf(CanClose))

@@ -4,6 +4,7 @@ Imports System.Windows.Input
 Imports Common.BasisKlassen.DateHelper
 Imports Common.CADAccessLibrary
 Imports Common.Math.WAI
+Imports Math = Common.Math
 Imports Common.PCDInfo
 Imports Common.PCDWrapper
 Imports Common.WpfCustomControlLib

@@ -252,7 +252,7 @@ Namespace ViewModel
                 Return CSVFeaturesPresenter?.WrappedCommands
             End Get
         End Property
-        Public ReadOnly Property DatagridSettingsView As CSVConverter.Viewmodel.DatagridSettingsView
+        Public ReadOnly Property DatagridSettingsView As DatagridSettingsView
             Get
                 Return CSVFeaturesPresenter?.DatagridSettingsView
             End Get

@@ -107,7 +107,7 @@ Public Class ClsIppDMSGroupFeaturePresenter
     Public IppDMSFeature As IppDMSServiceLibraryNS.IppDMSwh.IppDmsFeature
     Public IppDMSPlan As IPlan
 
-    Public Property SystemID As String
+    Public Property SystemID As String Implements IMappenItem.SystemID
         Get
             Return _SystemID
         End Get
@@ -117,7 +117,7 @@ Public Class ClsIppDMSGroupFeaturePresenter
         End Set
     End Property
 
-    Public Property PCDUidLo As Integer
+    Public Property PCDUidLo As Integer Implements IMappenItem.PCDUidLo
         Get
             Return _PCDUidLo
         End Get
@@ -127,7 +127,7 @@ Public Class ClsIppDMSGroupFeaturePresenter
         End Set
     End Property
 
-    Public Property PCDUidHi As Integer
+    Public Property PCDUidHi As Integer Implements IMappenItem.PCDUidHi
         Get
             Return _PCDUidHi
         End Get
@@ -137,7 +137,7 @@ Public Class ClsIppDMSGroupFeaturePresenter
         End Set
     End Property
 
-    Public Property Name As String
+    Public Property Name As String Implements IMappenItem.Name
         Get
             Return _Name
         End Get

@@ -1,20 +1,4 @@
 Imports Common.Localization
-Namespace ViewModel
-''' <summary>
-''' Enumerations define a MessageSource property
-''' returning a MSourceEnumerationList holding localized display names.
-''' </summary>
-Public Interface ILocalizationService
-
-    ''' <summary>
-    ''' Returns the localized string for resourceKey in the current culture.
-    ''' </summary>
-    Function GetString(resourceKey As String) As String
-
-End Interface
-
-End Namespace
-
 Namespace ViewModel.Services
 
 Public Module EnumerationSourcesLocalization

@@ -2,12 +2,12 @@ Imports System.Resources
 Imports System.ComponentModel
 Imports System.Globalization
 
-Namespace ViewModel
+Namespace ViewModel.Services
 ''' <summary>
-''' Implements <see cref="ILocalizationService"/> using a ResX resource file compiled into the
-''' CSVToPCDConverter.Common assembly under the default namespace.
+''' Lets <see cref="ILocalizationService"/> read through a caller-supplied ResourceManager instead
+''' of the generated ResourceCSVConverter class.
 ''' </summary>
-Public NotInheritable Class ResxLocalizationService
+Partial Public NotInheritable Class ResxLocalizationService
     Implements ILocalizationService
 
 #Region " decl's "
@@ -22,15 +22,9 @@ Public NotInheritable Class ResxLocalizationService
 
 
     ''' <summary>
-    ''' Creates a service for the CSVToPCDConverter resource file.
+    ''' Creates a service for the generated ResourceCSVConverter class (no ResourceManager).
     ''' </summary>
     Public Sub New()
-        ' The base name must match a resource embedded in this class's assembly. Otherwise
-        ' GetString throws MissingManifestResourceException.
-        _resourceManager = New ResourceManager(
-            "CSVToPCDConverter.Common.Resources.CSVToPCDConverter",
-            GetType(ResxLocalizationService).Assembly)
-
     End Sub
 
     ''' <summary>
@@ -49,9 +43,10 @@ Public NotInheritable Class ResxLocalizationService
 
 
     ''' <summary>
-    ''' Returns the localized string for resourceKey in the current UI culture.
+    ''' Returns the localized string for resourceKey in the current UI culture from the
+    ''' ResourceManager given to the constructor.
     ''' </summary>
-    Public Function GetString(resourceKey As String) As String Implements ILocalizationService.GetString
+    Private Function GetStringFromResourceManager(resourceKey As String) As String
 
         Dim Value As String = _resourceManager.GetString(resourceKey, CultureInfo.CurrentUICulture)
 

@@ -93,7 +93,7 @@ Namespace ViewModel
       Private _CanClose As Boolean = False
 
       <Browsable(False)>
-      Public Overridable Property IsVisible As Boolean
+      Public Overridable Property IsVisible As Boolean Implements AvalonDock.Presentation.ViewModel.IAvalonPane.IsVisible
          Get
             Return _IsVisible
          End Get

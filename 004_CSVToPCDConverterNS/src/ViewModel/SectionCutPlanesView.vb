@@ -310,7 +310,7 @@ Public Class SectionCutPlanesView
         End Set
     End Property
 
-    Public ReadOnly Property DatagridSettingsView As CSVConverter.Viewmodel.DatagridSettingsView
+    Public ReadOnly Property DatagridSettingsView As DatagridSettingsView
         Get
             Return VM_CSVFeatures.DatagridSettingsView
         End Get

@@ -54,7 +54,7 @@ Namespace ViewModel
         Private _CSVFeaturesPresenter As ViewModel_CSVFeatures
         Private ReadOnly WritePOAlignmentFromCSVFile As ClsWritePOAlignmentFromCSVFile
         Public AlignmentLabel As ClsAlignmentLabel
-        Private _DebugSettingsPresenter As CSVConverter.Viewmodel.DebugSettingsPresenter
+        Private _DebugSettingsPresenter As DebugSettingsPresenter
         Private _ListOfFeatureAndOprInAlignmentView As ObservableCollection(Of ClsFeatureAndOprInAlignmentView)
         Private _ALGCommandFromAlignmentPaneView As ClsALGCommandPresenter
         Private _AlignmentFeaturesListCollectionView As ListCollectionView
@@ -1171,11 +1171,11 @@ Namespace ViewModel
             End If
         End Sub
 
-        Public Property DebugSettingsPresenter As CSVConverter.Viewmodel.DebugSettingsPresenter
+        Public Property DebugSettingsPresenter As DebugSettingsPresenter
             Get
                 Return _DebugSettingsPresenter
             End Get
-            Set(value As CSVConverter.Viewmodel.DebugSettingsPresenter)
+            Set(value As DebugSettingsPresenter)
                 _DebugSettingsPresenter = value
             End Set
         End Property

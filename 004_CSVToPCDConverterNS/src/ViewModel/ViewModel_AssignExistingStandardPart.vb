@@ -200,7 +200,7 @@ Namespace ViewModel
         ''' <summary>
         ''' The change notice is raised under the name IsPaneSelected, not IsSelected.
         ''' </summary>
-        Public Property IsSelected As Boolean Implements AvalonDock.Presentation.ViewModel.IAvalonPane.IsPaneSelected
+        Public Property IsSelected As Boolean Implements AvalonDock.Presentation.ViewModel.IAvalonPane.IsSelected
             Set(value As Boolean)
                 _IsPaneSelected = value
                 Me.OnPropertyChanged("IsPaneSelected")

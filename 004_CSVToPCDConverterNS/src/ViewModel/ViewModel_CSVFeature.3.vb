@@ -31,10 +31,10 @@ Namespace ViewModel
 ''' Partial class
 ''' </summary>
 Partial Public Class ViewModel_CSVFeature
-    Inherits CSVConverter.Viewmodel.Base.ViewModelBase_Feature
+    Inherits ViewModelBase_Feature
     Implements Common.WpfCustomControlLib.SearchBox.ISearchableFeature
     Implements IViewModel_CSVFeature
-    Implements CSVConverter.Viewmodel.Interfaces.IViewModel_FeatureProperties
+    Implements IViewModel_FeatureProperties
     Implements Common.BasisKlassen.Interfaces.Interface_AlignmentStatus
 
 #Region "Var"

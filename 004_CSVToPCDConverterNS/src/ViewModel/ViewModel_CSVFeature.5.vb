@@ -19,7 +19,7 @@ Namespace ViewModel
         Inherits ViewModelBase_Feature
         Implements ISearchableFeature
         Implements IViewModel_CSVFeature
-        Implements CSVConverter.Viewmodel.Interfaces.IViewModel_FeatureProperties
+        Implements IViewModel_FeatureProperties
         Implements Common.BasisKlassen.Interfaces.Interface_AlignmentStatus
 
 

@@ -13,7 +13,7 @@ Namespace ViewModel
 
 Partial Public Class ViewModel_CSVFeature
     Inherits ViewModelBase_Feature
-    Implements Common.WpfCustomControlLib.SearchBox.ISearchableFeature, IViewModel_CSVFeature, CSVConverter.Viewmodel.Interfaces.IViewModel_FeatureProperties, Common.BasisKlassen.Interfaces.Interface_AlignmentStatus
+    Implements Common.WpfCustomControlLib.SearchBox.ISearchableFeature, IViewModel_CSVFeature, IViewModel_FeatureProperties, Common.BasisKlassen.Interfaces.Interface_AlignmentStatus
 
 
     ''' <summary>
@@ -517,7 +517,7 @@ Exit_Function:
             ' The command is created on first access and then reused, so every binding shares one
             ' instance. The same applies to the other command properties below.
             If _Command_AssignStandardPart Is Nothing Then
-                _Command_AssignStandardPart = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_AssignStandardPartExecute, AddressOf Command_AssignStandardPartCanExecute)
+                _Command_AssignStandardPart = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf AssignStandardPart, AddressOf CanAssignStandardPart)
             End If
             Return _Command_AssignStandardPart
         End Get
@@ -529,7 +529,7 @@ Exit_Function:
     Public ReadOnly Property Command_WriteCSVFeatureToPCD() As Common.BasisKlassen.RelayCommand.RelayCommand
         Get
             If _Command_WriteCSVFeatureToPCD Is Nothing Then
-                _Command_WriteCSVFeatureToPCD = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_WriteCSVFeatureToPCDExecute, AddressOf Command_WriteCSVFeatureToPCDCanExecute)
+                _Command_WriteCSVFeatureToPCD = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf WriteCSVFeatureToPCD, AddressOf CanWriteCSVFeatureToPCD)
             End If
             Return _Command_WriteCSVFeatureToPCD
         End Get
@@ -539,7 +539,7 @@ Exit_Function:
     Public ReadOnly Property Command_SetExecutionBlock() As Common.BasisKlassen.RelayCommand.RelayCommand
         Get
             If _Command_SetExecutionBlock Is Nothing Then
-                _Command_SetExecutionBlock = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_SetExecutionBlockExecute, AddressOf Command_SetExecutionBlockCanExecute)
+                _Command_SetExecutionBlock = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf SetExecutionBlockForFeature, AddressOf CanSetExecutionBlock)
             End If
             Return _Command_SetExecutionBlock
         End Get
@@ -549,7 +549,7 @@ Exit_Function:
     Public ReadOnly Property Command_WriteTieflochbohrungFromButton() As Common.BasisKlassen.RelayCommand.RelayCommand
         Get
             If _Command_WriteTieflochbohrungFromButton Is Nothing Then
-                _Command_WriteTieflochbohrungFromButton = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_WriteTieflochbohrungFromButtonExecute, AddressOf Command_WriteTieflochbohrungFromButtonCanExecute)
+                _Command_WriteTieflochbohrungFromButton = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf WriteAutoFeatureFromButton, AddressOf CanWriteFromButton)
             End If
             Return _Command_WriteTieflochbohrungFromButton
         End Get
@@ -558,7 +558,7 @@ Exit_Function:
     Public ReadOnly Property Command_WriteMessbareTieflochbohrungFromButton() As Common.BasisKlassen.RelayCommand.RelayCommand
         Get
             If _Command_WriteMessbareTieflochbohrungFromButton Is Nothing Then
-                _Command_WriteMessbareTieflochbohrungFromButton = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_WriteMessbareTieflochbohrungFromButtonExecute, AddressOf Command_WriteMessbareTieflochbohrungFromButtonCanExecute)
+                _Command_WriteMessbareTieflochbohrungFromButton = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf WriteTieflochbohrungFromButton, AddressOf CanWriteFromButton)
             End If
             Return _Command_WriteMessbareTieflochbohrungFromButton
         End Get

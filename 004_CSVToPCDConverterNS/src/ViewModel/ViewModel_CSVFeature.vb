@@ -17,7 +17,7 @@ Namespace ViewModel
         Inherits ViewModelBase_Feature
         Implements ISearchableFeature
         Implements IViewModel_CSVFeature
-        Implements CSVConverter.Viewmodel.Interfaces.IViewModel_FeatureProperties
+        Implements IViewModel_FeatureProperties
         Implements Common.BasisKlassen.Interfaces.Interface_AlignmentStatus
 
 #Region "Declarations"
@@ -319,7 +319,6 @@ Namespace ViewModel
         Protected _VM_FeatOrOPR As ViewModel_FeatureAndOperation
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>
         Protected _VM_CSVFeature_RMEAS As ViewModel_CSVFeature
-        Private _VM_CSV_MST As New ViewModel_CSV_MST
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>
         Protected _VM_AttachPPs As New ViewModel_AttachPPs
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>
@@ -329,13 +328,9 @@ Namespace ViewModel
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>
         Protected _VM_FunktionsmassMTA As ViewModel_FunktionsmassMTA
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>
-        Private _VWFeature As ClsVWFeature
-        <DebuggerBrowsable(DebuggerBrowsableState.Never)>
         Private _VM_LanromexAttributes As ViewModel_LanromexAttributes
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>
         Private _VM_BMWIppProperties As ViewModel_BMWIppProperties
-        <DebuggerBrowsable(DebuggerBrowsableState.Never)>
-        Private _GMAttributesPresenter As ClsGMAttributesPresenter
         Private _CSVFeature As ClsCSVFeature
         Private _ImageSource As BitmapSource
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>

@@ -24,7 +24,6 @@ Namespace ViewModel
 
 #Region "Constant Expressions"
 
-        Private Const ConstClassName = "ViewModel_CSVFeature"
 #End Region
 
 
@@ -175,7 +174,7 @@ Namespace ViewModel
         Public Sub UpdatePresenter(sender As Object)
             ' A sender that is not a DebugSettingsPresenter is ignored, and ShowDebugControls
             ' keeps its value.
-            Dim presenter = TryCast(sender, CSVConverter.Viewmodel.DebugSettingsPresenter)
+            Dim presenter = TryCast(sender, DebugSettingsPresenter)
             If Not presenter Is Nothing Then
                 ShowDebugControls = presenter.ShowDebugControls
             End If
@@ -196,7 +195,6 @@ Namespace ViewModel
             End Get
         End Property
 
-        Private Property _ShowDebugControls As Boolean
         Public Property ShowDebugControls As Boolean
             Get
                 Return _ShowDebugControls
@@ -207,7 +205,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private Property _FeatureAndOprViewInAlignment As ViewModel_FeatureAndOperation
         Public Property FeatureAndOprViewInAlignment As ViewModel_FeatureAndOperation
             Get
                 Return _FeatureAndOprViewInAlignment
@@ -217,7 +214,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private Property _IPEMappenPCD As Common.SerializableCommentClasses.IPP_DMS.ClsIPEMappenItem
         Public Property IPEUidMappen As Common.SerializableCommentClasses.IPP_DMS.ClsIPEMappenItem Implements IViewModel_CSVFeature.IPEUidMappen
             Get
                 Return _IPEMappenPCD
@@ -228,7 +224,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private Property _VM_OPR As ViewModel_CSV_OPR
         Public Property VM_OPR As ViewModel_CSV_OPR
             Get
                 Return _VM_OPR
@@ -253,7 +248,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private Property _NorralorAttributesView As ViewModel_NorralorAttributes
         Public Property NorralorAttributesView As ViewModel_NorralorAttributes
             Get
                 Return _NorralorAttributesView
@@ -263,7 +257,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _Errors As New Dictionary(Of String, String)
         Private ReadOnly Property Errors() As Dictionary(Of String, String)
             Get
                 Return _Errors
@@ -328,8 +321,7 @@ Namespace ViewModel
             Return Success
         End Function
 
-        Private _StatusView As CSVFeatureStatusView
-        Public Property StatusView As CSVFeatureStatusView
+        Public Property StatusView As CSVFeatureStatusView Implements IViewModel_FeatureProperties.StatusView
             Get
                 Return _StatusView
             End Get
@@ -339,7 +331,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private Property _VM_CSVFeatures As ViewModel_CSVFeatures
         Public Property VM_CSVFeatures() As ViewModel_CSVFeatures Implements IViewModel_CSVFeature.VM_CSVFeatures
             Get
                 Return _VM_CSVFeatures
@@ -350,7 +341,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private Property _VM_SectionCutPlane As ViewModel_CSVFeature
         Public Property VM_SectionCutPlane As ViewModel_CSVFeature Implements IViewModel_CSVFeature.VM_SectionCutPlane
             Get
                 Return _VM_SectionCutPlane
@@ -361,7 +351,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private Property _SectionCutPlaneIsReferencedByList As List(Of ViewModel_FeatureAndOperation)
         Public Property SectionCutPlaneIsReferencedByList As List(Of ViewModel_FeatureAndOperation)
             Get
                 Return _SectionCutPlaneIsReferencedByList
@@ -372,7 +361,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private Property _LCVSectionCutPlaneIsReferencedBy As System.Windows.Data.ListCollectionView
         Public Property LCVSectionCutPlaneIsReferencedBy As System.Windows.Data.ListCollectionView
             Get
                 Return _LCVSectionCutPlaneIsReferencedBy
@@ -382,7 +370,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private Property _VM_RmeasFeature As ViewModel_CSVFeature
         Public Property VM_RmeasFeature As ViewModel_CSVFeature
             Get
                 Return _VM_RmeasFeature
@@ -416,7 +403,6 @@ Namespace ViewModel
             End Get
         End Property
 
-        Private _Localize As Common.Localization.CSVConverterView.ViewModel.LocalizeCSV
         Public Property Localize() As Common.Localization.CSVConverterView.ViewModel.LocalizeCSV
             Get
                 ' A locally set value takes precedence over the collection's. Setting Nothing
@@ -443,7 +429,6 @@ Namespace ViewModel
             End Get
         End Property
 
-        Private _FileInfoPP As System.IO.FileInfo
         Public Overrides Property FileInfoPP() As System.IO.FileInfo Implements IViewModel_CSVFeature.FileInfoPP
             Get
                 Return _FileInfoPP
@@ -454,7 +439,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _VM_FeatOrOPR As ViewModel_FeatureAndOperation
         Public Property VM_FeatOrOPR As ViewModel_FeatureAndOperation
             Get
                 Return _VM_FeatOrOPR
@@ -465,7 +449,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _VM_CSVFeature_RMEAS As ViewModel_CSVFeature
         Public Property VM_CSVFeature_RMEAS As ViewModel_CSVFeature
             Get
                 Return _VM_CSVFeature_RMEAS
@@ -492,7 +475,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _VM_AttachPPs As New ViewModel_AttachPPs
         Public Property VM_AttachPPs As ViewModel_AttachPPs
             Get
                 Return _VM_AttachPPs
@@ -503,7 +485,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _VM_StandardPart As ViewModel_StandardPart
         Public Property VM_StandardPart As ViewModel_StandardPart
             Get
                 Return _VM_StandardPart
@@ -531,7 +512,6 @@ Namespace ViewModel
         End Property
 
 
-        Private _VM_Funktionsmass As ViewModel_Funktionsmass
         Public Property VM_Funktionsmass As ViewModel_Funktionsmass
             Get
                 Return _VM_Funktionsmass
@@ -542,7 +522,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _VM_FunktionsmassMTA As ViewModel_FunktionsmassMTA
         Public Property VM_FunktionsmassMTA As ViewModel_FunktionsmassMTA
             Get
                 Return _VM_FunktionsmassMTA
@@ -555,7 +534,6 @@ Namespace ViewModel
         Public Property VWFeature As Common.ProcessINSFile.ProcessINSFile.ClsVWFeature
 
 
-        Private _VM_LanromexAttributes As ViewModel_LanromexAttributes
         Public Property VM_LanromexAttributes As ViewModel_LanromexAttributes
             Get
                 Return _VM_LanromexAttributes
@@ -566,7 +544,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _VM_BMWIppProperties As ViewModel_BMWIppProperties
         Public Property VM_BMWIppProperties As ViewModel_BMWIppProperties
             Get
                 ' The presenter is created lazily, once, and only for a BMWIPP import under the
@@ -587,7 +564,6 @@ Namespace ViewModel
 
         Public Property GMAttributesPresenter As ClsGMAttributesPresenter
 
-        Private Property _CSVFeature As Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature
         Public Property CSVFeature() As Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature
             Get
                 Return _CSVFeature
@@ -597,7 +573,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private Property _ImageSource As System.Windows.Media.Imaging.BitmapSource
         Public Property ImageSource As System.Windows.Media.Imaging.BitmapSource
             Get
                 Return _ImageSource
@@ -609,7 +584,6 @@ Namespace ViewModel
         End Property
 
 
-        Private Property _VM_ReferencedFeatOrOPR As New List(Of ViewModel_FeatureAndOperation)
         Public Property VM_ReferencedFeatOrOPR As List(Of ViewModel_FeatureAndOperation)
             Get
                 Return _VM_ReferencedFeatOrOPR
@@ -664,7 +638,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _StatusAlignmentFeatureView As ViewModel_StatusAlignmentFeature
         Public Property StatusAlignmentFeatureView As ViewModel_StatusAlignmentFeature Implements IViewModel_CSVFeature.StatusAlignmentFeatureView
             Get
                 Return _StatusAlignmentFeatureView
@@ -675,7 +648,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _IsAln_X As Boolean
         ''' <summary>
         ''' The alignment flags live only in this view model and are not written to _CSVFeature.
         ''' </summary>
@@ -689,7 +661,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _IsAln_Y As Boolean
         Public Property IsAln_Y() As Boolean Implements Common.BasisKlassen.Interfaces.Interface_AlignmentStatus.IsAln_Y
             Get
                 Return _IsAln_Y
@@ -700,7 +671,6 @@ Namespace ViewModel
             End Set
         End Property
 
-        Private _IsAln_Z As Boolean
         Public Property IsAln_Z() As Boolean Implements Common.BasisKlassen.Interfaces.Interface_AlignmentStatus.IsAln_Z
             Get
                 Return _IsAln_Z
@@ -912,18 +882,10 @@ Namespace ViewModel
                 OnPropertyChanged("J1")
             End Set
         End Property
-        Private Property _IsSelectableByUser As Boolean = False
-        Private Property _ToolKitID As String = Nothing
-        Private Property _IsChangeOn_Tolerance As Boolean = False
-        Private Property _IsChangeOn_KField As Boolean = False
-        Private Property _IsChangeOn_KField_Reason As List(Of String) = New List(Of String)
-        Private Property _IsChangeOn_FidesLines_MissingFidesLines As Boolean = False
-        Private Property _IsChangeOn_BMWIpp_MissingFeatureLabel As Boolean = False
 
 #Region "Properties implementing ISearchableFeature interface"
 
 
-        Private Property _ChangeCase As ENUM_CHANGE_CASE = ENUM_CHANGE_CASE.IsUndefined
 
 
 #End Region

@@ -35,7 +35,6 @@ Namespace ViewModel
 
 #Region "Klasseneigenschaften"
 
-        Public Property VM_FeaturesAndOperationsInExecutionOrder As ViewModel_FeaturesAndOperationsInExecutionOrder
 
 #End Region
 

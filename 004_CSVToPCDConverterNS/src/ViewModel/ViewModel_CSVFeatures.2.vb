@@ -203,7 +203,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ShowVerifyPane() As RelayCommand
             Get
                 If _Command_ShowVerifyPane Is Nothing Then
-                    _Command_ShowVerifyPane = New RelayCommand(AddressOf Execute_ShowVerifyPane, AddressOf CanExecute_ShowVerifyPane)
+                    _Command_ShowVerifyPane = New RelayCommand(AddressOf Execute_ShowVerifyPane, AddressOf CanExecuteWithActivePartProgram)
                 End If
                 Return _Command_ShowVerifyPane
             End Get
@@ -213,7 +213,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ShowStatusFeaturesPane() As RelayCommand
             Get
                 If _Command_ShowStatusFeaturesPane Is Nothing Then
-                    _Command_ShowStatusFeaturesPane = New RelayCommand(AddressOf Execute_ShowStatusFeaturesPane, AddressOf CanExecute_ShowStatusFeaturesPane)
+                    _Command_ShowStatusFeaturesPane = New RelayCommand(AddressOf ShowStatusFeaturesPaneWithParameter, AddressOf CanShowStatusFeaturesPaneWithParameter)
                 End If
                 Return _Command_ShowStatusFeaturesPane
             End Get
@@ -222,7 +222,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_WriteFileToComment() As RelayCommand
             Get
                 If _Command_WriteFileToComment Is Nothing Then
-                    _Command_WriteFileToComment = New RelayCommand(AddressOf Execute_Command_WriteFileToComment, AddressOf CanExecute_WriteFileToComment)
+                    _Command_WriteFileToComment = New RelayCommand(AddressOf WriteToCommentCommand, AddressOf CanWriteFileToComment)
                 End If
                 Return _Command_WriteFileToComment
             End Get
@@ -231,7 +231,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_CompareDebug() As RelayCommand
             Get
                 If _Command_CompareDebug Is Nothing Then
-                    _Command_CompareDebug = New RelayCommand(AddressOf Execute_CompareDebug, AddressOf CanExecute_CompareDebug)
+                    _Command_CompareDebug = New RelayCommand(AddressOf CompareDebug, AddressOf CanCompareDebug)
                 End If
                 Return _Command_CompareDebug
             End Get
@@ -240,7 +240,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ZeigeEigenschaftenPCDApplication() As RelayCommand
             Get
                 If _Command_ZeigeEigenschaftenPCDApplication Is Nothing Then
-                    _Command_ZeigeEigenschaftenPCDApplication = New RelayCommand(AddressOf Execute_ZeigeEigenschaftenPCDApplication, AddressOf CanExecute_ZeigeEigenschaftenPCDApplication)
+                    _Command_ZeigeEigenschaftenPCDApplication = New RelayCommand(AddressOf ZeigeEigenschaftenPCDApplication, AddressOf CanZeigeEigenschaftenPCDApplication)
                 End If
                 Return _Command_ZeigeEigenschaftenPCDApplication
             End Get
@@ -254,7 +254,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_EinlesenMessprogrammNeu() As RelayCommand(Of Boolean)
             Get
                 If _Command_EinlesenMessprogrammNeu Is Nothing Then
-                    _Command_EinlesenMessprogrammNeu = New RelayCommand(Of Boolean)(AddressOf Execute_EinlesenMessprogrammNeu, AddressOf CanExecute_EinlesenMessprogrammNeu)
+                    _Command_EinlesenMessprogrammNeu = New RelayCommand(Of Boolean)(AddressOf EinlesenMessprogrammNeu, AddressOf CanEinlesenMessprogrammNeu)
                 End If
                 Return _Command_EinlesenMessprogrammNeu
             End Get
@@ -264,7 +264,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ZeigePerformancePane() As RelayCommand
             Get
                 If _Command_ZeigePerformancePane Is Nothing Then
-                    _Command_ZeigePerformancePane = New RelayCommand(AddressOf Execute_ZeigePerformancePane, AddressOf CanExecute_ZeigePerformancePane)
+                    _Command_ZeigePerformancePane = New RelayCommand(AddressOf ZeigePerformancePane, AddressOf CanZeigePerformancePane)
                 End If
                 Return _Command_ZeigePerformancePane
             End Get
@@ -274,7 +274,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_AnzeigenDerAngehängtenMessprogramme() As RelayCommand
             Get
                 If _Command_AnzeigenDerAngehängtenMessprogramme Is Nothing Then
-                    _Command_AnzeigenDerAngehängtenMessprogramme = New RelayCommand(AddressOf Execute_AnzeigenDerAngehängtenMessprogramme, AddressOf CanExecute_AnzeigenDerAngehängtenMessprogramme)
+                    _Command_AnzeigenDerAngehängtenMessprogramme = New RelayCommand(AddressOf AnzeigenDerAngehängtenMessprogramme, AddressOf CanAnzeigenDerAngehängtenMessprogramme)
                 End If
                 Return _Command_AnzeigenDerAngehängtenMessprogramme
             End Get
@@ -283,7 +283,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ComputeAutoMoveLine() As RelayCommand
             Get
                 If _Command_ComputeAutoMoveLine Is Nothing Then
-                    _Command_ComputeAutoMoveLine = New RelayCommand(AddressOf Execute_ComputeAutoMoveLine, AddressOf CanExecute_ComputeAutoMoveLine)
+                    _Command_ComputeAutoMoveLine = New RelayCommand(AddressOf ComputeAutoMoveLineWithParameter, AddressOf CanComputeAutoMoveLineWithParameter)
                 End If
                 Return _Command_ComputeAutoMoveLine
             End Get
@@ -293,7 +293,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_CreateSortedListViews() As RelayCommand
             Get
                 If _Command_CreateSortedListViews Is Nothing Then
-                    _Command_CreateSortedListViews = New RelayCommand(AddressOf Execute_CreateSortedListViews, AddressOf CanExecute_CreateSortedListViews)
+                    _Command_CreateSortedListViews = New RelayCommand(AddressOf CreateSortedListViews, AddressOf CanCreateSortedListViews)
                 End If
                 Return _Command_CreateSortedListViews
 
@@ -329,7 +329,7 @@ Namespace ViewModel
                 If _Command_CADInfo Is Nothing Then
                     ' AndAlso keeps IsPPAccessible from being read when VM_PCD is Nothing. The
                     ' command is disabled until a part program is accessible.
-                    _Command_CADInfo = New RelayCommand(AddressOf Execute_CADInfo,
+                    _Command_CADInfo = New RelayCommand(AddressOf CADInfo,
                                                         Function(obj) VM_PCD IsNot Nothing AndAlso VM_PCD.IsPPAccessible)
                 End If
                 Return _Command_CADInfo
@@ -340,7 +340,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ReadFromCommand() As RelayCommand
             Get
                 If _Command_ReadFromCommand Is Nothing Then
-                    _Command_ReadFromCommand = New RelayCommand(AddressOf Execute_ReadFromCommand,
+                    _Command_ReadFromCommand = New RelayCommand(AddressOf ReadFromCommand,
                                                                 Function(obj) VM_PCD IsNot Nothing AndAlso VM_PCD.IsPPAccessible)
                 End If
                 Return _Command_ReadFromCommand
@@ -350,7 +350,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_WriteToCommentCommand() As RelayCommand
             Get
                 If _Command_WriteToCommentCommand Is Nothing Then
-                    _Command_WriteToCommentCommand = New RelayCommand(AddressOf Execute_WriteToCommandCommand,
+                    _Command_WriteToCommentCommand = New RelayCommand(AddressOf WriteToCommentCommand,
                                                                       Function(obj) VM_PCD IsNot Nothing AndAlso VM_PCD.IsPPAccessible)
                 End If
                 Return _Command_WriteToCommentCommand
@@ -364,7 +364,7 @@ Namespace ViewModel
                 If _Command_MappingOfInspectionPlanFeaturesToPCDCommands Is Nothing Then
                     ' Enabled only when the active part program's command list contains an entry
                     ' found under the inspection-files comment constant.
-                    _Command_MappingOfInspectionPlanFeaturesToPCDCommands = New RelayCommand(AddressOf Execute_MappingOfInspectionPlanFeaturesToPCDCommands,
+                    _Command_MappingOfInspectionPlanFeaturesToPCDCommands = New RelayCommand(AddressOf ShowInspectionPlanMapping,
                         Function(obj)
                             ' The checks are ordered so that ActivePartProgramm and Commands are
                             ' only read once everything before them is known to exist.
@@ -384,7 +384,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ToIppDMS() As RelayCommand
             Get
                 If _Command_ToIppDMS Is Nothing Then
-                    _Command_ToIppDMS = New RelayCommand(AddressOf Execute_ToIppDMS,
+                    _Command_ToIppDMS = New RelayCommand(AddressOf ToIppDMS,
                         Function(obj)
                             ' A missing VM_PCD does not disable this command by itself. Only an
                             ' existing VM_PCD whose part program is not accessible does. With
@@ -418,7 +418,7 @@ Namespace ViewModel
                     ' Uses the same gate as Command_ToIppDMS, except that only the full IppDms
                     ' type qualifies. A CSV-features-only inspection file keeps this command
                     ' disabled.
-                    _Command_ImportIppDMSProductStructure = New RelayCommand(AddressOf Execute_ImportIppDMSProductStructure,
+                    _Command_ImportIppDMSProductStructure = New RelayCommand(AddressOf OnExecute_ImportIppDMSProductStructure,
                         Function(obj)
                             If VM_PCD IsNot Nothing AndAlso Not VM_PCD.IsPPAccessible Then
                                 Return False
@@ -439,7 +439,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ShowAlignmentInformation() As RelayCommand
             Get
                 If _Command_ShowAlignmentInformation Is Nothing Then
-                    _Command_ShowAlignmentInformation = New RelayCommand(AddressOf Execute_ShowAlignmentInformation,
+                    _Command_ShowAlignmentInformation = New RelayCommand(AddressOf OnExecute_ShowAlignmentInformation,
                                                                          Function(obj) VM_PCD IsNot Nothing AndAlso VM_PCD.IsPPAccessible)
                 End If
                 Return _Command_ShowAlignmentInformation
@@ -462,7 +462,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_WriteImbeddedInspectionFiles() As RelayCommand
             Get
                 If _Command_WriteImbeddedInspectionFiles Is Nothing Then
-                    _Command_WriteImbeddedInspectionFiles = New RelayCommand(AddressOf Execute_WriteImbeddedInspectionFiles, AddressOf CanExecute_WriteImbeddedInspectionFiles)
+                    _Command_WriteImbeddedInspectionFiles = New RelayCommand(AddressOf OnExecute_WriteImbbededInspectionFiles, AddressOf OnCanExecute_ImportEmbedded)
                 End If
                 Return _Command_WriteImbeddedInspectionFiles
             End Get
@@ -471,7 +471,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ImportImbeddedCSVFeaturesOnly() As RelayCommand
             Get
                 If _Command_ImportImbeddedCSVFeaturesOnly Is Nothing Then
-                    _Command_ImportImbeddedCSVFeaturesOnly = New RelayCommand(AddressOf Execute_ImportImbeddedCSVFeaturesOnly, AddressOf CanExecute_ImportImbeddedCSVFeaturesOnly)
+                    _Command_ImportImbeddedCSVFeaturesOnly = New RelayCommand(AddressOf OnClickExecute_ImportEmbedded, AddressOf NoIsBusy)
                 End If
                 Return _Command_ImportImbeddedCSVFeaturesOnly
             End Get
@@ -490,7 +490,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_UpdateListCollectionView() As RelayCommand
             Get
                 If _Command_UpdateListCollectionView Is Nothing Then
-                    _Command_UpdateListCollectionView = New RelayCommand(AddressOf ExecuteUpdateCollectionView, AddressOf CanExecuteUpdateCollectionView)
+                    _Command_UpdateListCollectionView = New RelayCommand(AddressOf OnClickExecute_UpdateListCollectionView, AddressOf CanExecute_UpdateListCollectionView)
                 End If
                 Return _Command_UpdateListCollectionView
             End Get
@@ -499,7 +499,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ImportIppDmsCSVFeaturesOnly() As RelayCommand
             Get
                 If _Command_ImportIppDmsCSVFeaturesOnly Is Nothing Then
-                    _Command_ImportIppDmsCSVFeaturesOnly = New RelayCommand(AddressOf Execute_ImportIppDmsCSVFeaturesOnly, AddressOf CanExecute_ImportIppDmsCSVFeaturesOnly)
+                    _Command_ImportIppDmsCSVFeaturesOnly = New RelayCommand(AddressOf OnClickExecute_ImportIppDmsCSVFeaturesOnly, AddressOf OnCanExecuteImportCSVFeaturesOnly)
                 End If
                 Return _Command_ImportIppDmsCSVFeaturesOnly
             End Get
@@ -508,7 +508,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ImportRecentIppDMS() As RelayCommand
             Get
                 If _Command_ImportRecentIppDMS Is Nothing Then
-                    _Command_ImportRecentIppDMS = New RelayCommand(AddressOf ExecuteImportRecentIppDMS, AddressOf CanExecute_ImportRecentIppDMS)
+                    _Command_ImportRecentIppDMS = New RelayCommand(AddressOf OnClickExecute_ImportRecentIppDMS, AddressOf IsExecuteImportRecentIppMDSPossible)
                 End If
                 Return _Command_ImportRecentIppDMS
             End Get

@@ -34,7 +34,7 @@ Namespace ViewModel
                 If IsNothing(_Command_ImportRecentIppDMSCSVFeaturesOnly) Then
                     _Command_ImportRecentIppDMSCSVFeaturesOnly =
                         New RelayCommand.RelayCommand(Sub(o) OnClickExecute_ImportRecentIppDMSCSVFeaturesOnly(),
-                                                      Function(o) OnClickCanExecute_ImportRecentIppDMSCSVFeaturesOnly())
+                                                      Function(o) OnCanExecuteImportRecentCSVFeaturesOnly())
 
                 End If
                 Return _Command_ImportRecentIppDMSCSVFeaturesOnly
@@ -57,8 +57,8 @@ Namespace ViewModel
             Get
                 If IsNothing(_Command_CreateFeatureAndOprView) Then
                     _Command_CreateFeatureAndOprView =
-                        New RelayCommand.RelayCommand(Sub(o) OnClickExecute_Command_CreateFeatureAndOprView(),
-                                                      Function(o) OnClickCanExecute_Command_CreateFeatureAndOprView())
+                        New RelayCommand.RelayCommand(Sub(o) OnExecute_CreateFeatureAndOprView(),
+                                                      Function(o) CanExecute_CreateFeatureAndOprView())
                 End If
                 Return _Command_CreateFeatureAndOprView
             End Get
@@ -69,8 +69,8 @@ Namespace ViewModel
             Get
                 If IsNothing(_Command_ShowFeatureAndOprView) Then
                     _Command_ShowFeatureAndOprView =
-                        New RelayCommand.RelayCommand(Sub(o) OnClickExecute_Command_ShowFeatureAndOprView(),
-                                                      Function(o) OnClickCanExecute_Command_ShowFeatureAndOprView())
+                        New RelayCommand.RelayCommand(Sub(o) OnExecute_ShowFeatureAndOprView(),
+                                                      Function(o) OnCanExecute_CreateFeatureAndOprView())
                 End If
                 Return _Command_ShowFeatureAndOprView
             End Get
@@ -154,7 +154,7 @@ Namespace ViewModel
             Get
                 If IsNothing(_Command_ExportToIP) Then
                     _Command_ExportToIP =
-                        New RelayCommand.RelayCommand(Sub(o) OnClickExecute_ExportToIP(),
+                        New RelayCommand.RelayCommand(Sub(o) OnExecute_ExportToIP(),
                                                       Function(o) True)
                 End If
                 Return _Command_ExportToIP
@@ -165,7 +165,7 @@ Namespace ViewModel
             Get
                 If IsNothing(_Command_ExportMarkedToIP) Then
                     _Command_ExportMarkedToIP =
-                        New RelayCommand.RelayCommand(Sub(o) OnClickExecute_ExportMarkedToIP(),
+                        New RelayCommand.RelayCommand(Sub(o) OnExecute_ExportMarkedToIP(),
                                                       Function(o) True)
                 End If
                 Return _Command_ExportMarkedToIP
@@ -177,7 +177,7 @@ Namespace ViewModel
             Get
                 If IsNothing(_Command_ExportToCoreView) Then
                     _Command_ExportToCoreView =
-                        New RelayCommand.RelayCommand(Sub(o) OnClickExecute_ExportToCoreView(),
+                        New RelayCommand.RelayCommand(Sub(o) OnExecute_ExportToCoreView(),
                                                       Function(o) True)
                 End If
                 Return _Command_ExportToCoreView
@@ -188,7 +188,7 @@ Namespace ViewModel
             Get
                 If IsNothing(_Command_ExportMarkedToCoreView) Then
                     _Command_ExportMarkedToCoreView =
-                        New RelayCommand.RelayCommand(Sub(o) OnClickExecute_ExportMarkedToCoreView(),
+                        New RelayCommand.RelayCommand(Sub(o) OnExecute_ExportMarkedToCoreView(),
                                                       Function(o) True)
                 End If
                 Return _Command_ExportMarkedToCoreView
@@ -200,8 +200,8 @@ Namespace ViewModel
             Get
                 If IsNothing(_Command_ImportIPEMapTableFromCommentCommand) Then
                     _Command_ImportIPEMapTableFromCommentCommand =
-                        New RelayCommand.RelayCommand((Sub(o) OnClickExecute_ImportIPEMapTableFromCommentCommand()),
-                                                      Function(o) OnClickCanExecute_ImportIPEMapTableFromCommentCommand())
+                        New RelayCommand.RelayCommand((Sub(o) OnClickExecute_Command_ImportIPEMapTableFromCommentCommand()),
+                                                      Function(o) OnCanExecute_ImportIPEMapTableFromCommentCommand())
                 End If
                 Return _Command_ImportIPEMapTableFromCommentCommand
             End Get

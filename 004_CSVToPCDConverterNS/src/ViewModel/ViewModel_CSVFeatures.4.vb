@@ -126,21 +126,21 @@ Namespace ViewModel
             End Set
         End Property
 
-        Public Property DatagridSettingsView As CSVConverter.Viewmodel.DatagridSettingsView
+        Public Property DatagridSettingsView As DatagridSettingsView
             Get
                 Return _DatagridSettingsView
             End Get
-            Set(value As CSVConverter.Viewmodel.DatagridSettingsView)
+            Set(value As DatagridSettingsView)
                 _DatagridSettingsView = value
                 OnPropertyChanged(NameOf(DatagridSettingsView))
             End Set
         End Property
 
-        Public Property DebugSettingsPresenter As CSVConverter.Viewmodel.DebugSettingsPresenter
+        Public Property DebugSettingsPresenter As DebugSettingsPresenter
             Get
                 Return _DebugSettingsPresenter
             End Get
-            Set(value As CSVConverter.Viewmodel.DebugSettingsPresenter)
+            Set(value As DebugSettingsPresenter)
                 _DebugSettingsPresenter = value
                 OnPropertyChanged(NameOf(DebugSettingsPresenter))
             End Set

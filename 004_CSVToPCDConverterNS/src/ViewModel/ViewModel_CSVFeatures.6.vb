@@ -5,7 +5,6 @@ Partial Public Class ViewModel_CSVFeatures
     Inherits Common.Presentation.ViewModel.ViewModelBaseCommon
 
 #Region "Private Fields"
-    Private Const ConstClassName As String = NameOf(ViewModel_CSVFeatures)
 #End Region
 
     ''' <summary>

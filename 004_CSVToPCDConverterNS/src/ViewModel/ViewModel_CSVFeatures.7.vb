@@ -522,14 +522,14 @@ Namespace ViewModel
                 Dim debugSettings As CSVConverter.Common.DebugSettings = debugSettingsReader.GetSettings
                 ' DebugSettingsPresenter is only created when a workspace is known.
                 If VM_AvalonWorkspace IsNot Nothing Then
-                    DebugSettingsPresenter = New CSVConverter.Viewmodel.DebugSettingsPresenter(debugSettings, VM_AvalonWorkspace.LogfileWriter, VM_AvalonWorkspace.IsTestView, VM_AvalonWorkspace.IsPerformanceView)
+                    DebugSettingsPresenter = New DebugSettingsPresenter(debugSettings, VM_AvalonWorkspace.LogfileWriter, VM_AvalonWorkspace.IsTestView, VM_AvalonWorkspace.IsPerformanceView)
                 End If
 
                 VM_CSVSettingsTest = New ViewModel_Settings_Test(VM_CSVSettings, Me)
 
                 Dim datagridSettingsReader = New DatagridSettingsReader()
                 Dim datagridSettings As CSVConverter.Common.DatagridSettings = datagridSettingsReader.GetSettings
-                DatagridSettingsView = New CSVConverter.Viewmodel.DatagridSettingsView(datagridSettings)
+                DatagridSettingsView = New DatagridSettingsView(datagridSettings)
 
                 _UpdateCandidatesDictionary = New System.Collections.Concurrent.ConcurrentDictionary(Of String, IVWFeature)
 

@@ -559,10 +559,6 @@ Partial Public Class ViewModel_CSVFeatures
 
 
 
-	''' <summary>
-	''' This is a plain literal, so renaming the class does not update it.
-	''' </summary>
-	Private Const ConstClassName As String = "ViewModel_CSVFeatures"
 
 
 

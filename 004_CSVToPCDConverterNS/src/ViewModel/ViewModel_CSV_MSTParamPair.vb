@@ -12,7 +12,7 @@ Namespace ViewModel
 
     Public Class ViewModel_CSV_MSTParamPair
 
-        Inherits CSVConverter.Viewmodel.Base.ViewModelBase_TreeView
+        Inherits ViewModelBase_TreeView
 
         Protected _VM_MST As ViewModel_CSV_MST
         Protected _VM_CSVFeature As ViewModel_CSVFeature

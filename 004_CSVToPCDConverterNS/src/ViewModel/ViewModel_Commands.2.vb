@@ -33,7 +33,7 @@ Namespace ViewModel
                 ' would give later bindings a different object from the one earlier bindings hold.
                 If (_Command_ShowMatchESFWithCADPanes Is Nothing) Then
                     _Command_ShowMatchESFWithCADPanes = New RelayCommand(
-                   Sub() ShowMatchESFWithCADPanes(),
+                   Sub() OnExecute_ShowMatchESFWithCADPanes(),
                    Function() True
                                                                      )
                 End If
@@ -45,7 +45,7 @@ Namespace ViewModel
             Get
                 If (_Command_OpenLogfile Is Nothing) Then
                     _Command_OpenLogfile = New RelayCommand(
-                   Sub() OpenLogfile(),
+                   Sub() OnExecute_OpenLogfile(),
                    Function() True
                                                                      )
                 End If
@@ -76,7 +76,7 @@ Namespace ViewModel
                     _Command_WriteSelectedESFToCSVFile = New AsyncRelayCommand(
                    Async Function() As Task
                        'await Command
-                       Await WriteSelectedESFToCSVFileAsync()
+                       Await Command_WriteSelectedToCSVFile(methodName)
                    End Function,
                    Function() True
                                                                      )
@@ -446,7 +446,7 @@ Namespace ViewModel
 
                                 ' A new view is created on every execution, so running the command
                                 ' twice adds a second licence pane to WorkspaceView._files.
-                                CSVFeaturesPresenter.LicenseInformationView = New ViewModel.ClsLicenceInformationView(CSVFeaturesPresenter.LicenseModuleCSV, CSVFeaturesPresenter.LicenseModuleBMW, CSVFeaturesPresenter.HullLicensePresenter, CSVFeaturesPresenter.Localize.Title.LizenzInformationen, CSVFeaturesPresenter.VM_PCD.PCD)
+                                CSVFeaturesPresenter.LicenseInformationView = New Common.QuavoRioPresenter.ViewModel.ClsLicenceInformationView(CSVFeaturesPresenter.LicenseModuleCSV, CSVFeaturesPresenter.LicenseModuleBMW, CSVFeaturesPresenter.HullLicensePresenter, CSVFeaturesPresenter.Localize.Title.LizenzInformationen, CSVFeaturesPresenter.VM_PCD.PCD)
                                 WorkspaceView._files.Add(CSVFeaturesPresenter.LicenseInformationView)
                                 ' The view is selected only after it is in the workspace
                                 ' collection.
@@ -472,8 +472,8 @@ Namespace ViewModel
             Get
                 If (_Command_Mark Is Nothing) Then
                     _Command_Mark = New RelayCommand(
-                   Sub() CSVConverter.Viewmodel.ViewModel_CSVFeatures.Mark(CSVFeaturesPresenter.CommentListPresenter.SelectedComment),
-                   Function() CSVConverter.Viewmodel.ViewModel_CSVFeatures.CanExecuteMarkedComment(CSVFeaturesPresenter.CommentListPresenter.SelectedComment)
+                   Sub() ViewModel_CSVFeatures.Mark(CSVFeaturesPresenter.CommentListPresenter.SelectedComment),
+                   Function() ViewModel_CSVFeatures.CanExecuteMarkedComment(CSVFeaturesPresenter.CommentListPresenter.SelectedComment)
                                                                      )
                 End If
                 Return _Command_Mark

@@ -44,7 +44,7 @@ Partial Public Class ViewModel_Commands
         Get
             If _Command_UpdateMessprogrammWithMappedFeature Is Nothing Then
                 _Command_UpdateMessprogrammWithMappedFeature = New RelayCommand.RelayCommand(Sub(gggg As Object)
-                                                                                                 acp()
+                                                                                                 OnClickExecute_Command_UpdateMessprogrammWithMappedFeature()
                                                                                              End Sub, Function() True)
             End If
             Return _Command_UpdateMessprogrammWithMappedFeature

@@ -122,7 +122,7 @@ Namespace ViewModel
         ''' Same call as Command_ReplacePOVectorPoints but with Add2IsFictius instead of MoveTo.
         ''' This one is a private method, not a bindable command.
         ''' </summary>
-        Private Async Function Command_ReplaceMarkedPOVectorPoints() As System.Threading.Tasks.Task
+        Private Async Function ReplaceMarkedPOVectorPoints() As System.Threading.Tasks.Task
             Dim aTitle As String = $"{ConstClassName} - Command_ReplaceMarkedPOVectorPoints"
             Try
 

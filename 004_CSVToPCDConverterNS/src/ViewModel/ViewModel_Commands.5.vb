@@ -126,7 +126,7 @@ Namespace ViewModel
         ''' Async Sub cannot be awaited by the caller, so every exception must be caught inside;
         ''' none may escape to the dispatcher.
         ''' </summary>
-        Private Async Sub Command_EinlesenMessprogrammNeu(ByVal bNeu As Boolean)
+        Private Async Sub ReadMessprogrammFile(Optional ByVal bNeu As Boolean = False)
             Dim message As String
             message = String.Format("{0} - {1}", ConstClassName, "Command_EinlesenMessprogrammNeu")
             Try

@@ -101,7 +101,7 @@ Partial Public Class ViewModel_Commands
     ''' Resets the presence flags of all features and operations in execution order.
     ''' </summary>
     ''' <remarks></remarks>
-    Private Async Function Command_VerifyAll() As Task
+    Private Async Function OnClickExecute_ResetAllAsync() As Task
 
         Dim LastMethod As String = "Command_VerifyAll"
         Trace.WriteLine("Command_VerifyAll")
@@ -141,7 +141,7 @@ Partial Public Class ViewModel_Commands
 
     End Function
 
-    Private Async Function Command_VerifyFromWCmds() As Task ' Um das Messprogramm zu überprüfen.
+    Private Async Function OnClickExecute_VerifyFromWCommand() As Task ' Um das Messprogramm zu überprüfen.
         Trace.WriteLine("Command_VerifyFromWCmds")
         Dim LastMethod As String = "Command_VerifyFromWCmds"
         Try

@@ -49,36 +49,6 @@ Namespace ViewModel
             NOTACCESSIBLE
         End Enum
 
-        Private Async Function Command_VerifyFromWCmds() As Task
-            Try
-                Trace.WriteLine("Command_VerifyFromWCmds")
-                ' The span is measured from this moment, separately from the formatted StartAt
-                ' text.
-                Dim dt As Date = Now
-                Dim timeItTake As New ClsTimeItTakes
-                timeItTake.Operation = "Command_VerifyFromWCmds"
-                timeItTake.StartAt = DateHelper.GetFormattedTime()
-
-                ' SourceCollection ignores the view's filter and sort, so every item is checked,
-                ' not only the visible ones. The list is copied here on the UI thread so the
-                ' background task does not touch the bound view. An item of another type makes
-                ' Cast throw, which is shown by the handler below.
-                Dim vmFaOList As List(Of ViewModel_FeatureAndOperation) = CType(Me.CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.CollectionView_FeatureAndOperation, CollectionView).SourceCollection.Cast(Of ViewModel_FeatureAndOperation)().ToList()
-
-                ' The check runs on the thread pool; the Await resumes on the UI context, so the
-                ' timing list below is updated on the UI thread.
-                Await Task.Run(
-                    Function() Me.CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.IsExecutableFrom_PostWallComm(vmFaOList))
-
-                timeItTake.EndAt = DateHelper.GetFormattedTime()
-                timeItTake.TimeItTake = DateHelper.GetFormattedTimeSpan(dt)
-                Me.CSVFeaturesPresenter.TimeItTakesList.Add(timeItTake)
-            Catch ex As Exception
-                ' If the check or the copy fails, no timing entry is added.
-                CustomMessageBox.Show(ex.Message, Me._CustomMessageBoxButtonsContent_OK, MessageBoxButton.OK, MessageBoxImage.Exclamation)
-            End Try
-        End Function
-
     End Class
 
 End Namespace

@@ -88,7 +88,7 @@ Namespace ViewModel
                 ' afterwards. Every binding therefore shares one command and its CanExecute
                 ' delegate.
                 If _Command_ShowMessprogramm Is Nothing Then _Command_ShowMessprogramm = New RelayCommand.RelayCommand(
-                       AddressOf OnClickExecute_ShowMessprogramm,
+                       AddressOf Command_ErstelleMessprogramm,
                        Function() CanExecuteCommand_ShowMessprogramm())
                 Return _Command_ShowMessprogramm
             End Get
@@ -106,8 +106,8 @@ Namespace ViewModel
                 If _Command_EinlesenMessprogrammNeu Is Nothing Then _Command_EinlesenMessprogrammNeu = New RelayCommand.RelayCommand(Of Boolean)(
                        Sub(erzwingeEinlesen)
                            ' True forces a full read by marking the next read as the first one.
-                           ' False leaves IsFirstReadMessprogramm as it is.
-                           If erzwingeEinlesen Then CSVFeaturesPresenter.IsFirstReadMessprogramm = True
+                           ' False leaves IsReadMessprogrammNecessary as it is.
+                           If erzwingeEinlesen Then CSVFeaturesPresenter.IsReadMessprogrammNecessary = True
                            ReadMessprogrammFile()
                        End Sub,
                        Function(erzwingeEinlesen)
@@ -119,7 +119,7 @@ Namespace ViewModel
                                ' accessible and at least one view exists.
                                ActiveMessprogammView = CSVFeaturesPresenter.VM_PCD.MessprogrammeView.FirstOrDefault
                                If ActiveMessprogammView IsNot Nothing Then
-                                   If ActiveMessprogammView.HasChange Then CSVFeaturesPresenter.IsReadMessprogrammNecessary(ClsMessprogrammView.Constant_EinlesenMessprommAufgrundGeanderterPartProgramme) = True
+                                   If ActiveMessprogammView.HasChange Then CSVFeaturesPresenter.IsReadMessprogrammNecessary = True
                                    Return True
                                End If
                            End If
@@ -310,7 +310,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ShowStandartParts As RelayCommand.RelayCommand
             Get
                 If _Command_ShowStandartParts Is Nothing Then _Command_ShowStandartParts = New RelayCommand.RelayCommand(
-                    AddressOf OnClickExecute_ShowStandardParts,
+                    AddressOf OnExecute_ShowStandartParts,
                     Function() True)
                 Return _Command_ShowStandartParts
             End Get
@@ -348,7 +348,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ImportXYZ As RelayCommand.RelayCommand
             Get
                 If _Command_ImportXYZ Is Nothing Then _Command_ImportXYZ = New RelayCommand.RelayCommand(
-                    AddressOf OnClickExecute_ImportXYZ,
+                    AddressOf OnExecute_ImportXYZ,
                     Function() True)
                 Return _Command_ImportXYZ
             End Get
@@ -358,7 +358,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ImportBFC As RelayCommand.RelayCommand
             Get
                 If _Command_ImportBFC Is Nothing Then _Command_ImportBFC = New RelayCommand.RelayCommand(
-                    AddressOf OnClickExecute_ImportBFC,
+                    AddressOf OnExecute_ImportBFC,
                     Function() True)
                 Return _Command_ImportBFC
             End Get
@@ -378,7 +378,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ExportToIGSFiles As RelayCommand.RelayCommand
             Get
                 If _Command_ExportToIGSFiles Is Nothing Then _Command_ExportToIGSFiles = New RelayCommand.RelayCommand(
-                    AddressOf OnClickExecute_ExportToIGSFiles,
+                    AddressOf OnExecute_ExportToIGSFiles,
                     Function() True)
                 Return _Command_ExportToIGSFiles
             End Get
@@ -391,8 +391,8 @@ Namespace ViewModel
         Public ReadOnly Property Command_ExportToDCA3Plus As RelayCommand.RelayCommand
             Get
                 If _Command_ExportToDCA3Plus Is Nothing Then _Command_ExportToDCA3Plus = New RelayCommand.RelayCommand(
-                       AddressOf OnClickExecute_ExportToDCA3Plus,
-                       Function() CanExecuteCommand_ExportToDCA3Plus())
+                       AddressOf OnExecute_ExportToDCA3Plus,
+                       Function() CanExecute_ExportToDCA3Plus())
                 Return _Command_ExportToDCA3Plus
             End Get
         End Property
@@ -422,7 +422,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_MatchESFWithCAD As RelayCommand.RelayCommand
             Get
                 If _Command_MatchESFWithCAD Is Nothing Then _Command_MatchESFWithCAD = New RelayCommand.RelayCommand(
-                    AddressOf OnClickExecute_MatchESFWithCAD,
+                    AddressOf OnExecute_MatchESFWithCAD,
                     Function() True)
                 Return _Command_MatchESFWithCAD
             End Get

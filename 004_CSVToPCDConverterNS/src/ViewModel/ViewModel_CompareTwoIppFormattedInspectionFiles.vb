@@ -461,6 +461,10 @@ Namespace ViewModel
             End Set
         End Property
 
+        Public Property CanHide As Boolean = True Implements AvalonDock.Presentation.ViewModel.IAvalonAnchorable.CanHide
+        Public Property AutoHideMinWidth As Double Implements AvalonDock.Presentation.ViewModel.IAvalonAnchorable.AutoHideMinWidth
+        Public Property AutoHideMinHeight As Double Implements AvalonDock.Presentation.ViewModel.IAvalonAnchorable.AutoHideMinHeight
+
 #End Region
 
 #Region "Methods"

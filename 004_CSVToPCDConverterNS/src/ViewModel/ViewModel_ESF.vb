@@ -560,7 +560,7 @@ Public Class ViewModel_ESF
         End Set
     End Property
 
-    Public ReadOnly Property DatagridSettingsView As CSVConverter.Viewmodel.DatagridSettingsView
+    Public ReadOnly Property DatagridSettingsView As DatagridSettingsView
         Get
             Return Me.CSVFeaturesPresenter.DatagridSettingsView
         End Get

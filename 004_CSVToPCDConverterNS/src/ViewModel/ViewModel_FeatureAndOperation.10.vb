@@ -269,7 +269,7 @@ Namespace ViewModel
         ''' writes only the mapping and the feature view, so with just a group view the getter keeps
         ''' returning the group's value.
         ''' </summary>
-        Public Property SystemID As String
+        Public Property SystemID As String Implements IMappenItem.SystemID
             Get
                 If IppDmsFeatureView IsNot Nothing Then
                     Return IppDmsFeatureView.SystemID
@@ -292,7 +292,7 @@ Namespace ViewModel
         ''' Unlike SystemID and Name there is no group view fallback. Without a feature view the
         ''' mapping value is used.
         ''' </summary>
-        Public Property PCDUidLo As Integer
+        Public Property PCDUidLo As Integer Implements IMappenItem.PCDUidLo
             Get
                 If IppDmsFeatureView IsNot Nothing Then
                     Return IppDmsFeatureView.PCDUidLo
@@ -309,7 +309,7 @@ Namespace ViewModel
             End Set
         End Property
 
-        Public Property PCDUidHi As Integer
+        Public Property PCDUidHi As Integer Implements IMappenItem.PCDUidHi
             Get
                 If IppDmsFeatureView IsNot Nothing Then
                     Return IppDmsFeatureView.PCDUidHi
@@ -326,7 +326,7 @@ Namespace ViewModel
             End Set
         End Property
 
-        Public Property Name As String
+        Public Property Name As String Implements IMappenItem.Name
             Get
                 If IppDmsFeatureView IsNot Nothing Then
                     Return IppDmsFeatureView.Name

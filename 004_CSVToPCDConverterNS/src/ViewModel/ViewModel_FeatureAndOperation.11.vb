@@ -160,9 +160,9 @@ Partial Public Class ViewModel_FeatureAndOperation
 
             Dim WriteToPCD = New ClsWritePCDCommands(Me.CSVFeaturesPresenter)
             ' The write runs on a pool thread and the task is not awaited, so exceptions from
-            ' WriteFeaturePCDCommands never reach this Catch; the Catch covers only the marking
+            ' WritePCDCommandsAsync never reach this Catch; the Catch covers only the marking
             ' steps.
-            Task.Run(Function() WriteToPCD.WriteFeaturePCDCommands(False))
+            Task.Run(Function() WriteToPCD.WritePCDCommandsAsync(False))
 
         Catch ex As Exception
             CustomMessageBox.Show(ex.Message, caption, MessageBoxButton.OK, MessageBoxImage.Warning)

@@ -72,7 +72,6 @@ Partial Public Class ViewModel_FeatureAndOperation
     End Property
 
 
-    Dim _StatusEinstellpunktView As ViewModel_StatusEinstellpunkt
     Public Property StatusEinstellpunktView As ViewModel_StatusEinstellpunkt
         Get
             Return _StatusEinstellpunktView
@@ -83,7 +82,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _StatusAlignmentFeatureView As ViewModel_StatusAlignmentFeature
     Public Property StatusAlignmentFeatureView As ViewModel_StatusAlignmentFeature Implements IViewModel_CSVFeature.StatusAlignmentFeatureView
         Get
             Return _StatusAlignmentFeatureView
@@ -97,7 +95,7 @@ Partial Public Class ViewModel_FeatureAndOperation
     ''' <summary>
     ''' returns the selection status from the associated ViewModel_StatusAlignmentFeature, if it is not Nothing
     ''' </summary>
-    Public Property IsSelectedToCreateAnAlignment As Boolean Implements Interface_AlignmentStatus.IsSelectedToCreateAnAlignment
+    Public Property IsSelectedToCreateAnAlignment As Boolean
         Get
             ' The local field is always written as well, so it still holds the last value if the
             ' status view is removed later.
@@ -117,7 +115,6 @@ Partial Public Class ViewModel_FeatureAndOperation
     End Property
 
 
-    Dim _AusrichtKommentarAufPOPunkt As String
     Public Property AusrichtKommentarAufPOPunkt As String
         Get
             Return _AusrichtKommentarAufPOPunkt
@@ -128,7 +125,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _AusrichtKommentarAufT1 As String
     Public Property AusrichtKommentarAufT1 As String
         Get
             Return _AusrichtKommentarAufT1
@@ -331,14 +327,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Get
     End Property
 
-    Public Property CSVFilename As String Implements IViewModel_CSVFeature.CSVFileName, IMappenItem.CSVFilename
-        Get
-            Return VM.CSVFileName
-        End Get
-        Set(value As String)
-        End Set
-    End Property
-
     Public Property CSVInputLine As String Implements IViewModel_CSVFeature.CSVInputLine
         Get
             Return VM.CSVInputLine
@@ -445,7 +433,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _IsSymmetrical As Boolean
     Public Property IsSymmetrical() As Boolean Implements IViewModel_CSVFeature.IsSymmetrical
         Get
             Return _IsSymmetrical
@@ -473,7 +460,6 @@ Partial Public Class ViewModel_FeatureAndOperation
     End Property
 
 
-    Dim _Filter_TELRILIN_Messprinzip As String
     Public Property Filter_TELRILIN_Messprinzip As String
         Get
             Return _Filter_TELRILIN_Messprinzip
@@ -490,7 +476,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         MyBase.OnPropertyChanged(e)
     End Sub
 
-    Dim _FilterOff As String
     Public Property FilterOff() As String
         Get
             Return _FilterOff
@@ -500,7 +485,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _IndexInList As Integer
     Public Property IndexInList() As Integer
         Get
             Return _IndexInList
@@ -511,8 +495,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _IndexInMarkedItems As Integer?
-    Public Property IndexInMarkedItems As Integer? Implements IMappenItem.IndexInMarkedItems
+    Public Property IndexInMarkedItems As Integer?
         Get
             Return _IndexInMarkedItems
         End Get
@@ -526,7 +509,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Private _ID As String
 
     Public Overrides Property ID As String
         'ID wird im ICSVFeature verwendet, um die Vectore, Einstellpunkte, etc.zu finden!!!
@@ -563,7 +545,6 @@ Partial Public Class ViewModel_FeatureAndOperation
     End Property
 
 
-    Dim _ID_InVectorBestFit As String
     Public Property ID_InVectorBestFit() As String
         Get
             Return _ID_InVectorBestFit
@@ -575,7 +556,6 @@ Partial Public Class ViewModel_FeatureAndOperation
     End Property
 
 
-    Dim _ICSVFeatureItem As ICSVFeature
     Public Property ICSVFeatureItem As ICSVFeature
         Get
             Return _ICSVFeatureItem
@@ -585,8 +565,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _CSVFeature As ClsCSVFeature
-    Public Property CSVFeature As ClsCSVFeature Implements IMappenItem.CSVFeature
+    Public Property CSVFeature As ClsCSVFeature
         Get
             Return _CSVFeature
         End Get
@@ -595,7 +574,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _OPR As CSV_OPR
     Public Property OPR As CSV_OPR
         Get
             Return _OPR
@@ -622,7 +600,6 @@ Partial Public Class ViewModel_FeatureAndOperation
 
     End Property
 
-    Dim _CSVFeaturePOPunkt As ClsCSVFeature
     Public Property CSVFeaturePOPunkt As ClsCSVFeature
         Get
             Return _CSVFeaturePOPunkt
@@ -632,7 +609,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _VM As IViewModel_CSVFeature
     ''' <summary>
     ''' Gets or sets the ViewModel of the CSVFeature
     ''' </summary>
@@ -679,7 +655,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Get
     End Property
 
-    Dim _VM_FeaturesAndOperationsInExecutionOrder As ViewModel_FeaturesAndOperationsInExecutionOrder
     Public Property VM_FeaturesAndOperationsInExecutionOrder() As ViewModel_FeaturesAndOperationsInExecutionOrder
         Get
             Return _VM_FeaturesAndOperationsInExecutionOrder
@@ -689,7 +664,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _VM_CSVFeatureList As ObservableCollection(Of ViewModel_CSVFeature)
     Public Property VM_CSVFeatureList() As ObservableCollection(Of ViewModel_CSVFeature)
         Get
             Return _VM_CSVFeatureList
@@ -701,7 +675,6 @@ Partial Public Class ViewModel_FeatureAndOperation
     End Property
 
 
-    Dim _FeatureLabel As ClsFeatureLabel
     Public Property FeatureLabel() As ClsFeatureLabel
         Get
             Return _FeatureLabel
@@ -711,7 +684,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Private _ListCSVFeatureInAlignmentView As List(Of ViewModel_CSVFeature)
     Public Property ListCSVFeatureInAlignmentView As List(Of ViewModel_CSVFeature)
         Get
             Return _ListCSVFeatureInAlignmentView
@@ -722,7 +694,6 @@ Partial Public Class ViewModel_FeatureAndOperation
     End Property
 
 
-    Private _ReferencedFeatAndOpr As List(Of ViewModel_FeatureAndOperation)
     Public Property ReferencedFeatAndOpr As List(Of ViewModel_FeatureAndOperation)
         Get
             Return _ReferencedFeatAndOpr
@@ -732,7 +703,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _SchreibeVonView As ClsSchreibeInsMessprogramm
     Public Property SchreibeVonView() As ClsSchreibeInsMessprogramm
         Get
             Return _SchreibeVonView
@@ -772,7 +742,6 @@ Partial Public Class ViewModel_FeatureAndOperation
     ''' Ist erforderlich, wenn man ein Feature per Capture neu gemessen wird. Es kann sein, daß es schon einmal
     ''' als Feature in der PP vorhanden ist, nun aber per Geometrie abgerufen wird. 
     ''' </summary>
-    Private _POPunktWrapped As ClsCommandWrapper
     Public Property POPunktWrapped() As ClsCommandWrapper
         Get
             Return _POPunktWrapped
@@ -786,7 +755,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _FeatureCommandWrapped As ClsCommandWrapper
     Public Property FeatureCommandWrapped As ClsCommandWrapper
         Get
             ' Fallback order: the explicitly set command, then the PO point wrapper, then the
@@ -807,7 +775,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _uidPOVektorPunkt As ClsUID
     Public Property UidPOVektorPunkt As ClsUID
         Get
             Return _uidPOVektorPunkt
@@ -827,7 +794,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _uidPCDCmd As ClsUID
     Public Overrides Property UidPCDCmd As ClsUID
         Get
             Return _uidPCDCmd
@@ -856,7 +822,6 @@ Partial Public Class ViewModel_FeatureAndOperation
 
     End Property
 
-    Dim _MappenCase As ENUM_MAPPEN
     Public Property MappenCase As ENUM_MAPPEN
         Get
             Return _MappenCase
@@ -867,8 +832,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _IsMarkedForMapping As Boolean
-    Public Property IsMarkedForMapping As Boolean Implements IMappenItem.IsMarkedForMapping
+    Public Property IsMarkedForMapping As Boolean
         Get
             Return _IsMarkedForMapping
         End Get
@@ -885,8 +849,7 @@ Partial Public Class ViewModel_FeatureAndOperation
     End Property
 
     'Selected via Marking or by Selection of a PCDCmdHeader in a SubroutineLine
-    Dim _IsSelectedForMapping As Boolean
-    Public Property IsSelectedForMapping As Boolean Implements IMappenItem.IsSelectedForMapping
+    Public Property IsSelectedForMapping As Boolean
         Get
             Return _IsSelectedForMapping
         End Get
@@ -897,8 +860,7 @@ Partial Public Class ViewModel_FeatureAndOperation
     End Property
 
 
-    Dim _IsMappedFully As Boolean
-    Public Property IsMappedFully As Boolean Implements IMappenItem.IsMappedFully
+    Public Property IsMappedFully As Boolean
         Get
             Return _IsMappedFully
         End Get
@@ -908,8 +870,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _IsAlreadyUsedForMapping As Boolean
-    Public Property IsAlreadyUsedForMapping As Boolean Implements IMappenItem.IsAlreadyUsedForMapping
+    Public Property IsAlreadyUsedForMapping As Boolean
         Get
             Return _IsAlreadyUsedForMapping
         End Get
@@ -919,8 +880,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _IsToolkitFeature As Boolean
-    Public Property IsToolkitFeature As Boolean Implements IMappenItem.IsToolkitFeature
+    Public Property IsToolkitFeature As Boolean
         Get
             Return _IsToolkitFeature
         End Get
@@ -930,8 +890,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _IsMarkedForXYZUpdate As Boolean
-    Public Property IsMarkedForXYZUpdate As Boolean Implements IMappenItem.IsMarkedForUpdate
+    Public Property IsMarkedForXYZUpdate As Boolean
         Get
             Return _IsMarkedForXYZUpdate
         End Get
@@ -941,8 +900,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _IPEUidMappen As ClsIPEMappenItem
-    Public Property IPEUidMappen As ClsIPEMappenItem Implements IMappenItem.IPEMappenItem, IViewModel_CSVFeature.IPEUidMappen
+    Public Property IPEUidMappen As ClsIPEMappenItem Implements IViewModel_CSVFeature.IPEUidMappen
         Get
             Return _IPEUidMappen
         End Get
@@ -955,8 +913,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _VM_MappedFeature As ViewModel_FeatureToMap
-    Public Property VM_MappedFeature As ViewModel_FeatureToMap Implements IMappenItem.VM_MappedFeature
+    Public Property VM_MappedFeature As ViewModel_FeatureToMap
         Get
             Return _VM_MappedFeature
         End Get
@@ -966,8 +923,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _VM_FeatureToMap As ViewModel_CSVFeature
-    Public Property VM_FeatureToMap As ViewModel_CSVFeature Implements IMappenItem.VM_FeatureToMap
+    Public Property VM_FeatureToMap As ViewModel_CSVFeature
         Get
             Return _VM_FeatureToMap
         End Get
@@ -977,8 +933,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _IndexSelectedMappedFeature As Integer
-    Public Property IndexSelectedMappedFeature As Integer Implements IMappenItem.IndexSelectedMappedFeature
+    Public Property IndexSelectedMappedFeature As Integer
         Get
             Return _IndexSelectedMappedFeature
         End Get
@@ -1004,7 +959,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _SectionCutPlaneID As String
     Public Property SectionCutPlaneID() As String
         Get
             ' The ID of the linked cut plane takes precedence. The stored ID is used only when no
@@ -1024,7 +978,6 @@ Partial Public Class ViewModel_FeatureAndOperation
     ''' <summary>
     ''' Bestimmt, ob die GUILine nach oben gerückt wird und in die Gruppe OHNE GUILine gesetzt wird
     ''' </summary>
-    Dim _IsVectorPointAlreadyPresentInPP As Boolean
     Public Overrides Property IsVectorPointAlreadyPresentInPP() As Boolean
         Get
             Return _IsVectorPointAlreadyPresentInPP
@@ -1117,7 +1070,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _VM_FileInfo_ImportCSV As ViewModel_FileInfo
     Public Property VM_FileInfo_ImportCSV As ViewModel_FileInfo
         Get
             Return _VM_FileInfo_ImportCSV
@@ -1128,7 +1080,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _VM_FileInfo_MeasurementRoutine As ViewModel_FileInfo
     Public Property VM_FileInfo_MeasurementRoutine As ViewModel_FileInfo
         Get
             Return _VM_FileInfo_MeasurementRoutine
@@ -1139,7 +1090,6 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Set
     End Property
 
-    Dim _IndexInPP As Integer?
     Public Overrides Property IndexInPP() As Integer?
         Get
             Return _IndexInPP
@@ -1151,12 +1101,6 @@ Partial Public Class ViewModel_FeatureAndOperation
     End Property
 
 
-    Dim _IsChangeFeature As Boolean
-    Public ReadOnly Property IsChangeFeature As Boolean
-        Get
-            Return _IsChangeFeature
-        End Get
-    End Property
 
 
 #End Region 'Properties

@@ -21,7 +21,7 @@ Imports Common.Localization.CSVConverterView.ViewModel
 
 Namespace ViewModel
     Partial Public Class ViewModel_FeatureAndOperation
-        Inherits CSVConverter.Viewmodel.Base.ViewModelBase_Feature
+        Inherits ViewModelBase_Feature
         Implements IViewModel_CSVFeature, Interface_AlignmentStatus, IMappenItem, GongSolutions.Wpf.DragDrop.IDropTarget, Common.Helper.UIBehaviours.ExpanderBehaviors.IHasIsExpanded
 
 
@@ -153,7 +153,7 @@ Namespace ViewModel
 
 
         ' Eigenschaft IsIncompletlyDefined aus dem VM übernommen 21.03.2017
-        Public Property IsIncompletlyDefined As Boolean Implements IViewModel_CSVFeature.IsIncompletlyDefined, Interface_AlignmentStatus.IsIncompletlyDefined
+        Public Property IsIncompletlyDefined As Boolean Implements IViewModel_CSVFeature.IsIncompletlyDefined
             Set(value As Boolean)
                 ' Forwards to VM without a null check, so VM must already be set, as the full
                 ' constructor does.

@@ -30,45 +30,27 @@ Namespace ViewModel
     ''' Das Viewmodel für die View: ViewFeatureOrOperation
     ''' </summary>
     Partial Public Class ViewModel_FeatureAndOperation
-        Inherits CSVConverter.Viewmodel.Base.ViewModelBase_Feature
+        Inherits ViewModelBase_Feature
 
 #Region "Fields"
 
-        Private _IndexInMarkedItems As Integer? = Integer.MaxValue
 
-        <DebuggerBrowsableAttribute(DebuggerBrowsableState.Never)>
-        Protected _VM As IViewModel_CSVFeature
 
-        Protected _VM_CSVFeatureList As New ObservableCollection(Of ViewModel_CSVFeature)
 
-        <DebuggerBrowsableAttribute(DebuggerBrowsableState.Never)>
-        Protected _MappenCase As ENUM_MAPPEN = ENUM_MAPPEN.NOT_MAPPED
 
-        Private _IPEUidMappen As Common.SerializableCommentClasses.IPP_DMS.ClsIPEMappenItem = New Common.SerializableCommentClasses.IPP_DMS.ClsIPEMappenItem
 
-        Protected _UpdateCase As ProcessINSFile.ENUM_UPDATE_CASE = ProcessINSFile.ENUM_UPDATE_CASE.Unknown
 
-        Private _CmdsWithRefIDToUpdateList As New List(Of Common.PCDWrapper.ClsUID)
 
-        <DebuggerBrowsableAttribute(DebuggerBrowsableState.Never)>
-        Protected _Expand As Boolean = False
 
 
         'Die Visibility von Hole CAD Info ist standardmäßig auf Falls festgelegt. 
         'Sobald einmal umgeschalten wurde, wird der eingestellte Wert in der settings Datei abgespeichert und gilt für alle zukünftigen Dokumente.
-        Private _IndexInSelectedItems As Integer? = Integer.MaxValue
 
-        <DebuggerBrowsableAttribute(DebuggerBrowsableState.Never)>
-        Protected _Localize As CSVConverterView.ViewModel.LocalizeCSV
 
-        <DebuggerBrowsableAttribute(DebuggerBrowsableState.Never)>
-        Protected _RMeas As String = "RMeas NONE"
 
 #End Region ' Fields
 
 
-        <DebuggerBrowsableAttribute(DebuggerBrowsableState.Never)>
-        Protected _VM_FeaturesToMap As ViewModel_FeaturesToMap = New ViewModel_FeaturesToMap
 
 
 #Region "Konstruktor"

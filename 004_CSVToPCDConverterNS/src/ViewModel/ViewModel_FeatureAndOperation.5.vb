@@ -149,9 +149,7 @@ Namespace ViewModel
         'https://www.wintellect.com/multiple-uis-wpf-via-mvvm/ 
 
 
-        Private _IndexInMarkedItems As Integer? = Integer.MaxValue
 
-        Protected _VM_CSVFeatureList As New ObservableCollection(Of ViewModel_CSVFeature)
 
 #End Region ' Public Properties
 
@@ -159,20 +157,17 @@ Namespace ViewModel
 
         'Markiert, dass dieses Feature/Operation grundsätzlich in die PP-Datei geschrieben werden kann
 
-        Protected _IndexInPP As Integer? = ViewModel_FeatureAndOperation.INDEX_Int32MaxValue
 
 #End Region ' Model - MAPPEN
 
         'Wird berechnet und dient der Info für den Übernahmebutton''
 
         'Steuert Update der PP-Datei
-        Protected _UpdateCase As ENUM_UPDATE_CASE = ENUM_UPDATE_CASE.UNDEFINED
 
 #Region " Model - IsExpaned, Expand, IsFeatureViewExpanded, IsCADInfoHoleVisible"
 
 #End Region ' Model - IsExpaned, Expand, IsFeatureViewExpanded, IsCADInfoHoleVisible
 
-        Private _IndexInSelectedItems As Integer? = Integer.MaxValue
 
 #Region "Model - DebugSettingsPresenter"
 

@@ -781,7 +781,7 @@ Namespace ViewModel
             End Set
         End Property
 
-        Public ReadOnly Property Alignment_ID As String Implements Interface_AlignmentStatus.Alignment_ID, IViewModel_CSVFeature.Alignment_ID
+        Public ReadOnly Property Alignment_ID As String Implements IViewModel_CSVFeature.Alignment_ID
             Get
                 ' Without a VM, this returns an empty string instead of Nothing.
                 If Me.VM IsNot Nothing Then
@@ -817,7 +817,7 @@ Namespace ViewModel
             End Get
         End Property
 
-        Public ReadOnly Property CSVFileName As String Implements IViewModel_CSVFeature.CSVFileName, IMappenItem.CSVFileName
+        Public ReadOnly Property CSVFileName As String Implements IViewModel_CSVFeature.CSVFileName
             Get
                 ' FeatureOrOperation must be set, since it is read without a null check.
                 Return FeatureOrOperation.CSVFileName
@@ -825,7 +825,7 @@ Namespace ViewModel
         End Property
 
 
-        Public ReadOnly Property PP_ID As String Implements IMappenItem.PP_ID
+        Public ReadOnly Property PP_ID As String
             Get
                 Dim retVal As String = String.Empty
                 ' This is empty while no part-program file is assigned.

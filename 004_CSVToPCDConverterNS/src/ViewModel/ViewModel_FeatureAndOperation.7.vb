@@ -15,7 +15,7 @@ Imports Common.CommonEnumerations
 
 Namespace ViewModel
 	Partial Public Class ViewModel_FeatureAndOperation
-		Inherits CSVConverter.Viewmodel.Base.ViewModelBase_Feature
+		Inherits ViewModelBase_Feature
 
 #Region "Property"
 
@@ -317,7 +317,7 @@ Namespace ViewModel
 			End Get
 		End Property
 
-		Public Property IsAln_X As Boolean
+		Public Property IsAln_X As Boolean Implements Interface_AlignmentStatus.IsAln_X
 			Get
 				Return ICSVFeatureItem.AlnAxis.X
 			End Get
@@ -346,7 +346,7 @@ Namespace ViewModel
 			End Set
 		End Property
 
-		Public Property IsAln_Y As Boolean
+		Public Property IsAln_Y As Boolean Implements Interface_AlignmentStatus.IsAln_Y
 			Get
 				Return ICSVFeatureItem.AlnAxis.Y
 			End Get
@@ -370,7 +370,7 @@ Namespace ViewModel
 			End Set
 		End Property
 
-		Public Property IsAln_Z As Boolean
+		Public Property IsAln_Z As Boolean Implements Interface_AlignmentStatus.IsAln_Z
 			Get
 				Return ICSVFeatureItem.AlnAxis.Z
 			End Get
@@ -600,7 +600,7 @@ Namespace ViewModel
 				If VM_FeaturesAndOperationsInExecutionOrder.VM_AlignmentFeatures.ALGCommandFromAlignmentPaneView IsNot Nothing Then
 					' SingleOrDefault throws if two rows match this feature. That ends up in the
 					' warning box below.
-					Dim alignItem As ClsFeatureAndOprInAlignmentView = VM_FeaturesAndOperationsInExecutionOrder.VM_AlignmentFeatures.ALGCommandFromAlignmentPaneView.AlignmentFeaturesView.AlignmentFeaturesFromCSVFileListView.Where(AddressOf IsAlignmentViewOfThisFeature).SingleOrDefault()
+					Dim alignItem As ClsFeatureAndOprInAlignmentView = VM_FeaturesAndOperationsInExecutionOrder.VM_AlignmentFeatures.ALGCommandFromAlignmentPaneView.AlignmentFeaturesView.AlignmentFeaturesFromCSVFileListView.Where(AddressOf IsTemplateName).SingleOrDefault()
 					If alignItem IsNot Nothing Then
 						' Only X, Y and Z are forwarded to the alignment pane. Other axis values
 						' are ignored. The function always returns False.
@@ -683,7 +683,7 @@ Namespace ViewModel
 				If IppDmsFeatureView IsNot Nothing Then
 					IppDmsFeatureView.UidPCDCommand = _Uid
 					IPEUidMappen = IppDmsFeatureView.IPEMappenPCD
-					mappenItem = CSVFeaturesPresenter.MappenItems.IPEMappedItemList.Where(AddressOf IsMappenItemOfFeatureView).SingleOrDefault()
+					mappenItem = CSVFeaturesPresenter.MappenItems.IPEMappedItemList.Where(AddressOf IsIPEMappedItemViewsName).SingleOrDefault()
 				Else
 					With IPEUidMappen
 						If WrappedCmd IsNot Nothing Then
@@ -693,7 +693,7 @@ Namespace ViewModel
 						.PCDUidLo = _Uid.Lo
 					End With
 					If CSVFeaturesPresenter.MappenItems IsNot Nothing Then
-						mappenItem = CSVFeaturesPresenter.MappenItems.IPEMappedItemList.Where(AddressOf IsMappenItemOfThisCommand).SingleOrDefault()
+						mappenItem = CSVFeaturesPresenter.MappenItems.IPEMappedItemList.Where(AddressOf IsIPEMappedItemViewsSystemID).SingleOrDefault()
 					End If
 				End If
 				' The Hi/Lo pair is mirrored into the presenter's mapping list so both copies

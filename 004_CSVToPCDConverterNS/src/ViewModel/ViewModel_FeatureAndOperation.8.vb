@@ -484,7 +484,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         Return functionReturnValue
 
     End Function
-    Public Overloads Function UpdateAlignmentStatusWithInformationFromFeatureMR(_AlignmentFeatureInMRItem As ClsAlignmentFeatureFromMeasurementRoutine) As Boolean Implements Common.BasisKlassen.Interfaces.Interface_AlignmentStatus.UpdateAlignmentStatusWithInformationFromFeatureMR
+    Public Overloads Function UpdateAlignmentStatusWithInformationFromFeatureMR(_AlignmentFeatureInMRItem As ClsAlignmentFeatureFromMeasurementRoutine) As Boolean
         Dim functionReturnValue As Boolean = False
         Dim strFunctionName As String = $"{ConstClassName} - UpdateAlignmentStatusWithInformationFromFeatureMR"
         functionReturnValue = False

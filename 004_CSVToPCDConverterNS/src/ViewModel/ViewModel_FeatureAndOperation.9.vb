@@ -23,7 +23,7 @@ Imports Common.SerializableCommentClasses.Interfaces
 
 Namespace ViewModel
     Partial Public Class ViewModel_FeatureAndOperation
-        Inherits CSVConverter.Viewmodel.Base.ViewModelBase_Feature
+        Inherits ViewModelBase_Feature
         Implements IViewModel_CSVFeature, Interface_AlignmentStatus, IMappenItem, IDropTarget, Common.Helper.UIBehaviours.ExpanderBehaviors.IHasIsExpanded
 
 #Region "Functions - Public"
@@ -33,8 +33,7 @@ Namespace ViewModel
         ''' </summary>
         ''' <param name="_CSVFeatureInAlignmentView">the concrete alignment feature to extract the information from</param>
         ''' <returns></returns>
-        Public Function UpdateAlignmentStatusWithInformationFromAlignmentFeatureInCSVFile(_CSVFeatureInAlignmentView As ClsCSVFeatureInAlignmentView, _IsDependentFeature As Boolean) As Boolean _
-        Implements Interface_AlignmentStatus.UpdateAlignmentStatusWithInformationFromAlignmentFeatureInCSVFile
+        Public Function UpdateAlignmentStatusWithInformationFromAlignmentFeatureInCSVFile(_CSVFeatureInAlignmentView As ClsCSVFeatureInAlignmentView, _IsDependentFeature As Boolean) As Boolean
             Dim _bIsOperationOK As Boolean
             Dim _sCurrentProcedure As String
 

@@ -140,9 +140,9 @@ Partial Public Class ViewModel_FeatureAndOperation
                             Dim clsWriteVect As New ClsWritePCDCommands(CSVFeaturesPresenter)
                             ' The task is started and not awaited, so this handler returns at
                             ' once. The Try only covers the steps up to starting the task.
-                            ' Failures inside WriteSelectedPOPointsInPCDAsync never reach this
+                            ' Failures inside WritePCDCommandsAsync never reach this
                             ' Catch.
-                            Task.Run(AddressOf clsWriteVect.WriteSelectedPOPointsInPCDAsync)
+                            Task.Run(Function() clsWriteVect.WritePCDCommandsAsync(False))
                         Catch ex As Exception
                             CustomMessageBox.Show(ex.Message, message, MessageBoxButton.OK, MessageBoxImage.Warning)
                             Return
@@ -168,7 +168,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         Get
             If _Command_CreateFeatureCoordinateSystem Is Nothing Then
                 ' Enabled only when exactly one feature is selected.
-                _Command_CreateFeatureCoordinateSystem = New RelayCommand(AddressOf CreateFeatureCoordinateSystem, Function() IsSingleFeatureSelected())
+                _Command_CreateFeatureCoordinateSystem = New RelayCommand(AddressOf OnClickExecute_Command_CreateFeatureCoordinateSystem, Function() IsSingleFeatureSelected())
             End If
             Return _Command_CreateFeatureCoordinateSystem
         End Get
@@ -180,7 +180,7 @@ Partial Public Class ViewModel_FeatureAndOperation
             If _Command_CreateHitPattern Is Nothing Then
                 ' Enabled only when exactly one feature is selected.
                 ' Command_CreateHitPatternFlipped also runs through this command.
-                _Command_CreateHitPattern = New RelayCommand(AddressOf CreateHitPattern, Function() IsSingleFeatureSelected())
+                _Command_CreateHitPattern = New RelayCommand(AddressOf OnClickExecute_Command_CreateHitPattern, Function() IsSingleFeatureSelected())
             End If
             Return _Command_CreateHitPattern
         End Get
@@ -432,7 +432,7 @@ Partial Public Class ViewModel_FeatureAndOperation
             If _Command_UndoMappen Is Nothing Then
                 ' Always enabled. UndoMappen itself has to cope with a feature that was never
                 ' mapped.
-                _Command_UndoMappen = New RelayCommand(AddressOf UndoMappen, Function() True)
+                _Command_UndoMappen = New RelayCommand(AddressOf OnClickExecute_Command_UndoMappen, Function() True)
             End If
             Return _Command_UndoMappen
         End Get
@@ -467,10 +467,9 @@ Partial Public Class ViewModel_FeatureAndOperation
 
     Protected _Comand_F9 As RelayCommand
     ''' <summary>
-    ''' This implements IMappenItem.Command_F9, so mapping lists can trigger it through the
-    ''' interface. IsReadyForMappingProcess decides whether F9 is enabled.
+    ''' IsReadyForMappingProcess decides whether F9 is enabled.
     ''' </summary>
-    Public ReadOnly Property Command_F9() As RelayCommand Implements IMappenItem.Command_F9
+    Public ReadOnly Property Command_F9() As RelayCommand
         Get
             If _Comand_F9 Is Nothing Then
                 _Comand_F9 = New RelayCommand(
@@ -840,7 +839,7 @@ Partial Public Class ViewModel_FeatureAndOperation
     Private CSVFeaturesPresenter As ViewModel_CSVFeatures
 
     <DebuggerBrowsable(DebuggerBrowsableState.Never)>
-    Protected _DebugSettingsPresenter As CSVConverter.Viewmodel.DebugSettingsPresenter
+    Protected _DebugSettingsPresenter As DebugSettingsPresenter
 
 #End Region ' Mapping Alpha Version im sinne von Haben wir so viele Toolkit Merkmal, so können wir sie zufallmäßig mappen
 

@@ -42,7 +42,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_AusCM As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_AusCM Is Nothing Then
-                    _Command_AusCM = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_AusCM_Execute, AddressOf Command_AusCM_CanExecute)
+                    _Command_AusCM = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(obj) OnExecute_Command_AddFlag(), Function(obj) CanExecuteCommand_Command_AddFlag())
                 End If
                 Return _Command_AusCM
             End Get
@@ -51,7 +51,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_EinCM As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_EinCM Is Nothing Then
-                    _Command_EinCM = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_EinCM_Execute, AddressOf Command_EinCM_CanExecute)
+                    _Command_EinCM = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(obj) OnExecute_Command_RemoveFlag(), Function(obj) CanExecuteCommand_Command_RemoveFlag())
                 End If
                 Return _Command_EinCM
             End Get
@@ -60,7 +60,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_UdateXYZ_EinCM As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_UdateXYZ_EinCM Is Nothing Then
-                    _Command_UdateXYZ_EinCM = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_UdateXYZ_EinCM_Execute, AddressOf Command_UdateXYZ_EinCM_CanExecute)
+                    _Command_UdateXYZ_EinCM = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(obj) OnExecute_Command_UdateXYZ_EinCM(), Function(obj) CanExecuteCommand_Command_UdateXYZ_EinCM())
                 End If
                 Return _Command_UdateXYZ_EinCM
             End Get
@@ -69,7 +69,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_UdateXYZ_AusCM As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_UdateXYZ_AusCM Is Nothing Then
-                    _Command_UdateXYZ_AusCM = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_UdateXYZ_AusCM_Execute, AddressOf Command_UdateXYZ_AusCM_CanExecute)
+                    _Command_UdateXYZ_AusCM = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(obj) OnExecute_Command_UdateXYZ_AusCM(), Function(obj) CanExecuteCommand_Command_UdateXYZ_AusCM())
                 End If
                 Return _Command_UdateXYZ_AusCM
             End Get
@@ -79,7 +79,7 @@ Namespace ViewModel
         Public Overloads ReadOnly Property Command_SelectByLikeOperator As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_SelectByLikeOperator Is Nothing Then
-                    _Command_SelectByLikeOperator = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_SelectByLikeOperator_Executed, AddressOf Command_SelectByLikeOperator_CanExecute)
+                    _Command_SelectByLikeOperator = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf OnExecute_Command_SelectByLikeOperator, AddressOf Command_SelectByLikeOperator_CanExecute)
                 End If
                 Return _Command_SelectByLikeOperator
             End Get
@@ -156,7 +156,7 @@ Namespace ViewModel
         Public Overloads ReadOnly Property Command_RefreshListCollectionView As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_RefreshListCollectionView Is Nothing Then
-                    _Command_RefreshListCollectionView = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_RefreshListCollectionView_Execute, AddressOf Command_RefreshListCollectionView_CanExecute)
+                    _Command_RefreshListCollectionView = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(obj) OnExecute_Command_RefreshListCollectionView(), Function(obj) CanExecuteCommand_Command_RefreshListCollectionView())
                 End If
                 Return _Command_RefreshListCollectionView
             End Get
@@ -172,7 +172,7 @@ Namespace ViewModel
                 If _Command_SaveGroupExpandedStatus Is Nothing Then
                     ' Always enabled, so whether anything is saved depends only on the Execute
                     ' handler.
-                    _Command_SaveGroupExpandedStatus = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_SaveGroupExpandedStatus_Execute, Function() True)
+                    _Command_SaveGroupExpandedStatus = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(obj) OnExecute_Command_SaveGroupExpandedStatus(), Function() True)
                 End If
                 Return _Command_SaveGroupExpandedStatus
             End Get
@@ -330,7 +330,7 @@ Namespace ViewModel
                                 sortDescriptions.Clear()
 
                                 ' Re-add grouping sort if it was active
-                                Select Case CSVConverter.Viewmodel.VM_CSVSettings.Firma
+                                Select Case VM_CSVSettings.Firma
                                     ' When grouping by colour, UpdateStatusSortOrder must come
                                     ' before the column key. This keeps the items of one status
                                     ' colour together, and the clicked column only orders items

@@ -32,7 +32,6 @@ Namespace ViewModel
         Implements AvalonDock.Presentation.ViewModel.IAvalonPane
         Implements INotifyPropertyChanged
 
-        Private Const ConstClassName As String = NameOf(ViewModel_FeaturesAndOperationsInExecutionOrder)
 
         Public Sub CollectionView_FeatureAndOperation_UpdateSorting()
             Dim CurrentMethodeName = $"{ConstClassName} - {NameOf(CollectionView_FeatureAndOperation_UpdateSorting)}()"

@@ -767,7 +767,7 @@ Namespace ViewModel
             End Set
         End Property
 
-        Public ReadOnly Property DatagridSettingsView As CSVConverter.Viewmodel.DatagridSettingsView
+        Public ReadOnly Property DatagridSettingsView As DatagridSettingsView
             Get
                 If VM_CSVFeatures IsNot Nothing AndAlso VM_CSVFeatures.DatagridSettingsView IsNot Nothing Then
                     Return VM_CSVFeatures.DatagridSettingsView

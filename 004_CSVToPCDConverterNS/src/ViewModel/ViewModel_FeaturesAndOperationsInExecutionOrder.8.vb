@@ -70,17 +70,12 @@ Public ReadOnly Property VM_PCD As Common.PCDConnect.ViewModel.ViewModel_PCDConn
 End Property
 
 
-''' <summary>
-''' Initial state until unsupported features are detected.
-''' </summary>
-Dim UnsupportedFeaturesMode As ENUM_UNSUPPORTED_FEATURES = ENUM_UNSUPPORTED_FEATURES.NOT_FOUND
 
 
 ''' <summary>
 ''' SelectedIndexCollection is observable. MarkedIndexCollection is a plain List, so adding to or
 ''' removing from it notifies no binding.
 ''' </summary>
-Public SelectedIndexCollection As New ObservableCollection(Of ViewModel_FeatureAndOperation)
 Public MarkedIndexCollection As New List(Of ViewModel_FeatureAndOperation)
 
     ''' <summary>

@@ -100,7 +100,7 @@ Namespace ViewModel
         Protected _Command_SaveGroupExpandedStatus As Common.BasisKlassen.RelayCommand.RelayCommand
         Protected _Command_LeftMouseDoubleClick As Common.BasisKlassen.RelayCommand.RelayCommand
 
-        Private _SelectedIndexCollection As ObservableCollection(Of ViewModel_FeatureAndOperation)
+        Private _SelectedIndexCollection As New ObservableCollection(Of ViewModel_FeatureAndOperation)
 
         Protected _Command_SelectionChanged As Common.BasisKlassen.RelayCommand.RelayCommand
         ''' <summary>
@@ -316,10 +316,6 @@ Namespace ViewModel
 
         Private StatusBarInfo As Common.BasisKlassen.ClsStatusBarInfo
 
-        ''' <summary>
-        ''' Holds the class name as literal text; renaming the class does not update it.
-        ''' </summary>
-        Private Const ConstClassName As String = "ViewModel_FeaturesAndOperationsInExecutionOrder"
 
         Private iCntICSVFeature As Integer
 
@@ -371,7 +367,7 @@ Namespace ViewModel
                     ' Created on first read and cached, so every binding gets the same instance.
                     ' The parameter is ignored and CanExecute is always True, so the command is
                     ' never disabled.
-                    _Command_ExpandAll = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) ExpandAll(), Function(param) True)
+                    _Command_ExpandAll = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnExecute_Command_ExpandAll(), Function(param) True)
                 End If
                 Return _Command_ExpandAll
             End Get
@@ -420,7 +416,7 @@ Namespace ViewModel
                 If _Command_FlipSelected Is Nothing Then
                     ' CanFlipSelected is evaluated each time the command system queries
                     ' CanExecute, so its result may change with the current selection.
-                    _Command_FlipSelected = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) FlipSelected(), Function(param) CanFlipSelected())
+                    _Command_FlipSelected = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnExecute_Command_FlipSelected(), Function(param) CanExecuteCommand_Command_FlipSelected())
                 End If
                 Return _Command_FlipSelected
             End Get
@@ -431,7 +427,7 @@ Namespace ViewModel
                 If _Command_UnFlipSelected Is Nothing Then
                     ' Enablement follows CanUnFlipSelected on each query, independent of
                     ' CanFlipSelected.
-                    _Command_UnFlipSelected = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) UnFlipSelected(), Function(param) CanUnFlipSelected())
+                    _Command_UnFlipSelected = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnExecute_Command_UnFlipSelected(), Function(param) CanExecuteCommand_Command_UnFlipSelected())
                 End If
                 Return _Command_UnFlipSelected
             End Get
@@ -440,7 +436,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_MarkAllMarkedTKFeatures As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_MarkAllMarkedTKFeatures Is Nothing Then
-                    _Command_MarkAllMarkedTKFeatures = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) MarkAllMarkedTKFeatures(), Function(param) True)
+                    _Command_MarkAllMarkedTKFeatures = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnClickExecute_Command_MarkAllMarkedTKFeatures(), Function(param) True)
                 End If
                 Return _Command_MarkAllMarkedTKFeatures
             End Get
@@ -449,7 +445,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_SelectMarked As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_SelectMarked Is Nothing Then
-                    _Command_SelectMarked = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) SelectMarked(), Function(param) True)
+                    _Command_SelectMarked = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnExecute_Command_SelectAllMarkedItems(), Function(param) True)
                 End If
                 Return _Command_SelectMarked
             End Get
@@ -458,7 +454,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_MarkUpdateCandidates As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_MarkUpdateCandidates Is Nothing Then
-                    _Command_MarkUpdateCandidates = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) MarkUpdateCandidates(), Function(param) True)
+                    _Command_MarkUpdateCandidates = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnExecute_Command_MarkAllChangeFeatures(), Function(param) True)
                 End If
                 Return _Command_MarkUpdateCandidates
             End Get
@@ -468,7 +464,7 @@ Namespace ViewModel
             Get
                 If _Command_ShowUpdateCandidatesOnly Is Nothing Then
                     _Command_ShowUpdateCandidatesOnly = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param)
-                                                                                                         End Sub, Function(param) CanShowUpdateCandidatesOnly())
+                                                                                                         End Sub, Function(param) CanExecuteCommand_UpdateCandidates())
                 End If
                 Return _Command_ShowUpdateCandidatesOnly
             End Get
@@ -477,7 +473,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_MarkConversionCandidates As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_MarkConversionCandidates Is Nothing Then
-                    _Command_MarkConversionCandidates = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) MarkConversionCandidates(), Function(param) True)
+                    _Command_MarkConversionCandidates = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnClickExecute_Command_MarkAllMarkedTKNCCodesFeatures(), Function(param) True)
                 End If
                 Return _Command_MarkConversionCandidates
             End Get
@@ -486,7 +482,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_MarkDeletionCandidates As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_MarkDeletionCandidates Is Nothing Then
-                    _Command_MarkDeletionCandidates = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) MarkDeletionCandidates(), Function(param) True)
+                    _Command_MarkDeletionCandidates = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnExecute_Command_SheetMark(), Function(param) True)
                 End If
                 Return _Command_MarkDeletionCandidates
             End Get
@@ -495,7 +491,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_MarkAdditionCandidates As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_MarkAdditionCandidates Is Nothing Then
-                    _Command_MarkAdditionCandidates = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) MarkAdditionCandidates(), Function(param) True)
+                    _Command_MarkAdditionCandidates = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnExecute_Command_MarkAllAddedFeatureNameMarker(), Function(param) True)
                 End If
                 Return _Command_MarkAdditionCandidates
             End Get
@@ -504,7 +500,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_MarkEqualsCandidates As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_MarkEqualsCandidates Is Nothing Then
-                    _Command_MarkEqualsCandidates = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) MarkEqualsCandidates(), Function(param) True)
+                    _Command_MarkEqualsCandidates = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnExecute_Command_MarkAllChangedFeaturesNameMarker(), Function(param) True)
                 End If
                 Return _Command_MarkEqualsCandidates
             End Get
@@ -513,7 +509,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_MarkPOVectorPoints As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_MarkPOVectorPoints Is Nothing Then
-                    _Command_MarkPOVectorPoints = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) MarkPOVectorPoints(), Function(param) True)
+                    _Command_MarkPOVectorPoints = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(param) OnExecute_Command_MarkAllVectorPointsPresentInPP(), Function(param) True)
                 End If
                 Return _Command_MarkPOVectorPoints
             End Get

@@ -13,7 +13,6 @@ Imports System.Windows.Controls
 Imports System.Windows.Data
 Imports Common.Helper
 Imports Common.BasisKlassen
-Imports Common.BasisKlassen.RelayCommand
 Imports Common.BasisKlassen.Helper
 Imports CSVToPCDConverter_NS.CSVFeatures.ViewModel
 Imports CSVToPCDConverter_NS.BitOnLayer.Resources

@@ -67,7 +67,7 @@ Namespace ViewModel
             Try
                 Dim vm_csv_Features As ViewModel_CSVFeatures = _ViewModel_FeaturesAndOperationsInExecutionOrder.VM_CSVFeatures
                 Me.VM_FunktionsmasseMTA = vm_csv_Features.VM_FunktionsmasseMTA
-                Dim w_write As New Common.WriteToPCD.ClsWritePCDCommands(vm_csv_Features)
+                Dim w_write As New ClsWritePCDCommands(vm_csv_Features)
                 ' i_PCD, i_Pp and i_Cmds are ReadOnly, so this constructor is the only place they
                 ' can receive values.
                 w_write.InitializePCD(Me.i_PCD, Me.i_Pp, Me.i_Cmds, vm_csv_Features)

@@ -230,6 +230,25 @@ Public Class ViewModel_IXVIVANIppProperties
         End Get
     End Property
 
+    ''' <summary>
+    ''' The CSV texts T1 to T3, forwarded to the presenter like StatusView.
+    ''' </summary>
+    Public ReadOnly Property T1 As String Implements IViewModel_FeatureProperties.T1
+        Get
+            Return VM_CSVFeature.T1
+        End Get
+    End Property
+    Public ReadOnly Property T2 As String Implements IViewModel_FeatureProperties.T2
+        Get
+            Return VM_CSVFeature.T2
+        End Get
+    End Property
+    Public ReadOnly Property T3 As String Implements IViewModel_FeatureProperties.T3
+        Get
+            Return VM_CSVFeature.T3
+        End Get
+    End Property
+
     Public Property VM_IsChangeFeature() As ViewModel_IsChangeOnFeature
         Get
             Return _VM_IsChangeFeature

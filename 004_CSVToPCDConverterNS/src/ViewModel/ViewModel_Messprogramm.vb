@@ -45,11 +45,11 @@ Namespace ViewModel
             End Set
         End Property
 
-        Public Property ExternalPCDCommandsView As ViewModel_PCDCommands
+        Public Property ExternalPCDCommandsView As Common.PCDCommandsMVVM.ViewModel_TreeView.ViewModel_PCDCommands
             Get
                 Return _ExternalPCDCommandsView
             End Get
-            Set(ByVal value As ViewModel_PCDCommands)
+            Set(ByVal value As Common.PCDCommandsMVVM.ViewModel_TreeView.ViewModel_PCDCommands)
                 _ExternalPCDCommandsView = value
                 OnPropertyChanged("ExternalPCDCommandsView")
             End Set
@@ -80,7 +80,7 @@ Namespace ViewModel
         Public Property WorkspaceView As ViewModel_Workspace
 
         Private _WrappedPP As ClsPPWrapper
-        Private _ExternalPCDCommandsView As ViewModel_PCDCommands
+        Private _ExternalPCDCommandsView As Common.PCDCommandsMVVM.ViewModel_TreeView.ViewModel_PCDCommands
         Private _IsModified As Boolean
         Private _IsModifiedText As String
 
@@ -120,7 +120,7 @@ Namespace ViewModel
                 ' CSVFeaturesView.
                 InitializeViewModel()
 
-                ExternalPCDCommandsView = New ViewModel_PCDCommands(WrappedPP, progress, cancellationToken)
+                ExternalPCDCommandsView = New Common.PCDCommandsMVVM.ViewModel_TreeView.ViewModel_PCDCommands(WrappedPP, progress, cancellationToken)
                 tmpCommandList = CType(ExternalPCDCommandsView, ViewModel_TreeView_Base).Children.
                     Where(Function(y) y IsNot Nothing).OrderBy(Function(x) CType(x.wPCDCmd, ClsCommandWrapperBase).I).ToList
 

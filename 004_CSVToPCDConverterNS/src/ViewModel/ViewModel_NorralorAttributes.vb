@@ -3,7 +3,7 @@ Option Strict On
 Option Infer On
 Imports CSVToPCDConverter_NS.ViewModel
 Imports Common
-Imports Common.BasisKlassen.RelayCommand
+Imports Common.BasisKlassen
 Imports Common.PCDInfo.ClsPCDInfo
 Imports Common.PCDInfo.XMLPCDInfo
 Imports System.Diagnostics

@@ -10,7 +10,7 @@ Imports CSVToPCDConverter_NS.ViewModel.Wrapper
 Namespace ViewModel
 
 	Public Class ViewModel_OPRDist
-		Inherits CSVConverter.Viewmodel.Base.ViewModelBase_TreeView
+		Inherits ViewModelBase_TreeView
 
 #Region "Declarations"
 

@@ -30,7 +30,7 @@ Namespace ViewModel
 		''' Initialised before the constructor body runs. The path is the roaming application data
 		''' folder, then the Windows Forms CompanyName, then the ProductName.
 		''' </summary>
-		Public Property DI As New IO.DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData) & "\" & Application.CompanyName & "\" & Application.ProductName)
+		Public Property DI As New IO.DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData) & "\" & System.Windows.Forms.Application.CompanyName & "\" & System.Windows.Forms.Application.ProductName)
 		Public Property FISettings As FileInfo
 
 		Const ConstClassName As String = "ViewModel_Settings"

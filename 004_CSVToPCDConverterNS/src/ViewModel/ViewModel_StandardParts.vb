@@ -288,7 +288,7 @@ Namespace ViewModel
         ''' <summary>
         ''' The change notice is raised under the name IsPaneSelected, not IsSelected.
         ''' </summary>
-        Public Property IsSelected As Boolean Implements IAvalonPane.IsPaneSelected
+        Public Property IsSelected As Boolean Implements IAvalonPane.IsSelected
             Get
                 Return _IsPaneSelected
             End Get

@@ -189,7 +189,7 @@ Namespace ViewModel
             End Set
         End Property
 
-        Public Property IsWrittenToPPAsPOVektorpunkt As Boolean Implements Interface_AlignmentStatus.IsWrittenToPPAsPOVektorpunkt
+        Public Property IsWrittenToPPAsPOVektorpunkt As Boolean
             Get
                 Return _IsWrittenToPPAsPOVektorpunkt
             End Get

@@ -2213,7 +2213,7 @@ Namespace ViewModel
             End Set
         End Property
 
-        Public ReadOnly Property DebugSettingsPresenter As CSVConverter.Viewmodel.DebugSettingsPresenter
+        Public ReadOnly Property DebugSettingsPresenter As DebugSettingsPresenter
             Get
                 If Me.VM_CSVFeatures IsNot Nothing Then
                     Return Me.VM_CSVFeatures.DebugSettingsPresenter
@@ -2358,7 +2358,7 @@ Namespace ViewModel
 
 
         Private Sub EventsPCD_OnAddObject(ByVal PartProg As PCDLRN.PartProgram,
-                                          ByVal Command As PCDLRN.Command)
+                                          ByVal Command As PCDLRN.Command) Handles EventsPCD.OnAddObject
             Try
 
                 ' Nothing is analysed while writing from XYZ CAD labels is disabled.
@@ -2434,7 +2434,7 @@ Namespace ViewModel
             End Try
 
         End Sub
-        Private Sub EventsPCD_OnOpenPartProgram(ByVal PartProg As PCDLRN.PartProgram)
+        Private Sub EventsPCD_OnOpenPartProgram(ByVal PartProg As PCDLRN.PartProgram) Handles EventsPCD.OnOpenPartProgram
             Dim sMessageHeader As String = String.Format("{0} - {1}", ConstClassName,
                 "EventsPCD_OnOpenPartProgram")
             Try
@@ -2556,7 +2556,7 @@ Namespace ViewModel
 
         End Sub
 
-        Private Sub EventsPCD_OnClosePartProgram(ByVal PartProg As PCDLRN.PartProgram)
+        Private Sub EventsPCD_OnClosePartProgram(ByVal PartProg As PCDLRN.PartProgram) Handles EventsPCD.OnClosePartProgram
             Dim sMessageHeader As String = String.Format("{0} - {1}", ConstClassName,
                                                          "EventsPCD_OnClosePartProgram")
             Try

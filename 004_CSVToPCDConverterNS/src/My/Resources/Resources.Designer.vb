@@ -226,6 +226,15 @@ Namespace My.Resources
         End Property
         
         '''<summary>
+        '''  Sucht eine lokalisierte Zeichenfolge, die Error in RPS alignment ähnelt.
+        '''</summary>
+        Friend ReadOnly Property Comment_FehlerInRPSAusrichtung() As String
+            Get
+                Return ResourceManager.GetString("Comment_FehlerInRPSAusrichtung", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
         '''  Sucht eine lokalisierte Ressource vom Typ System.Drawing.Bitmap.
         '''</summary>
         Friend ReadOnly Property Const_Circle() As System.Drawing.Bitmap

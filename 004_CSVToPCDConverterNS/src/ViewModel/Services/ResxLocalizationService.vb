@@ -19,6 +19,7 @@ Public NotInheritable Class ResxLocalizationService
     Public Function GetString(key As String) As String Implements ILocalizationService.GetString
         ' A null or empty key gives empty text, not the !key! marker.
         If String.IsNullOrEmpty(key) Then Return String.Empty
+        If _resourceManager IsNot Nothing Then Return GetStringFromResourceManager(key)
 
         Try
             Dim prop As PropertyInfo = s_propertyCache.GetOrAdd(
