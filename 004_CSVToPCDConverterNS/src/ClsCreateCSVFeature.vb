@@ -5,6 +5,7 @@ Imports Common.LambdaExpressionBuilder
 Imports Common.Localization
 Imports Common.MTObservableCollection
 Imports Common.ProcessINSFile
+Imports Common.ProcessINSFile.ProcessINSFile
 Imports Common.WpfCustomControlLib
 
 ''' <summary>

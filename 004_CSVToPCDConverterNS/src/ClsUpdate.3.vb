@@ -4,6 +4,7 @@ Imports System.Text.RegularExpressions
 Imports CSVToPCDConverter_NS.ViewModel
 Imports CSVToPCDConverter_NS.ViewModel.Services
 Imports Common.ProcessINSFile
+Imports Common.ProcessINSFile.ProcessINSFile
 Imports PCDLRN
 Imports Common.PCDWrapper
 Imports Common.CommonEnumerations

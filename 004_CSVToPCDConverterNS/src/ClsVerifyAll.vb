@@ -13,6 +13,7 @@ Imports Common.PCDInfo
 Imports Common.PCDLoadedEventArgs
 Imports Common.PCDWrapper
 Imports Common.ProcessINSFile
+Imports Common.ProcessINSFile.ProcessINSFile
 Imports Common.WpfCustomControlLib
 Imports Common.WriteToPCD.ClsWritePCDRMEAS
 Imports CommunityToolkit.Mvvm.Messaging

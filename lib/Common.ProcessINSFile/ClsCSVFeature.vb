@@ -4,7 +4,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
     ''' One feature row of a CSV feature file. Coordinates, vectors and sizes stay the text of the
     ''' file; I, J, K start equal to the unflipped vector read from the file.
     ''' </summary>
-    Public Class ClsCSVFeature
+    Partial Public Class ClsCSVFeature
         Implements ICSVFeature
 
 #Region "Read from the row"
@@ -36,7 +36,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
 
 #Region "Where it comes from"
         Public Property CSVFullFileName As String
-        Public ReadOnly Property CSVFileName As String
+        Public ReadOnly Property CSVFileName As String Implements ICSVFeature.CSVFileName
             Get
                 Return If(String.IsNullOrEmpty(CSVFullFileName), CSVFullFileName, System.IO.Path.GetFileName(CSVFullFileName))
             End Get
@@ -52,10 +52,10 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         Public Property SectionCutPlane As ClsCSVFeature
         Public Property TG As CSV_TG
         Public Property MST As oCSV_MST
-        Public Property TXT As New CSV_TXT
+        Public Property TXT As New CSV_TXT Implements ICSVFeature.TXT
         Public Property OutputFlags As New ClsOutputFlags
         Public Property IsMarkedForFlipVector As Boolean
-        Public Property PCDFeatureBitmapSourceUri As Uri
+        Public Property PCDFeatureBitmapSourceUri As Uri Implements ICSVFeature.PCDFeatureBitmapSourceUri
 #End Region
 
         Public ReadOnly Property ID As String Implements ICSVFeature.ID
@@ -68,7 +68,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         ''' Measuring principle: the last two letters of the feature name (e.g. "AA" of
         ''' "NLFKA0149_O_AA"); a plane has none and gives "__".
         ''' </summary>
-        Public ReadOnly Property VWMP As String
+        Public ReadOnly Property VWMP As String Implements ICSVFeature.VWMP
             Get
                 If String.Equals(CSVFeatureType, "PLN") Then Return "__"
                 If CSVFeatureName Is Nothing OrElse CSVFeatureName.Length < 2 Then Return String.Empty
@@ -76,8 +76,17 @@ Namespace Common.ProcessINSFile.ProcessINSFile
             End Get
         End Property
 
-        ''' <summary>Strategy name of the measuring principle, e.g. "TELRILIN_AA", and "TELRILIN___" for planes.</summary>
-        Public Function GetMessStrategyName() As String
+        ''' <summary>
+        ''' Strategy name the feature is measured with: the strategy of its MST when one is set,
+        ''' otherwise the one of its name (GetOriginalMessStrategyName).
+        ''' </summary>
+        Public Function GetMessStrategyName() As String Implements ICSVFeature.GetMessStrategyName
+            If MST IsNot Nothing AndAlso Not String.IsNullOrEmpty(MST.StrategyName) Then Return MST.StrategyName
+            Return GetOriginalMessStrategyName()
+        End Function
+
+        ''' <summary>Strategy name of the measuring principle in the feature's name, e.g. "TELRILIN_AA", and "TELRILIN___" for planes.</summary>
+        Public Function GetOriginalMessStrategyName() As String
             Return "TELRILIN_" & VWMP
         End Function
 
@@ -120,9 +129,9 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         ''' </summary>
         Friend Sub WriteCoreViewTolerances(sw As System.IO.StreamWriter, sLabel As String)
             If TG Is Nothing Then Return
-            For Each Tol In TG.TolItems
+            For Each TolItem In TG.TolItems
                 Dim sTol As String
-                Select Case Tol.Type
+                Select Case TolItem.Type
                     Case "10" : sTol = "CORTOL,XAXIS"
                     Case "11" : sTol = "CORTOL,YAXIS"
                     Case "12" : sTol = "CORTOL,ZAXIS"
@@ -130,8 +139,8 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                     Case "4" : sTol = If(String.Equals(CSVFeatureType, "SLT"), "WIDTH", "DIAM")
                     Case Else : Continue For
                 End Select
-                Dim sTolLabel As String = $"{sLabel}_{Tol.AxisLetter}"
-                sw.WriteLine($"T({sTolLabel})=TOL/{sTol},{Tol.Lower},{Tol.Upper}")
+                Dim sTolLabel As String = $"{sLabel}_{TolItem.AxisLetter}"
+                sw.WriteLine($"T({sTolLabel})=TOL/{sTol},{TolItem.Lower},{TolItem.Upper}")
                 sw.WriteLine($"OUTPUT/FA({sLabel}),TA({sTolLabel})")
             Next
         End Sub

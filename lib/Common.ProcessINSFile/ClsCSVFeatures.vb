@@ -26,11 +26,18 @@ Namespace Common.ProcessINSFile.ProcessINSFile
     '''   TOL,name,type,lower,upper,output flag  a tolerance; the flag is 0 (default) or 1
     '''   TG,name,tolerance name,...             a tolerance group
     '''   TXT,name,comment line,...
-    '''   MST,name,parameter,value,...           strategy parameters
+    '''   MST,name,parameter,value,...           strategy parameters; the MST of a feature takes the
+    '''                                          feature's measuring principle as its strategy
+    '''   ALG,name,type,reference system,number of reference features,iterations,terminating condition
+    '''                                          an iterative alignment
+    '''   RFT,alignment name,feature,parameter,...   a reference feature of the alignment; the first
+    '''                                          parameter is the direction it aligns (X, Y or Z)
     ''' A line that breaks these rules, or a name that refers to nothing, is reported in
-    ''' StatusCSVImport and in the trace, and its record is left out.
+    ''' StatusCSVImport and in the trace, and its record is left out. A feature name read twice is
+    ''' also kept in DuplicateFeaturesDictionary; an operation left out for a missing feature or
+    ''' feature row is kept in MissingReferenceFeaturesInOPRCommands or IncompleteOPRCommands.
     ''' </summary>
-    Public Class ClsCSVFeatures
+    Partial Public Class ClsCSVFeatures
 
         ''' <summary>Fields of a feature row.</summary>
         Private Enum COL
@@ -112,14 +119,27 @@ Namespace Common.ProcessINSFile.ProcessINSFile
             Target.CSVSettings = _CSVSettings
             Target.Operation = _Operation
             Dim FI As New FileInfo(sCSVFile)
-            ' Without a byte order mark the file is read in the system's code page.
-            Dim Lines As String() = File.ReadAllLines(FI.FullName, System.Text.Encoding.Default)
+            Dim Lines As String()
+            If _Operation = ENUM_OPERATION.CreateFeaturePPFromImportFile AndAlso Target.ImportLinesFromCSVFileList IsNot Nothing Then
+                ' The lines of the import file kept in the program's comment stand for the file.
+                Lines = Target.ImportLinesFromCSVFileList.ToArray()
+            Else
+                ' Without a byte order mark the file is read in the system's code page.
+                Lines = File.ReadAllLines(FI.FullName, System.Text.Encoding.Default)
+            End If
+            Return ReadLines(FI, Lines, Target, Report, IsCancelled)
+        End Function
+
+        ''' <summary>Reads the lines as the content of the file FI into Target; False when a line was reported or the reading was cancelled.</summary>
+        Private Shared Function ReadLines(FI As FileInfo, Lines As IList(Of String), Target As ClsCSVFeatures,
+                                          Report As Action(Of Integer, String), IsCancelled As Func(Of Boolean)) As Boolean
+            If Not Target.CSVFileNames.Contains(FI.FullName) Then Target.CSVFileNames = Target.CSVFileNames.Concat({FI.FullName}).ToArray()
             Dim Reader As New CSVFileReader(Target, FI.FullName)
             Dim iLastPercent As Integer = -1
-            For iLine As Integer = 1 To Lines.Length
+            For iLine As Integer = 1 To Lines.Count
                 If IsCancelled() Then Return False
                 Reader.ReadLine(iLine, Lines(iLine - 1))
-                ReportStep(Report, iLastPercent, iLine, Lines.Length, $"Reading {FI.Name}")
+                ReportStep(Report, iLastPercent, iLine, Lines.Count, $"Reading {FI.Name}")
             Next
             Reader.Resolve()
             Return Reader.ErrorCount = 0
@@ -142,17 +162,25 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         End Sub
 
         ''' <summary>
-        ''' Links each feature to the plane its Orient names, then lists the features and operations
-        ''' in file order: a feature of an operation goes with the operation, and a plane outside
-        ''' any operation goes to PlaneFeatureDictionary instead.
+        ''' Links each feature to the plane its Orient names and to the ZZ features that refer to
+        ''' it (TELRILIN_ZZ), then lists the features and operations in file order: a feature of an
+        ''' operation goes with the operation, and a plane outside any operation goes to
+        ''' PlaneFeatureDictionary instead.
         ''' </summary>
         Private Sub Create_ExecutionOrder(Report As Action(Of Integer, String), IsCancelled As Func(Of Boolean))
             AllCSVFeaturesAndOperationsInExecutionOrder.Clear()
             PlaneFeatureDictionary.Clear()
             For Each Feature In FeaturesDictionary.Values
+                Feature.ReferencedZZCSVFeatures.Clear()
+            Next
+            For Each Feature In FeaturesDictionary.Values
                 Dim Plane As ClsCSVFeature = Nothing
                 If Not String.IsNullOrEmpty(Feature.Orient) AndAlso FeaturesDictionary.TryGetValue(Feature.Orient, Plane) AndAlso String.Equals(Plane.CSVFeatureType, "PLN") Then
                     Feature.SectionCutPlane = Plane
+                End If
+                Dim Referenced As ClsCSVFeature = Nothing
+                If Not String.IsNullOrEmpty(Feature.TELRILIN_ZZ) AndAlso FeaturesDictionary.TryGetValue(Feature.TELRILIN_ZZ, Referenced) Then
+                    Referenced.ReferencedZZCSVFeatures.Add(Feature)
                 End If
             Next
             Dim FeaturesInOperations As New HashSet(Of ClsCSVFeature)
@@ -235,6 +263,8 @@ Namespace Common.ProcessINSFile.ProcessINSFile
             Private ReadOnly FileName As String
             ''' <summary>TOL, TG, TXT and MST lines by "keyword,name".</summary>
             Private ReadOnly Definitions As New Dictionary(Of String, String())
+            Private ReadOnly DefinitionLines As New Dictionary(Of String, Integer)
+            Private ReadOnly Alignments As New Dictionary(Of String, CSV_ALG)
             Private ReadOnly FeatureRows As New List(Of KeyValuePair(Of ClsCSVFeature, String()))
             Private ReadOnly Operations As New List(Of KeyValuePair(Of CSV_OPR, String()))
             Private CurrentSet As CSV_SET
@@ -251,7 +281,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                 Dim F As String() = sLine.Split(","c).Select(Function(x) x.Trim()).Reverse().SkipWhile(Function(x) x.Length = 0).Reverse().ToArray()
                 Dim sKey As String = Field(F, 0).ToUpperInvariant()
                 Dim IsFeatureRow As Boolean = FeatureTypes.Contains(sKey)
-                If Not IsFeatureRow AndAlso Not {"VER", "SET", "OPR", "TOL", "TG", "TXT", "MST"}.Contains(sKey) Then
+                If Not IsFeatureRow AndAlso Not {"VER", "SET", "OPR", "TOL", "TG", "TXT", "MST", "ALG", "RFT"}.Contains(sKey) Then
                     If IsHeader Then
                         Target.CSVFileHeader.Add(sLine)
                     Else
@@ -271,6 +301,10 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                         ReadOperation(iLine, sLine, F)
                     Case "TOL", "TG", "TXT", "MST"
                         ReadDefinition(iLine, sLine, F, sKey)
+                    Case "ALG"
+                        ReadAlignment(iLine, sLine, F)
+                    Case "RFT"
+                        ReadReferenceFeature(iLine, sLine, F)
                 End Select
             End Sub
 
@@ -290,6 +324,9 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                 Next
                 If Target.FeaturesDictionary.ContainsKey(sName) Then
                     ReportError(iLine, sLine, sName, $"The feature {sName} exists more than once")
+                    If Not Target.DuplicateFeaturesDictionary.ContainsKey(sName) Then
+                        Target.DuplicateFeaturesDictionary.Add(sName, New ClsCSVFeature With {.CSVFeatureName = sName, .CSVFullFileName = FileName, .LineNumberInCSVFile = iLine, .CSVInputLine = sLine})
+                    End If
                     Return
                 End If
                 Dim Feature As New ClsCSVFeature With {
@@ -299,9 +336,13 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                     .I1 = Field(F, COL.I1), .J1 = Field(F, COL.J1), .K1 = Field(F, COL.K1),
                     .I2 = Field(F, COL.I2), .J2 = Field(F, COL.J2), .K2 = Field(F, COL.K2),
                     .Var1 = Field(F, COL.Var1), .Var2 = Field(F, COL.Var2), .Thick = Field(F, COL.Thick), .Attr1 = Field(F, COL.Attr1),
-                    .Orient = Field(F, COL.Orient), .RoleName = Field(F, COL.RoleName),
+                    .Orient = Field(F, COL.Orient), .RoleName = Field(F, COL.RoleName), .Layer = Field(F, COL.Layer),
                     .CSVFullFileName = FileName, .LineNumberInCSVFile = iLine, .CSVInputLine = sLine,
-                    .Parent = Target, .ParentCSV_SET = CurrentSet}
+                    .Parent = Target, .ParentCSV_SET = CurrentSet, .CSVSettings = Target.CSVSettings, .Operation = Target.Operation}
+                Feature.CSVInputLines.Add(sLine)
+                For Each Column As COL In [Enum].GetValues(GetType(COL))
+                    Feature.ImportDictionary(Column.ToString()) = Field(F, Column)
+                Next
                 Target.FeaturesDictionary.Add(sName, Feature)
                 Target.AllCSVFeaturesAndOperations.Add(Feature)
                 FeatureRows.Add(New KeyValuePair(Of ClsCSVFeature, String())(Feature, F))
@@ -315,7 +356,8 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                 ElseIf References.Length <> iCount AndAlso References.Length <> 2 * iCount Then
                     ReportError(iLine, sLine, F(1), $"The operation names {References.Length} fields for {iCount} features")
                 Else
-                    Dim OPR As New CSV_OPR With {.Name = F(1), .OperationType = F(2), .CSVFullFileName = FileName, .LineNumberInCSVFile = iLine, .CSVInputLine = sLine}
+                    Dim OPR As New CSV_OPR With {.Name = F(1), .OperationType = F(2), .CSVFullFileName = FileName, .LineNumberInCSVFile = iLine, .CSVInputLine = sLine,
+                                                 .CSVFeatures = Target, .Operation = Target.Operation}
                     Target.AllCSVFeaturesAndOperations.Add(OPR)
                     ' Kept as role, feature pairs; without roles each role is empty.
                     If References.Length = iCount Then References = References.SelectMany(Function(x) {"", x}).ToArray()
@@ -337,6 +379,32 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                     ReportError(iLine, sLine, sName, $"{sKey} {sName} is defined more than once")
                 Else
                     Definitions.Add(sKey & "," & sName, F)
+                    DefinitionLines.Add(sKey & "," & sName, iLine)
+                End If
+            End Sub
+
+            Private Sub ReadAlignment(iLine As Integer, sLine As String, F As String())
+                Dim sName As String = Field(F, 1)
+                If sName.Length = 0 Then
+                    ReportError(iLine, sLine, sName, "An ALG line needs a name")
+                ElseIf Alignments.ContainsKey(sName) Then
+                    ReportError(iLine, sLine, sName, $"ALG {sName} is defined more than once")
+                Else
+                    Dim ALG As New CSV_ALG With {.Name = sName, .Type = Field(F, 2), .ReferenceSystenName = Field(F, 3), .NumberOfReferenceFeatures = Field(F, 4),
+                                                 .NumberOfIterations = Field(F, 5), .TerminatingConditions = Field(F, 6), .CSVInputLine = sLine, .LineNumberInCSVFile = iLine}
+                    Alignments.Add(sName, ALG)
+                    Target.allALGCommands.Add(ALG)
+                End If
+            End Sub
+
+            Private Sub ReadReferenceFeature(iLine As Integer, sLine As String, F As String())
+                Dim ALG As CSV_ALG = Nothing
+                If Field(F, 2).Length = 0 Then
+                    ReportError(iLine, sLine, Field(F, 1), "An RFT line needs the alignment and the feature")
+                ElseIf Not Alignments.TryGetValue(Field(F, 1), ALG) Then
+                    ReportError(iLine, sLine, Field(F, 1), $"The RFT line names no ALG line before it")
+                Else
+                    ALG.RFTFeatureCommandList.Add(New CSV_RFT With {.ReferenceFeature = F(2), .Parameters = F.Skip(3).ToList(), .CSVInputLine = sLine})
                 End If
             End Sub
 
@@ -349,7 +417,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                     Dim Feature As ClsCSVFeature = Row.Key
                     Dim D As String() = Definition(Feature, "MST", Field(Row.Value, COL.MST))
                     If D IsNot Nothing Then
-                        Feature.MST = New oCSV_MST With {.MSTName = D(1)}
+                        Feature.MST = New oCSV_MST With {.MSTName = D(1), .StrategyName = Feature.GetOriginalMessStrategyName(), .IndexOfLineInCSVFile = DefinitionLines("MST," & D(1))}
                         For p As Integer = 2 To D.Length - 2 Step 2
                             Feature.MST.ParamPairs.Add(New oParamPair(D(p), D(p + 1)))
                         Next
@@ -367,6 +435,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                             If T Is Nothing Then Continue For
                             Dim Tol As New CSV_TOL With {.Name = T(1), .Type = T(2), .Lower = T(3), .Upper = T(4), .OutputFlag = If(Field(T, 5).Length = 0, "0", T(5)), .AxisLetter = AxisLetter(T(2), T(1))}
                             Feature.TG.TolItems.Add(Tol)
+                            If Feature.TOL Is Nothing Then Feature.TOL = Tol
                             If Tol.OutputFlag = "1" Then SetOutputFlag(Feature.OutputFlags, Tol.Type)
                         Next
                     End If
@@ -375,19 +444,35 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                     Dim OPR As CSV_OPR = Entry.Key
                     Dim References As String() = Entry.Value
                     Dim IsComplete As Boolean = Target.FeaturesDictionary.TryGetValue(OPR.Name, OPR.CSVFeature)
-                    If Not IsComplete Then ReportError(OPR.LineNumberInCSVFile, OPR.CSVInputLine, OPR.Name, $"The operation {OPR.Name} has no feature row of its name")
+                    If Not IsComplete Then
+                        ReportError(OPR.LineNumberInCSVFile, OPR.CSVInputLine, OPR.Name, $"The operation {OPR.Name} has no feature row of its name")
+                    End If
                     For r As Integer = 0 To References.Length - 2 Step 2
                         Dim sFeatureName As String = References(r + 1)
+                        OPR.Features.Add(sFeatureName)
                         Dim Feature As ClsCSVFeature = Nothing
                         If Not Target.FeaturesDictionary.TryGetValue(sFeatureName, Feature) Then
                             ReportError(OPR.LineNumberInCSVFile, OPR.CSVInputLine, OPR.Name, $"The feature {sFeatureName} of operation {OPR.Name} is not found")
+                            OPR.MissingReferenceFeatures.Add(sFeatureName)
                             IsComplete = False
                             Continue For
                         End If
                         If References(r).Length > 0 Then Feature.RoleName = References(r)
                         OPR.FeatureInExecutionOrder.Add(Feature)
+                        OPR.Pairs.Add(New oPair With {.RoleName = Feature.RoleName, .FeatureName = sFeatureName, .CSVFeature = Feature})
                     Next
-                    If Not IsComplete Then Target.AllCSVFeaturesAndOperations.Remove(OPR)
+                    If IsComplete Then
+                        ' The features of a complete operation, and its own row, know it.
+                        OPR.CSVFeature.OPR = OPR
+                        OPR.FeatureInExecutionOrder.ForEach(Sub(x) x.OPR = OPR)
+                    Else
+                        Target.AllCSVFeaturesAndOperations.Remove(OPR)
+                        If OPR.MissingReferenceFeatures.Count > 0 Then
+                            Target.MissingReferenceFeaturesInOPRCommands.Add(OPR)
+                        Else
+                            Target.IncompleteOPRCommands.Add(OPR)
+                        End If
+                    End If
                 Next
             End Sub
 

@@ -19,6 +19,7 @@ Imports Common.PCDWrapper.ClsOPRCommandPresenter
 Imports Common.PCDWrapper.ClsPCDPresenter
 Imports Common.PCDWrapper.ClsReadArea
 Imports Common.ProcessINSFile
+Imports Common.ProcessINSFile.ProcessINSFile
 Imports Common.ProcessThePPCommands
 Imports Common.ProcessThePPCommands.ProcessThePPCommands
 Imports Common.ProcessThePPCommands.SharedPattern
