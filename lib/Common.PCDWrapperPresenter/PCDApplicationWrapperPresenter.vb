@@ -11,7 +11,7 @@ Namespace Common.PCDWrapperPresenter.Presenter
 
         Public ReadOnly Property PCDApplicationWrapper As WrapperPCDApplication
 
-        Public ReadOnly Property Title As String = "PC-DMIS Application Wrapper"
+        Public ReadOnly Property Title As String = "Host Application Wrapper"
 
     End Class
 
