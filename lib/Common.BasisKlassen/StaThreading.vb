@@ -3,18 +3,6 @@ Imports System.Threading
 
 Namespace Common.BasisKlassen.StaThreading
 
-    ''' <summary>Findings of a check before an export.</summary>
-    Public Enum ENUM_ERROR
-        NOERROR
-        EXCEPTIONTHROWN
-        HEADERCOMMENTNOTFOUND
-        HEADERCOMMENTLABELNOTFOUND
-        HEADERCOMMENTPARTNUMBERNOTFOUND
-        HEADERCOMMENTINSPECTIONCATEGORYNOTFOUND
-        UNSUPPORTEDFEATURETYPES
-        COMMANDNOTFOUNDINTHEPPLIST
-    End Enum
-
     ''' <summary>
     ''' Runs tasks on a fixed number of single-threaded-apartment threads, for work with COM objects that
     ''' must live in an STA. Dispose lets the queued tasks finish and ends the threads.

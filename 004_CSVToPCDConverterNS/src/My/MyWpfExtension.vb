@@ -70,7 +70,6 @@ Namespace My
         End Property
 
         ' Defines properties for windows.
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> _
         Friend NotInheritable Class MyWindows
             <Global.System.Diagnostics.DebuggerHidden()> _

@@ -82,12 +82,12 @@ Namespace ViewModel
                         _List.AddRange(first10)
                     End If
 
-                    Dim VerifyAll As VerifyAllCsvPrograms = Me.CSVFeaturesPresenter.VerifyAll
+                    Dim VerifyAll As ClsVerifyAll = Me.CSVFeaturesPresenter.VerifyAll
 
                     Me.CSVFeaturesPresenter.VM_MainWindow.VM_StatusBar.CancellationTokenSource = cts
-                    ' Task.Run moves the verification off the UI thread. The token lets Start stop
-                    ' early when the status bar cancels.
-                    Await Task.Run(Function() VerifyAll.Start(_List, cts.Token))
+                    ' Task.Run moves the verification off the UI thread. The token lets the verification
+                    ' stop early when the status bar cancels.
+                    Await Task.Run(Function() VerifyAll_FromTask(VerifyAll, _List, cts))
 
                 End If
 

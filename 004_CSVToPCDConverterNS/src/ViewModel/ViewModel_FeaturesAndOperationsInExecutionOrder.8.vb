@@ -32,10 +32,13 @@ Partial Public Class ViewModel_FeaturesAndOperationsInExecutionOrder
 
 ''' <summary>
 ''' Tracks whether unsupported features were found. UnsupportedFeaturesMode starts as NOT_FOUND.
+''' After the flip dialog it holds the user's choice: only unselect the unsupported features, or skip them.
 ''' </summary>
 Enum ENUM_UNSUPPORTED_FEATURES
     NOT_FOUND
     FOUND
+    ONLY_UNSELECT_UNSUPPORTED_FEATURES
+    SKIP_UNSUPPORTED_FEATURES
 End Enum
 
 Public Property VM_AlignmentFeatures As ViewModel_AlignmentFeatures

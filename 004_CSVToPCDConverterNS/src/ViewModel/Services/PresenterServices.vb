@@ -87,5 +87,12 @@ Public Module PresenterServices
         s_uiDispatcherService.PumpEvents()
     End Sub
 
+    ''' <summary>
+    ''' Shows the error through the dialog service that is current at call time.
+    ''' </summary>
+    Public Sub ShowError(message As String, caption As String)
+        s_dialogService.ShowError(message, caption)
+    End Sub
+
 End Module
 End Namespace

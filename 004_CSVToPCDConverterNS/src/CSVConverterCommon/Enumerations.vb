@@ -1,0 +1,33 @@
+Namespace Global.CSVConverter.Common
+
+    ''' <summary>What the alignment and vector point writers write, and where.</summary>
+    Public Enum ENUM_EINSTELLPUNKTE_SCHREIBEN
+        ''' <summary>A new alignment with its setting points (the default, 0).</summary>
+        EINSTELLPUNKTE_SCHREIBEN_NEU_HINZUFUEGEN = 0
+        MeasuredAktBestKoordSys
+        ALS_RMEAS
+        NUR_EINSTELLPUNKTE
+        NUR_MESSPUNKTE
+        EINSTELL_UND_MESSPUNKTE
+        POVECTOR
+        NOPO_POVECTOR
+        An_Vorhandener_Ausrichtung_In_PP
+        Neue_Ausrichtung_In_PP
+        Neue_ALG_Ausrichtung_In_PP
+        OnlyOnAlignmentFeatures
+        OnlyOnNonAlignmentFeatures
+        UseCSV
+        UseProgramFeature
+    End Enum
+
+    Public NotInheritable Class Enumerations
+
+        ''' <summary>Alignment types; the values are those of ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.</summary>
+        Public Enum ENUM_ALIGNMENTTYPES
+            VektorBestFit = 0
+            Iterativ = 1
+        End Enum
+
+    End Class
+
+End Namespace
