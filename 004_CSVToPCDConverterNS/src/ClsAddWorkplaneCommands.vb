@@ -136,7 +136,7 @@ Friend Class ClsAddWorkplaneCommands
       Dim RegExp_VW_Feature As Regex = New Regex(sPattern)
       ' The same instance goes with every report; PGBMaximum stays at the feature count.
       Dim StatusBarInfo As ClsStatusBarInfo = New ClsStatusBarInfo()
-      Dim WrappedCommands As ClsWrappedCommands = Me.CSVFeaturesPresenter.WrappedPPs.ActiveWrappedPP.WrappedCommands
+      Dim WrappedCommands As ClsCommandsWrapper = Me.CSVFeaturesPresenter.WrappedPPs.ActiveWrappedPP.WrappedCommands
 
       With StatusBarInfo
         .PGBMaximum = Me.FeatAndOprOfTypeCSVFeatureViewList.Count

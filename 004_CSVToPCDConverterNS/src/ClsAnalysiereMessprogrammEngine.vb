@@ -96,7 +96,7 @@ Public Class ClsAnalysiereMessprogrammEngine
 
             commandId = wcmd.ID
             sw.Restart()
-            Dim Message = AnalyzeWrappedCommand.AnalysiereWCommand()
+            Call AnalyzeWrappedCommand.AnalysiereWCommand()
             sw.Stop()
             AddTiming("AnalysiereWCommand", sw.ElapsedMilliseconds)
 

@@ -65,8 +65,8 @@ Public Class ClsAutoMappenFeatures
       If i_VM_CSVFeatures.VM_CSVSettings.IsPCDVisible = False Then i_VM_PCD.PCD.Visible = False
 
       ' Referenzieren der für die Mappen benötigten CVS
-      Me.VM_FeaturesInPP = i_VM_CSVFeatures.VM_Mappen.CollectionView_FeaturesOnlyInPP                    ' gibt nur die verfügbaren Features aus dem PP zurück
-      Me.VM_FeaturesMarkedAndMapped = i_VM_CSVFeatures.VM_Mappen.CollectionView_MarkedMappedFeatures     '  gibt nur die markierten und gemappten Features zurück
+      Me.VM_FeaturesInPP = CType(i_VM_CSVFeatures.VM_Mappen.CollectionView_FeaturesOnlyInPP, ListCollectionView)                    ' gibt nur die verfügbaren Features aus dem PP zurück
+      Me.VM_FeaturesMarkedAndMapped = CType(i_VM_CSVFeatures.VM_Mappen.CollectionView_MarkedMappedFeatures, ListCollectionView)     '  gibt nur die markierten und gemappten Features zurück
 
       ' Clears the usage flag on every CSV-only feature so that a repeated run starts from the
       ' same state.
@@ -183,8 +183,8 @@ Public Class ClsAutoMappenFeatures
       Dim i_VM_CSVFeatures As ViewModel_CSVFeatures = i_VM_Workspace.VM_CSVFeatures
 
       '' Referenzieren der für die Mappen benötigten CollectionsViews
-      Dim VM_FeaturesInPP As ListCollectionView = i_VM_CSVFeatures.VM_Mappen.CollectionView_FeaturesOnlyInPP                    ' gibt nur die verfügbaren Features aus dem PP zurück
-      Dim VM_FeaturesMarkedAndMapped As ListCollectionView = i_VM_CSVFeatures.VM_Mappen.CollectionView_MarkedMappedFeatures    '  gibt nur die markierten und gemappten Features zurück
+      Dim VM_FeaturesInPP As ListCollectionView = CType(i_VM_CSVFeatures.VM_Mappen.CollectionView_FeaturesOnlyInPP, ListCollectionView)                    ' gibt nur die verfügbaren Features aus dem PP zurück
+      Dim VM_FeaturesMarkedAndMapped As ListCollectionView = CType(i_VM_CSVFeatures.VM_Mappen.CollectionView_MarkedMappedFeatures, ListCollectionView)    '  gibt nur die markierten und gemappten Features zurück
 
       ' Result is set before the loop. An exception caught below then still hands the view model
       ' to the completion handler, with e.Error left Nothing.
@@ -310,7 +310,7 @@ Public Class ClsAutoMappenFeatures
       If Not e.Cancelled Then
         Dim i_VM_CSVFeatures As ViewModel_CSVFeatures = TryCast(e.Result, ViewModel_CSVFeatures)
         If Not i_VM_CSVFeatures Is Nothing Then
-          Dim VM_FeaturesInPP As ListCollectionView = i_VM_CSVFeatures.VM_Mappen.CollectionView_FeaturesOnlyInPP           ' gibt nur die verfügbaren Features aus dem PP zurück
+          Dim VM_FeaturesInPP As ListCollectionView = CType(i_VM_CSVFeatures.VM_Mappen.CollectionView_FeaturesOnlyInPP, ListCollectionView)           ' gibt nur die verfügbaren Features aus dem PP zurück
           For Each feat As ViewModel_FeatureAndOperation In VM_FeaturesInPP
             CType(feat.VM_FeaturesToMap.CollectionView_AvailableFeaturesForMapping, ListCollectionView).Refresh()
           Next

@@ -326,7 +326,7 @@ Public Class ClsChangeManagerUpdate
                                 Case Common.ProcessINSFile.ProcessINSFile.ENUM_IMPORT_FROM.INSPECT_FILE
                                     UpdateVA.Update_VA(VM_FeatOrOPR, CSVFeaturesPresenter.UpdateCandidates)
                                 Case Common.ProcessINSFile.ProcessINSFile.ENUM_IMPORT_FROM.BMW_IPP_FILE
-                                    UpdateVA.Update_VA_BMWIpp(VM_FeatOrOPR, CSVFeaturesPresenter.UpdateCandidates)
+                                    UpdateVA.Update_VA_IXVIVANIpp(VM_FeatOrOPR, CSVFeaturesPresenter.UpdateCandidates)
                                 Case Else
                                     PresenterServices.DialogService.ShowError("Module_ChangeManagerUpdate - VM_LocOPR.VM_CSVFeature.CSVFeature.ImportType not supported", ErrMsg)
                             End Select
@@ -814,10 +814,10 @@ Public Class ClsChangeManagerUpdate
             If VM_LocFeature.IsChangeFeature = False AndAlso VM_LocFeature.VM_FeatOrOPR.IsChangeFeature = False Then Exit Sub
             Dim oldVWFeature As ClsVWFeature = LocVWFeatures.FindByFeatureID(VM_LocFeature.CSVFeatureName)
             Dim VM_FeatOrOPR As ViewModel_FeatureAndOperation = VM_LocFeature.VM_FeatOrOPR
-            Dim FeatOrOPRNames As ViewModel_SelAttachedPPNames = VM_FeatOrOPR.VM_CSVFeatures.VM_Funktionsmasse.VM_AttachPPs
+            Dim FeatOrOPRNames As ViewModel_AttachPPs = VM_FeatOrOPR.VM_CSVFeatures.VM_Funktionsmasse.VM_AttachPPs
             Dim LocPCD As PCDLRN.Application = VM_FeatOrOPR.VM_CSVFeatures.VM_AvalonWorkspace.VM_PCD.PCD
             Dim LocCmd20 As PCDLRN.Command = Nothing
-            Dim CmdWrapper As ClsCommandWrapper = TryCast(_Cmd, ClsCommandWrapper)
+            Dim CmdWrapper As ClsCommandWrapper = TryCast(CObj(_Cmd), ClsCommandWrapper)
             If CmdWrapper IsNot Nothing Then
                 LocCmd20 = CmdWrapper
             Else

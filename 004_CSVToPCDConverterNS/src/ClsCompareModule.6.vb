@@ -368,7 +368,7 @@ Partial Public Class ClsCompareModule
                             ' Builds the reason from the collected alignment feature IDs. For
                             ' example, A, B, C gives "<" & A, then ",B,", then "C>", which
                             ' makes "<A,B,C>".
-                            For i = 0 To Offset_idRefs.Count - 1
+                            For i As Integer = 0 To Offset_idRefs.Count - 1
                                 Select Case i
                                     Case 0
                                         RMEAS_Param_Pair.IsChangeOn_ParamValue_Reason = "<" & Offset_idRefs(i)

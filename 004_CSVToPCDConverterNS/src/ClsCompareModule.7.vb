@@ -234,7 +234,7 @@ Partial Public Class ClsCompareModule
 
             End If
 
-            Dim Angle As Double = CSVFeatureViewItem.OPR
+            Dim Angle = CSVFeatureViewItem.OPR
 
         Catch ex As Exception
             ' Flags set before the failure are kept.

@@ -10,6 +10,7 @@ Imports Common.CommonEnumerations
 Imports CSVToPCDConverter_NS.ViewModel.Services
 Imports Common.PCDWrapper
 Imports Common.Math.SOLLETIX
+Imports Common.Math.WAI
 
 Partial Public Class ClsCompareModule
     Implements System.ComponentModel.INotifyPropertyChanged

@@ -116,8 +116,7 @@ Class ClsErstelleMessprogrammPresenter
     ''' </summary>
     Public Async Function ZeigeMessprogrammPane() As Task(Of Boolean)
         Dim Methodname As String = String.Format("{0} - {1}", ConstClassName, "ZeigeMessprogrammPane")
-        ' Stays False if any step throws, and becomes True only after every program is handled.
-        ZeigeMessprogrammPane = False
+        ' False if any step throws (see the end), True only after every program is handled.
         Try
 
             StatusBarPresenter.Hauptaktivität.Text = Localize.Activity.Activity_AnsichtAnzeigen
@@ -156,5 +155,6 @@ Class ClsErstelleMessprogrammPresenter
         Catch ex As Exception
             CustomMessageBox.Show(ex.Message, Methodname, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
         End Try
+        Return False
     End Function
 End Class

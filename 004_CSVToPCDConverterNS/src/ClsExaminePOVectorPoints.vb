@@ -50,7 +50,7 @@ Friend Class ClsExaminePOVectorPoints
 
         ' A token that is already cancelled yields a cancelled task without starting a thread.
         If cancellationToken.IsCancellationRequested Then
-            tcs.SetCanceled(cancellationToken)
+            tcs.TrySetCanceled(cancellationToken)
             Return tcs.Task
         End If
 
@@ -60,7 +60,7 @@ Friend Class ClsExaminePOVectorPoints
                 cancellationToken.ThrowIfCancellationRequested()
                 tcs.SetResult(func())
             Catch ex As OperationCanceledException
-                tcs.SetCanceled(cancellationToken)
+                tcs.TrySetCanceled(cancellationToken)
             Catch ex As Exception
                 tcs.SetException(ex)
             End Try
@@ -107,7 +107,7 @@ Friend Class ClsExaminePOVectorPoints
                 FeatureToExamine.FeatureOrOperation.Operation = Operation
                 If VerifyIf.IsPOPunktNebenRPS(FeatureToExamine.FeatureOrOperation, i_Cmds) Then
                     FeatureToExamine.FeatureOrOperation.IsNebenRPS = True
-                    Dim VectorPointCommandFromPP As ClsCommandWrapper = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, FeatureToExamine.FeatureOrOperation.ID, CSVFeaturesPresenter.VM_CSVSettings.CSVSettings.Firma)
+                    Dim VectorPointCommandFromPP As ClsCommandWrapper = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, FeatureToExamine.FeatureOrOperation.ID, CSVFeaturesPresenter.VM_CSVSettings.CSVSettings.Firma)
                     If VectorPointCommandFromPP IsNot Nothing Then
                         If VerifyIf.IsCommandWrittenInRPSAlignment(VectorPointCommandFromPP) Then
                             FeatureToExamine.FeatureOrOperation.IsNebenRPSInWKSAlignmentLoop = True

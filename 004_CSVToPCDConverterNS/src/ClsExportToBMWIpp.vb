@@ -81,7 +81,7 @@ Public Class ClsExportToBMWIpp
 
       ' Initialize the STA scheduler
       _staScheduler = New StaTaskScheduler(2)
-      _cts = New Threading.CancellationTokenSource()
+      _cts = New System.Threading.CancellationTokenSource()
 
     Catch ex As Exception
       CustomMessageBox.Show(ex.Message, clasNamMeth, MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -91,7 +91,7 @@ Public Class ClsExportToBMWIpp
 
   Private Const ConstClassName$ = "ClsExportToBMWIpp"
   Private _staScheduler As StaTaskScheduler
-  Private _cts As Threading.CancellationTokenSource
+  Private _cts As System.Threading.CancellationTokenSource
   Private TimeItTakes As ClsTimeItTakes
   Private DateAndTimeAtStart As Date
 

@@ -95,7 +95,7 @@ Public Class ClsExportToCoreView
          Me.i_AsyncWorker.WorkerReportsProgress = True
 
 
-         Dim SaveDialog As New SaveFileDialog
+         Dim SaveDialog As New Windows.Forms.SaveFileDialog
          Dim directoryPath As String = My.Settings.sLastSelectedCoreViewExportFile
          If directoryPath = String.Empty Then directoryPath = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
 
@@ -124,7 +124,7 @@ Public Class ClsExportToCoreView
 
          End With
 
-         Dim ResultDialog As DialogResult = SaveDialog.ShowDialog
+         Dim ResultDialog As Windows.Forms.DialogResult = SaveDialog.ShowDialog
 
          ' Results other than Cancel and OK do nothing.
          If ResultDialog = Windows.Forms.DialogResult.Cancel Then Return

@@ -207,7 +207,7 @@ Public Class ClsExportToFumFile
                                                        ' zero.
                                                        count = CInt((YetAnalyzed / CountAll) * 100)
 
-                                                       progress.Report(count)
+                                                       CType(progress, IProgress(Of Integer)).Report(count)
 
                                                        'wo fing es an = Texte, Kommentare, Sonderzeichen
                                                        Dim stringAnfang As String = "&&"

@@ -510,7 +510,7 @@ Public Class ClsExportToIP
                                 If oFeature.J Is Nothing Then oFeature.J = "0"
                                 If oFeature.K Is Nothing Then oFeature.K = "0"
 
-                                Dim strFeatureNameParts() As String = oFeature.CSVFeatureName.Split(separator:="#"c)
+                                Dim strFeatureNameParts() As String = oFeature.CSVFeatureName.Split("#"c)
                                 Dim oIPlanNew1 As New Common.ProcessINSFile.EMSIPlanFeatPOINT(strTEXT:=oFeature.CSVFeatureName,
                                                                                               strX:=oFeature.X,
                                                                                               strY:=oFeature.Y,
@@ -556,7 +556,7 @@ Public Class ClsExportToIP
                             ' Circles and planar standard parts share this command. Var1 is the
                             ' diameter.
                             Case OBTYPE.CIRCLE, OBTYPE.GENERIC_NORMTEIL
-                                Dim strFeatureNameParts() As String = oFeature.CSVFeatureName.Split(separator:="#"c)
+                                Dim strFeatureNameParts() As String = oFeature.CSVFeatureName.Split("#"c)
 
                                 Dim oIPlanNew1 As New Common.ProcessINSFile.EMSIPlanFeatCIRCLE(strTEXT:=oFeature.CSVFeatureName,
                                                                                                strX:=oFeature.X,

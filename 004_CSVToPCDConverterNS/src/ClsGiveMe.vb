@@ -160,7 +160,7 @@ Public Class ClsGiveMe
       ' Example: "A;STANDARTPART[ABC];B" gives the segment "STANDARTPART[ABC]". Splitting
       ' "[ABC]" on the brackets gives "", "ABC" and "", so the result is ABC. Two matching
       ' segments or two non-empty parts throw, and String.Empty is returned.
-      Dim sValues() As String = sFeatureComment.Split(";")
+      Dim sValues() As String = sFeatureComment.Split(";"c)
       Dim sValueContainedNormteil As String = (From x In sValues Where x.Contains("STANDARTPART")).SingleOrDefault
       If (sValueContainedNormteil IsNot Nothing) Then
         Dim arrValues() As String = sValueContainedNormteil.Replace("STANDARTPART", "").Split("["c, "]"c)
@@ -183,7 +183,7 @@ Public Class ClsGiveMe
     Try
       Dim _Features As ViewModel_CSVFeatures = VM_FeatureAndOPR.VM_FeaturesAndOperationsInExecutionOrder.VM_CSVFeatures
       ' Delegates the search, passing the company from the CSV settings.
-      IcmdResult = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(Cmds, VM_FeatureAndOPR.ID, _Features.VM_CSVSettings.CSVSettings.Firma)
+      IcmdResult = CType(Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(Cmds, VM_FeatureAndOPR.ID, _Features.VM_CSVSettings.CSVSettings.Firma), Command)
     Catch ex As Exception
       sMethodName = $"{sMethodName} : {VM_FeatureAndOPR?.ID}"
       DialogService.ShowError(ex.Message, sMethodName)

@@ -105,7 +105,7 @@ Partial Public Class ClsImportCSV
                     Dim progress As New Progress(Of ClsStatusBarInfo)(AddressOf ApplyStatusBarUpdate)
 
                     ' Report initial status
-                    progress.Report(New ClsStatusBarInfo(0, True, True) With {
+                    CType(progress, IProgress(Of ClsStatusBarInfo)).Report(New ClsStatusBarInfo(0, True, True) With {
                                     .Message = CSVFeaturesPresenter.Localize.Activity.Activity_LeseMessprogramme
                                     })
 

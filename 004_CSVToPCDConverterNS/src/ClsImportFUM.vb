@@ -89,7 +89,7 @@ Friend Class ClsImportFUM
             Dim TemplateNr As String = String.Empty
             Dim TemplateDescription As String = String.Empty
 
-            For Each str In listStr
+            For Each str As String In listStr
                 tempStr = str
                 If Not String.IsNullOrEmpty(str) Then
                     If str.StartsWith(SchlüsselWortModul) Then

@@ -213,7 +213,7 @@ Public Class ClsImportIXVIVANIppFileFromComment
                             strClassName = strClassName.Trim
                             If strClassName.Length > 0 Then
                                 strClassName = strClassName.Substring(0, strClassName.Length - 1)
-                                Diagnostics.Trace.WriteLine(strClassName)
+                                System.Diagnostics.Trace.WriteLine(strClassName)
                                 If String.Equals(strWindowText, "PC-DMIS") OrElse strWindowText.Contains("XYZ") Then
                                     Click_ButtonsInDialog(pCommandWindowHandle)
 

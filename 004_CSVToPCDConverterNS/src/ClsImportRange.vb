@@ -225,7 +225,7 @@ Friend Class ClsImportRange
                             If matches(0).Index = 0 Then
 
                                 ' dann sind wir in der ersten Spalte mit dem Funktionsmaß
-                                VM_Fum = New ViewModel_Funktionsmass(VM_Funktionsmasse:=CSVFeaturesPresenter.VM_Funktionsmasse)
+                                VM_Fum = New ViewModel_Funktionsmass(_FunktionsmassePresenter:=CSVFeaturesPresenter.VM_Funktionsmasse)
                                 VM_Fum.Slide = i_slide
                                 ' Added before LfdNr is set, so LfdNr is the 1-based position:
                                 ' the third characteristic gets 3.
@@ -247,9 +247,9 @@ Friend Class ClsImportRange
                                     Dim VM_Punkt As ViewModel_CSVFeature = CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.Find_VM_CSVFeature_ById(CurStr)
                                     If VM_Punkt Is Nothing Then
                                         Dim CSVFeature As New ClsCSVFeature With {.CSVFeatureName = CurStr}
-                                        VM_Punkt = New ViewModel_CSVFeature(ref_CSVFeature:=CSVFeature)
+                                        VM_Punkt = New ViewModel_CSVFeature(CSVFeature:=CSVFeature)
                                     End If
-                                    VM_Fum.Messpunkte.Add(Ref_ViewModel_CSVFeature:=VM_Punkt, Ref_VM_Funktionsmass:=VM_Fum)
+                                    VM_Fum.Messpunkte.Add(Item:=VM_Punkt, VM_Funktionsmass:=VM_Fum)
 
                                 Next
 
@@ -318,17 +318,17 @@ Friend Class ClsImportRange
 
                                                 If .Messpunkte.Count = 0 Then
                                                     Dim CSVFeature As New ClsCSVFeature
-                                                    Dim VM_Punkt As New ViewModel_CSVFeature(ref_CSVFeature:=CSVFeature) With {.IsSelectableByUser = True}
-                                                    .Messpunkte.Add(Ref_ViewModel_CSVFeature:=VM_Punkt, Ref_VM_Funktionsmass:=VM_Fum)
+                                                    Dim VM_Punkt As New ViewModel_CSVFeature(CSVFeature:=CSVFeature) With {.IsSelectableByUser = True}
+                                                    .Messpunkte.Add(Item:=VM_Punkt, VM_Funktionsmass:=VM_Fum)
                                                     CSVFeature = New ClsCSVFeature
-                                                    VM_Punkt = New ViewModel_CSVFeature(ref_CSVFeature:=CSVFeature) With {.IsSelectableByUser = True}
-                                                    .Messpunkte.Add(Ref_ViewModel_CSVFeature:=VM_Punkt, Ref_VM_Funktionsmass:=VM_Fum)
+                                                    VM_Punkt = New ViewModel_CSVFeature(CSVFeature:=CSVFeature) With {.IsSelectableByUser = True}
+                                                    .Messpunkte.Add(Item:=VM_Punkt, VM_Funktionsmass:=VM_Fum)
                                                 End If
 
                                                 If .Messpunkte.Count = 1 Then
                                                     Dim CSVFeature = New ClsCSVFeature
-                                                    Dim VM_Punkt = New ViewModel_CSVFeature(ref_CSVFeature:=CSVFeature) With {.IsSelectableByUser = True}
-                                                    .Messpunkte.Add(Ref_ViewModel_CSVFeature:=VM_Punkt, Ref_VM_Funktionsmass:=VM_Fum)
+                                                    Dim VM_Punkt = New ViewModel_CSVFeature(CSVFeature:=CSVFeature) With {.IsSelectableByUser = True}
+                                                    .Messpunkte.Add(Item:=VM_Punkt, VM_Funktionsmass:=VM_Fum)
                                                 End If
 
                                             Case ENUM_MERKMALART.DISTANZMAX, ENUM_MERKMALART.DISTANZMIN
@@ -345,7 +345,7 @@ Friend Class ClsImportRange
                                                     Dim VM1 As ViewModel_CSVFeature = .Messpunkte(idx)
                                                     Dim VM2 As ViewModel_CSVFeature = .Messpunkte(idx + 1)
 
-                                                    .VM_Distanzen.Add(New ViewModel_Distanz(Ref_VM_Funktionsmaß:=VM_Fum, sID:=nr))
+                                                    .VM_Distanzen.Add(New ViewModel_Distanz(VM_Funktionsmass:=VM_Fum, ID:=nr))
 
                                                 Next
 
@@ -772,7 +772,7 @@ Friend Class ClsImportRange
                     Dim strCell As String = lstLine(j)
 
                     If Not String.IsNullOrEmpty(strCell) Then
-                        Dim ToleranzAusrichtung As New ViewModel_Toleranzausrichtung(VM_Funktionsmass:=VM_Fum)
+                        Dim ToleranzAusrichtung As New ViewModel_Toleranzausrichtung(ViewModel_Funktionsmass:=VM_Fum)
                         ToleranzAusrichtung.Ausrichtung = Get_Ausrichtung(strCell)
                         VM_ToleranzAusrichtung.Add(ToleranzAusrichtung)
                     End If

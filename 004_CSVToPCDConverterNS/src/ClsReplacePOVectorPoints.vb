@@ -168,7 +168,7 @@ Public Class ClsReplacePOVectorPoints
 
             ' Position the cursor above the first PO vector point
             Dim VectorPointCmd As ClsCommandWrapper
-            VectorPointCmd = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, MarkedFeatAndOprList.Item(0).ID, Company)
+            VectorPointCmd = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, MarkedFeatAndOprList.Item(0).ID, Company)
             If VectorPointCmd IsNot Nothing AndAlso VectorPointCmd.Command IsNot Nothing Then
                 ' The cursor is placed above the first marked PO point, so the alignment commands
                 ' written next land before all replaced features. MarkedFeatAndOprList is
@@ -329,7 +329,7 @@ Public Class ClsReplacePOVectorPoints
                     CSVFeature.IsInReplaceByFeatureMode = True
                     ' Set IsRPS property for the CSVFeature
                     Dim RPSAlignmentFeature As ProcessINSFile.o321AlignmentFeature = Nothing
-                    Dim RPSPCmdWrapper As ClsCommandWrapper = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, CSVFeature.CSVFeatureName, CSVFeature.CSVSettings.Firma)
+                    Dim RPSPCmdWrapper As ClsCommandWrapper = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, CSVFeature.CSVFeatureName, CSVFeature.CSVSettings.Firma)
                     If Cls321AL IsNot Nothing AndAlso RPSPCmdWrapper IsNot Nothing Then RPSAlignmentFeature = Cls321AL.FindFeatureIn321AlignmentByName(RPSPCmdWrapper.ID, Cls321AL.FeaturesIn321Alignment)
                     If RPSAlignmentFeature IsNot Nothing Then
                         CSVFeature.IsRPS = True
@@ -351,7 +351,7 @@ Public Class ClsReplacePOVectorPoints
                                 ' Measured as feature in alignment loop
                                 If CSVFeature.IsNebenRPS = True Then
                                     Dim RPSPCmdWrapper2 As ClsCommandWrapper
-                                    RPSPCmdWrapper2 = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, CSVFeature.CSVFeatureName, CSVFeature.CSVSettings.Firma)
+                                    RPSPCmdWrapper2 = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, CSVFeature.CSVFeatureName, CSVFeature.CSVSettings.Firma)
                                     CSVFeature.IsNebenRPSInWKSAlignmentLoop = VerifyIf.IsFeatureInAlignmentLoop(RPSPCmdWrapper2.Command, "WKS")
                                 End If
                         End Select
@@ -404,13 +404,13 @@ Public Class ClsReplacePOVectorPoints
                 If tmpCmd_AlignmentLoop_O IsNot Nothing Then tmpCmd_AlignmentLoop_O.Remove()
                 If tmpCmd_ResatrAlignment_HO IsNot Nothing Then tmpCmd_ResatrAlignment_HO.Remove()
 
-                cmd = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, Company)
+                cmd = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, Company)
                 If cmd IsNot Nothing Then cmd.Uid.Remove()
                 If tmpCmd_RecallAlignment_S IsNot Nothing Then tmpCmd_RecallAlignment_S.Remove()
 
                 ' The same item ID now resolves to the new feature command. Its index, UID and
                 ' wrapper are cached, and the old PO wrapper is dropped.
-                Dim FeatureCmd As ClsCommandWrapper = ClsGiveMe.FeatureCommandFromPP(i_Cmds, item.ID)
+                Dim FeatureCmd As ClsCommandWrapper = Common.PCDWrapper.SharedClasses.ClsGiveMe.FeatureCommandFromPP(i_Cmds, item.ID)
                 If FeatureCmd IsNot Nothing Then
                     item.IndexInPP = FeatureCmd.Uid.IndexInPP
                     item.UidPCDCmd = FeatureCmd.Uid

@@ -74,7 +74,7 @@ Public Class ClsReplacePOVectorPointsForALGCommand
 
         ' The cursor goes behind the first placeholder, so the WKS alignment saved below lands
         ' right after it.
-        wcmdPOPunkt = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, orderedAlignmentFeatAndOprList.Item(0).ID, cBMWSymbol)
+        wcmdPOPunkt = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, orderedAlignmentFeatAndOprList.Item(0).ID, cBMWSymbol)
         If wcmdPOPunkt IsNot Nothing Then
             i_Cmd = wcmdPOPunkt.Uid.FindCommandAndPositionCursorBehindIt
         End If
@@ -117,7 +117,7 @@ Public Class ClsReplacePOVectorPointsForALGCommand
             Dim writePCDCommandsFromCSVFeature As ClsWritePCDCommandsFromCSVFeature = New ClsWritePCDCommandsFromCSVFeature(cmdPOPunkt, Nothing)
             ' Every listed feature must still have its placeholder. A missing one aborts the whole
             ' run with the feature ID in the message.
-            wcmdPOPunkt = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, VM_Feature.ID, cBMWSymbol)
+            wcmdPOPunkt = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, VM_Feature.ID, cBMWSymbol)
 
             If wcmdPOPunkt Is Nothing Then Throw New System.Exception($"wcmdPOPunkt Is Nothing - {VM_Feature.ID}")
 
@@ -288,7 +288,7 @@ Public Class ClsReplacePOVectorPointsForALGCommand
             If wcmdArmAssignmentAbove IsNot Nothing Then wcmdArmAssignmentAbove.Uid.Remove()
             If wcmdArmAssignmentUnten IsNot Nothing Then wcmdArmAssignmentUnten.Uid.Remove()
 
-            wcmdPOPunkt = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, VM_Feature.ID, cBMWSymbol)
+            wcmdPOPunkt = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, VM_Feature.ID, cBMWSymbol)
 
             If wcmdPOPunkt IsNot Nothing Then wcmdPOPunkt.Uid.Remove()
 

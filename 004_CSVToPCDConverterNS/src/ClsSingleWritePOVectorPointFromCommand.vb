@@ -16,6 +16,7 @@ Imports CommunityToolkit.Mvvm.Messaging
 Imports CSVConverter.Common
 Imports CSVConverter.Viewmodel.Base
 Imports PCDLRN
+Imports FieldTypes = PCDLRN.ENUM_FIELD_TYPES
 
 ''' <summary>
 ''' Writes the marked features of the active inspection plan as PO vector points into the active
@@ -476,7 +477,7 @@ Public Class ClsSingleWritePOVectorPointFromCommand
 
                         ' Offset points are written only for a vector alignment of a vector point.
                         Select Case ALIGNMENTTYPE
-                            Case ViewModel.ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.VectorAlignmentOfAVectorPoint
+                            Case ViewModel.ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.VECTORBESTFIT
                                 Write_ConstOffsetPoint(LocCSVFeature, i_Cmd, Anzahl)
                         End Select
 

@@ -18,6 +18,7 @@ Imports Common.WriteToPCD.WriteFeaturesToPP
 Imports Common.WriteToPCD.WriteToPP
 Imports Common.ProcessThePPCommands.ProcessThePPCommands
 Imports PCDLRN
+Imports PCDmis = PCDLRN
 
 
 

@@ -372,7 +372,7 @@ Partial Public Class ClsUpdate
 
                   If .DIMENSION_START_LOCATION Is Nothing OrElse Not .DIMENSION_START_LOCATION.ID.StartsWith("ESP") Then '#3577 this means the DIMENSION_LOCATIONCommand is OWN DIMENSION_LOCATIONCommand may be not from Espacio-Export
 
-                    Dim FertigeAchseMarkieren As ViewModel.IIppDmsFeatureView = VM_CSVFeature.VM_FeatOrOPR.IppDmsFeatureView
+                    Dim FertigeAchseMarkieren As ViewModel.ClsIppDMSFeaturePresenter = VM_CSVFeature.VM_FeatOrOPR.IppDmsFeatureView
 
                     Dim QCSinglesView = If(FertigeAchseMarkieren Is Nothing, Nothing, FertigeAchseMarkieren.QCSinglesView)
 

@@ -20,6 +20,7 @@ Imports PCDLRN
 Imports SOLLETIX.Helper
 Imports Common.ProcessThePPCommands
 Imports Common.Math
+Imports Common.Math.WAI
 Imports SOLLETIX.Enumerations
 
 Partial Public Class ClsUpdate
@@ -388,8 +389,8 @@ Partial Public Class ClsUpdate
             'Dimension ID Update
             Update_DimensionIDLanromex(VM_CSVFeature)
             'Fehlendes Labelfeld für BMW
-            Update_MissingFeatureLabelForBMW(VM_CSVFeature)
-            Update_MissingFeatureCommentsForBMW(VM_CSVFeature)
+            Update_MissingFeatureLabelForIXVIVAN(VM_CSVFeature)
+            Update_MissingFeatureCommentsForIXVIVAN(VM_CSVFeature)
             Update_MissingReferencePlanes(VM_CSVFeature)
 
             ' The comparison runs last, so it sees the program state after every update step.

@@ -2,6 +2,7 @@ Imports CSVToPCDConverter_NS.ClsCSVImportExport
 Imports CSVToPCDConverter_NS.CSVNames
 Imports CSVToPCDConverter_NS.ViewModel
 Imports Common.ProcessThePPCommands
+Imports Common.ProcessThePPCommands.ProcessThePPCommands
 Imports Common.PCDWrapper
 Imports Common.Math
 Imports Common.CommonEnumerations

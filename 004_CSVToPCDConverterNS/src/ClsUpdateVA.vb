@@ -267,7 +267,7 @@ Public Class ClsUpdateVA
                     ppCommands.InsertionPointAfter(ExistingDimensionCommand)
                 End If
 
-                Dim CSVImportType As CSVImportTypeEnum = VM_CSVFeat.CSVFeature.ImportType
+                Dim CSVImportType As ENUM_IMPORT_FROM = VM_CSVFeat.CSVFeature.ImportType
                 ' The compare runs after all inserts, so the newly registered commands take part
                 ' in it.
                 ChangeManagerCompare.Compare_VA_Feature(VM_FeatOrOPR, LocVWFeatures)

@@ -277,19 +277,19 @@ Public Class ClsVerifyAll
                     timing.Step5a_Sub2_Detail2_CreateInitialWrapper = step5aTiming.Item5
                     timing.Step5a_Sub2_Detail3_WrapperReuse = step5aTiming.Item6
                     timing.Step5a_Sub2_Detail4_FindByUniqueID = step5aTiming.Item7
-                    timing.Step5a_Sub2_Detail5_CSVPreparation = step5aTiming.Rest.Item1
-                    timing.Step5a_Sub2_Detail6_VectorCalculation = step5aTiming.Rest.Item2
-                    timing.Step5a_Sub2_Detail7_VerifyIfVectorIsFlipped = step5aTiming.Rest.Item3
-                    timing.Step5a_Sub2_WrapperCount = step5aTiming.Rest.Item4
+                    timing.Step5a_Sub2_Detail5_CSVPreparation = step5aTiming.Item8.Item1
+                    timing.Step5a_Sub2_Detail6_VectorCalculation = step5aTiming.Item8.Item2
+                    timing.Step5a_Sub2_Detail7_VerifyIfVectorIsFlipped = step5aTiming.Item8.Item3
+                    timing.Step5a_Sub2_WrapperCount = step5aTiming.Item8.Item4
                     ' Neu verifzierte Sub-Details
-                    timing.Step5a_Sub2_Detail2a_UidPCDCmd = step5aTiming.Rest.Item5
-                    timing.Step5a_Sub2_Detail2b_IndexInPP = step5aTiming.Rest.Item6
-                    timing.Step5a_Sub2_Detail2c_UpdateIsPresentStatus = step5aTiming.Rest.Item7
-                    timing.Step5a_Sub2_Detail2d_VWFeature = step5aTiming.Rest.Rest.Item1
-                    timing.Step5a_Sub2_Detail6a_CheckPOComment = step5aTiming.Rest.Rest.Item2
-                    timing.Step5a_Sub2_Detail6b_ReadTheoVector = step5aTiming.Rest.Rest.Item3
-                    timing.Step5a_Sub2_Detail7a_VerifyFlip = step5aTiming.Rest.Rest.Item4
-                    timing.Step5a_Sub2_Detail7b_FindIsFlippedLabel = step5aTiming.Rest.Rest.Item5
+                    timing.Step5a_Sub2_Detail2a_UidPCDCmd = step5aTiming.Item8.Item5
+                    timing.Step5a_Sub2_Detail2b_IndexInPP = step5aTiming.Item8.Item6
+                    timing.Step5a_Sub2_Detail2c_UpdateIsPresentStatus = step5aTiming.Item8.Item7
+                    timing.Step5a_Sub2_Detail2d_VWFeature = step5aTiming.Item8.Item8.Item1
+                    timing.Step5a_Sub2_Detail6a_CheckPOComment = step5aTiming.Item8.Item8.Item2
+                    timing.Step5a_Sub2_Detail6b_ReadTheoVector = step5aTiming.Item8.Item8.Item3
+                    timing.Step5a_Sub2_Detail7a_VerifyFlip = step5aTiming.Item8.Item8.Item4
+                    timing.Step5a_Sub2_Detail7b_FindIsFlippedLabel = step5aTiming.Item8.Item8.Item5
 
                     ' Step 5b: Check if feature is written partially
                     stepSw.Restart()

@@ -71,7 +71,7 @@ Friend Class ClsVerifyFunktionsmasse
             Dim attachpp As ViewModel_AttachPP = Nothing
 
             ' attachpp is added only when a command with the dimension's ID was found.
-            Dim cmd As ViewModel_PCDCommand = CSVFeaturesPresenter.VM_Funktionsmasse.VM_AttachPPs.Find_CmdByID_InAllAttachedPPs(Item.ID, i_PCD, attachpp)
+            Dim cmd As PCDLRN.Command = CSVFeaturesPresenter.VM_Funktionsmasse.VM_AttachPPs.Find_CmdByID_InAllAttachedPPs(Item.ID, i_PCD, attachpp)
 
             If cmd IsNot Nothing Then
                 Item.IsAlreadyPresentInPP = True
@@ -266,7 +266,7 @@ Friend Class ClsVerifyFunktionsmasse
 
                 ' The Progress object is created here, outside Task.Run, so each report is
                 ' posted to the synchronization context current at this point.
-                Dim ProgressIndicator As New Progress(Of ClsStatusBarInfo)(Sub(info)
+                Dim ProgressIndicator As IProgress(Of ClsStatusBarInfo) = New Progress(Of ClsStatusBarInfo)(Sub(info)
                                                                                StatusBarPresenter.Hauptaktivität.Text = info.Message
                                                                                ' AnyKindOfObject carries the percentage as a whole
                                                                                ' number from 0 to 100.

@@ -1640,7 +1640,7 @@ ExitValidate_RMEASReferences:
 
             Dim CSVSettings As oCSVSettings = VM_CSVFeatures.CSVFeatures.CSVSettings
 
-            Dim collectionView As System.Windows.Data.ListCollectionView = VM_CSVFeatures.VM_FeaturesAndOperationsInExecutionOrder.MarkedItems
+            Dim collectionView As Common.MTObservableCollection.MTObservableCollection(Of ViewModel_FeatureAndOperation) = VM_CSVFeatures.VM_FeaturesAndOperationsInExecutionOrder.MarkedItems
             Dim MarkedFeaturesCollection As Object = Nothing
 
             Select Case Operation
@@ -1670,7 +1670,7 @@ ExitValidate_RMEASReferences:
                         ' For these operations each feature must already have a vector point
                         ' command in the program. Features without one are skipped and get none of
                         ' the checks below.
-                        Dim wCmdPOPunkt As ClsCommandWrapper = ClsGiveMe.VectorPointCommandFromPP(cmds, feature.Id, Firma)
+                        Dim wCmdPOPunkt As ClsCommandWrapper = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(cmds, feature.Id, Firma)
 
                         If wCmdPOPunkt Is Nothing Then
                             Continue For

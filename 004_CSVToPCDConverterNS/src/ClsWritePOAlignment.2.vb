@@ -501,21 +501,21 @@ Partial Public Class ClsWritePOAlignment
             For Each tmp_Feat In LevelFeatures
                 ' Features are looked up in the program by ID. Those not found are left out of
                 ' the role without any message.
-                cmdFeature = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, tmp_Feat.ID, myHexagon_OrSigma)
+                cmdFeature = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, tmp_Feat.ID, myHexagon_OrSigma)
                 If cmdFeature IsNot Nothing Then
                     AlignmentCmd.AddLevelFeat(cmdFeature.ID)
                 End If
             Next
 
             For Each tmp_Feat In RotateFeatures
-                cmdFeature = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, tmp_Feat.ID, myHexagon_OrSigma)
+                cmdFeature = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, tmp_Feat.ID, myHexagon_OrSigma)
                 If cmdFeature IsNot Nothing Then
                     AlignmentCmd.AddRotateFeat(cmdFeature.ID)
                 End If
             Next
 
             For Each tmp_Feat In OriginFeatures
-                cmdFeature = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, tmp_Feat.ID, myHexagon_OrSigma)
+                cmdFeature = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, tmp_Feat.ID, myHexagon_OrSigma)
                 If cmdFeature IsNot Nothing Then
                     AlignmentCmd.AddOriginFeat(cmdFeature.ID)
                 End If

@@ -349,7 +349,7 @@ Partial Public Class ClsWritePOAlignment
                                 '12.11.2024
                                 Write_RPSAlignmentCommandEx(currentCmd, ArmAssignment, Kommandos_Write_RPSAlignmentCommandEx)
 
-                            Case ENUM_ALIGNMENTTYPE.VECTOR_PLANE
+                            Case ENUM_ALIGNMENTTYPE.VECTORBESTFIT
                                 Write_VectorBestfitAlignmentCommandEx(currentCmd)
 
                         End Select

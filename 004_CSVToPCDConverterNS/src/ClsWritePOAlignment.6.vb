@@ -197,7 +197,7 @@ Partial Public Class ClsWritePOAlignment
             New ViewModel_FeaturesAndOperationsInExecutionOrder(NebenNebenRPS_AlnFeatures, CSVFeaturesPresenter, ENUM_OPERATION.MLPSHBestFit, False)
 
         '' Schwerachse
-        If i_VM_AlignmentFeatures.AlignmentType = AlignmentTypes.UserDefinedTrafo Then
+        If i_VM_AlignmentFeatures.AlignmentType = CSVConverter.Common.Enumerations.ENUM_ALIGNMENTTYPES.Iterativ Then
             With cmds
                 .InsertionPointAfter(cmd)
                 cmd = .Add(CType(195, OBTYPE), True)
@@ -354,7 +354,7 @@ Partial Public Class ClsWritePOAlignment
         Dim comCmd As PCDLRN.Comment = cmd.CommentCommand
         With comCmd
             .CommentType = CType(0, ENUM_PCD_COMMENT_TYPES)
-            Dim Language As LANGUAGE = CSVFeatures.CSVSettings.SelectedLanguage
+            Dim Language As String = CSVFeatures.CSVSettings.SelectedLanguage
             ' The comment text is looked up by key in the localization service rather than
             ' built here.
             Dim str As String = s_localizationService.GetString("Comment_FehlerInRPSAusrichtung")

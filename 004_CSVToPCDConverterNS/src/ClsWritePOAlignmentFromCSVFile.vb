@@ -178,7 +178,7 @@ Public Class ClsWritePOAlignmentFromCSVFile
             End If
 
             Select Case ALGCommandView.AlignmentType
-                Case ENUM_ALIGNMENT_FROMCSVFILE_TYPE.NEINEVEKTOR321_WITHHOLES, ENUM_ALIGNMENT_FROMCSVFILE_TYPE.NEINEVEKTOR321_WITHKDES
+                Case ENUM_ALIGNMENT_FROMCSVFILE_TYPE.RPS, ENUM_ALIGNMENT_FROMCSVFILE_TYPE.DREI_ZWEI_EINS
                     Dim NWKS_Holes = PFM_WKS_COL_FM_CSV.Where(Function(x) x.FeatureAndOprView.IsHole).Select(Function(x) x.FeatureAndOprView).ToList()
                     Dim NWKS_KDE = PFM_WKS_COL_FM_CSV.Where(Function(x) x.FeatureAndOprView.IsHole = False).Select(Function(x) x.FeatureAndOprView).ToList()
                     Dim DMIS_Holes_WKS = New ICSVFeatures(NWKS_Holes.Select(Function(x) x.FeatureOrOperation).ToList())
@@ -205,7 +205,7 @@ Public Class ClsWritePOAlignmentFromCSVFile
                     ' all vector points, which it references by ID.
                     Cmd = ALGCommandView.Label.UidLabel_ALG_Done.FindCommandAndPositionCursorAboveIt
                     Select Case ALGCommandView.AlignmentType
-                        Case ENUM_ALIGNMENT_FROMCSVFILE_TYPE.NEINEVEKTOR321_WITHHOLES, ENUM_ALIGNMENT_FROMCSVFILE_TYPE.NEINEVEKTOR321_WITHKDES
+                        Case ENUM_ALIGNMENT_FROMCSVFILE_TYPE.RPS, ENUM_ALIGNMENT_FROMCSVFILE_TYPE.DREI_ZWEI_EINS
                             ALGCommandView.Write_RPSAlignmentCommandEx(Cmd)
                     End Select
 
@@ -631,7 +631,7 @@ Public Class ClsWritePOAlignmentFromCSVFile
             Dim WKS_CSVFeature As ClsCommandWrapper = Nothing
 
             For Each item In RPS_X_AlnFeatures
-                WKS_CSVFeature = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, firma)
+                WKS_CSVFeature = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, firma)
 
                 If WKS_CSVFeature IsNot Nothing Then
                     AlignCmnd.AddLevelFeat(WKS_CSVFeature.ID)
@@ -639,14 +639,14 @@ Public Class ClsWritePOAlignmentFromCSVFile
             Next
 
             For Each item In RPS_NebenX_AlnFeatures
-                WKS_CSVFeature = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, firma)
+                WKS_CSVFeature = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, firma)
                 If WKS_CSVFeature IsNot Nothing Then
                     AlignCmnd.AddRotateFeat(WKS_CSVFeature.ID)
                 End If
             Next
 
             For Each item In RPS_NebenNebenX_AlnFeatures
-                WKS_CSVFeature = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, firma)
+                WKS_CSVFeature = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, firma)
                 If WKS_CSVFeature IsNot Nothing Then
                     AlignCmnd.AddOriginFeat(WKS_CSVFeature.ID)
                 End If
@@ -812,7 +812,7 @@ Public Class ClsWritePOAlignmentFromCSVFile
                         Cmds.InsertionPointAfter(cmd)
                         'nächster Command
                         cmd = Cmds.Add(PCDLRN.OBTYPE.OBTYPE_ASSIGNMENT, True)
-                        Dim AssignmentVarName = String.Concat("ISINTOL_", item.CSVFeature.ID.AsSpan(15))
+                        Dim AssignmentVarName = String.Concat("ISINTOL_", item.CSVFeature.ID.Substring(15))
                         With cmd.FlowControlCommand
                             .SetLeftSideOfAssignment(AssignmentVarName)
                             .SetRightSideOfAssignment($"IF({item.ID}.{item_}.OUTTOL,0,1)")
@@ -1021,7 +1021,7 @@ Public Class ClsWritePOAlignmentFromCSVFile
                 ' Each feature is looked up in the part program by ID and company setting. A
                 ' feature that is not found is skipped without a message, so the alignment can end
                 ' up with fewer level, rotate or origin features than the counts above suggest.
-                WKS_CSVFeature = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, Firm_CSVFeatures)
+                WKS_CSVFeature = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, Firm_CSVFeatures)
 
                 If WKS_CSVFeature IsNot Nothing Then
                     AlignCmnd.AddLevelFeat(WKS_CSVFeature.ID)
@@ -1030,14 +1030,14 @@ Public Class ClsWritePOAlignmentFromCSVFile
 
             For Each item In RPS_NebenX_AlnFeatures
 
-                WKS_CSVFeature = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, Firm_CSVFeatures)
+                WKS_CSVFeature = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, Firm_CSVFeatures)
                 If WKS_CSVFeature IsNot Nothing Then
                     AlignCmnd.AddRotateFeat(WKS_CSVFeature.ID)
                 End If
             Next
 
             For Each item In RPS_NebenNebenX_AlnFeatures
-                WKS_CSVFeature = ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, Firm_CSVFeatures)
+                WKS_CSVFeature = Common.PCDWrapper.SharedClasses.ClsGiveMe.VectorPointCommandFromPP(i_Cmds, item.ID, Firm_CSVFeatures)
                 If WKS_CSVFeature IsNot Nothing Then
                     AlignCmnd.AddOriginFeat(WKS_CSVFeature.ID)
                 End If
@@ -1212,10 +1212,10 @@ Public Class ClsWritePOAlignmentFromCSVFile
                         cmd = Cmds.Add(PCDLRN.OBTYPE.OBTYPE_ASSIGNMENT, True)
                         ' The variable name keeps the feature ID from character 15 onward. For
                         ' example, a 20-character ID gives ISINTOL_ followed by its last 5
-                        ' characters. An ID shorter than 15 characters makes AsSpan throw, and the
+                        ' characters. An ID shorter than 15 characters makes Substring throw, and the
                         ' catch below turns that into a dialog. Two IDs that share their tail end
                         ' up with the same variable name.
-                        Dim AssignmentVarName = String.Concat("ISINTOL_", item.CSVFeature.ID.AsSpan(15))
+                        Dim AssignmentVarName = String.Concat("ISINTOL_", item.CSVFeature.ID.Substring(15))
                         With cmd.FlowControlCommand
                             .SetLeftSideOfAssignment(AssignmentVarName)
                             ' IF(...OUTTOL,0,1) stores 1 when the RT axis is in tolerance and 0

@@ -1045,11 +1045,11 @@ Public Class ClsWritePOVectorPoints
                                     Call ViewModel.Services.PresenterServices.PumpEvents()
                                 End If
 
-                                ' For a ConstOffset alignment, an extra offset point follows each
+                                ' For a vector best-fit alignment, an extra offset point follows each
                                 ' written feature. The running marked count becomes its index, so
                                 ' the third marked feature gets a suffix such as "_Z3".
                                 Select Case ALIGNMENTTYPE
-                                    Case ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.ConstOffset
+                                    Case ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.VECTORBESTFIT
                                         Write_ConstOffsetPoint(CSVFeature, i_Cmd, iMarkedVM_FeatAndOPR)
                                 End Select
                                 ' When only Einstellpunkte are written, each written entry is

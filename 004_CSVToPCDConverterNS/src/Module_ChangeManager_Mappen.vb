@@ -101,7 +101,7 @@ Module Module_ChangeManager_Mappen
                     ' Features that are marked but not fully mapped still advance the counter but
                     ' are left unchanged in the part program.
                     If VM_Feature_PP.IsMappedFully Then
-                        Dim VM_MappedFeature As ViewModel_MappedFeature = VM_Feature_PP.VM_MappedFeature
+                        Dim VM_MappedFeature As ViewModel_FeatureToMap = VM_Feature_PP.VM_MappedFeature
                         Dim VM_CSV_Feature As ViewModel_FeatureAndOperation = VM_MappedFeature.VM_Feature
                         Dim v As Integer
                         If groupCmd IsNot Nothing Then

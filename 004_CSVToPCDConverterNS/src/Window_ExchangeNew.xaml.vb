@@ -15,7 +15,7 @@ Public Class Window_ExchangeNew
 
         Try
 
-            Dim lstNeededStandardParts As List(Of ViewModel_StandardPart) = _AssignExistingStandardPartViewModel.VM_BenötigteNormteile
+            Dim lstNeededStandardParts As ViewModel_StandardParts = _AssignExistingStandardPartViewModel.VM_BenötigteNormteile
 
             ' The parent is set before DataContext, so bindings never see it unset.
             _AssignExistingStandardPartViewModel.ParentWindow = Me

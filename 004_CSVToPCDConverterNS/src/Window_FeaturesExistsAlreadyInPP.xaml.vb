@@ -67,7 +67,7 @@ Partial Public Class Window_FeaturesExistsAlreadyInPP
                     ' The writer is closed before Notepad opens so the text is flushed. Shell does
                     ' not wait for Notepad to exit.
                     objWriter.Close()
-                    Shell("notepad.exe """ & dlg.FileName & """", AppWinStyle.NormalFocus, False)
+                    Microsoft.VisualBasic.Shell("notepad.exe """ & dlg.FileName & """", AppWinStyle.NormalFocus, False)
 
                 End If
 

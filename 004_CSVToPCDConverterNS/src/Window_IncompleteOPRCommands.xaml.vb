@@ -82,7 +82,7 @@ Public Class Window_IncompleteOPRCommands
                     streamWriter1.Close()
 
                     ' The quotes keep a path containing spaces as one argument to Notepad.
-                    Call Shell("notepad.exe """ + dlg.FileName + """", vbNormalFocus)
+                    Call Microsoft.VisualBasic.Shell("notepad.exe """ + dlg.FileName + """", vbNormalFocus)
                 End If
             End If
             dlg = Nothing

@@ -89,7 +89,7 @@ Public Class Window_MissingReferenceFeatures
 
                     ' This runs only after Close, so Notepad reads the flushed file. The quotes
                     ' keep a path with spaces as one argument.
-                    Call Shell("notepad.exe """ + dlg.FileName + """", vbNormalFocus)
+                    Call Microsoft.VisualBasic.Shell("notepad.exe """ + dlg.FileName + """", vbNormalFocus)
                 End If
             End If
             dlg = Nothing

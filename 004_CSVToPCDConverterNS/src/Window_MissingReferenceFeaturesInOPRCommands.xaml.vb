@@ -82,7 +82,7 @@ Public Class Window_MissingReferenceFeaturesInOPRCommands
                     ' The dispose at End Using then has nothing left to write.
                     streamWriter1.Close()
 
-                    Call Shell("notepad.exe """ + dlg.FileName + """", vbNormalFocus)
+                    Call Microsoft.VisualBasic.Shell("notepad.exe """ + dlg.FileName + """", vbNormalFocus)
                 End Using
             End If
             dlg = Nothing

@@ -109,7 +109,7 @@ Public Class Window_MissingReferenceFeaturesInOPRCommandsNew
 
                     ' Closing first flushes and releases the file before Notepad opens it.
                     sWriter.Close()
-                    Shell("notepad.exe " & cSFD.FileName, AppWinStyle.NormalFocus)
+                    Microsoft.VisualBasic.Shell("notepad.exe " & cSFD.FileName, AppWinStyle.NormalFocus)
                 End Using
 
             End If

@@ -26,6 +26,7 @@ Public Class Window_PCDCommands
     Public Property IsSelected As Boolean Implements AvalonDock.Presentation.ViewModel.IAvalonPane.IsSelected
     Public Property IsVisible As Boolean Implements AvalonDock.Presentation.ViewModel.IAvalonPane.IsVisible
     Public Property Title As String Implements AvalonDock.Presentation.ViewModel.IAvalonPane.Title
+    Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements AvalonDock.Presentation.ViewModel.IAvalonPane.PropertyChanged
 
     ''' <summary>
     ''' Only this constructor hooks Loaded, so only it reads the attached programs. The other

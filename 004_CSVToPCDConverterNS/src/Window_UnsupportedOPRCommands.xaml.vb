@@ -85,7 +85,7 @@ Public Class Window_UnsupportedOPRCommands
 
                     ' Closing first flushes and releases the file before Notepad opens it.
                     sWriter.Close()
-                    Shell("notepad.exe " & cSFD.FileName, AppWinStyle.NormalFocus)
+                    Microsoft.VisualBasic.Shell("notepad.exe " & cSFD.FileName, AppWinStyle.NormalFocus)
                 End If
 
             End If

@@ -35,6 +35,15 @@ Namespace Common.ACS
 
     End Class
 
+    ''' <summary>
+    ''' The kinds of measurement an import is for; roundness measurements have their own analysis
+    ''' program (ClsPPExchange.CBMW_LRN_Datei_Rauheit).
+    ''' </summary>
+    Public Enum TypesOfMess
+        StandardMeasurement
+        RoundnessMeasurement
+    End Enum
+
     ''' <summary>File names of the part-program exchange folder.</summary>
     Public NotInheritable Class ClsPPExchange
         ''' <summary>The analysis program of BMW measurements.</summary>

@@ -38,14 +38,15 @@ Namespace Common.BMWExportIpp
         Public Property FileName As String
         Public Property PCD As PCDLRN.Application
         Public Property IsProcessHeader As Boolean = True
-        Public Property Settings As VIEWMODEL_SETTINGS_BMW
+        ''' <summary>The settings object the caller hands to Init (the program's BMW settings pane), kept as given.</summary>
+        Public Property Settings As Object
         Public Property PartNumber As String = String.Empty
         Public Property InspectionCategory As String = String.Empty
         Public ReadOnly Property CSVLinesForExport As New List(Of String)
         Public ReadOnly Property UnsupportedFeatureTypes As New List(Of String)
         Public ReadOnly Property CommandNotPresentInPPList As New List(Of String)
 
-        Public Sub Init(_FileName As String, _PCD As PCDLRN.Application, _IsProcessHeader As Boolean, Optional _Settings As VIEWMODEL_SETTINGS_BMW = Nothing)
+        Public Sub Init(_FileName As String, _PCD As PCDLRN.Application, _IsProcessHeader As Boolean, Optional _Settings As Object = Nothing)
             FileName = _FileName
             PCD = _PCD
             IsProcessHeader = _IsProcessHeader
@@ -153,25 +154,6 @@ Namespace Common.BMWExportIpp
             Return cmd.CommentCommand.Comment.Split({Environment.NewLine}, StringSplitOptions.None).ToList()
         End Function
 
-    End Class
-
-    ''' <summary>The settings of the BMW export that the export job asks.</summary>
-    Public Class VIEWMODEL_SETTINGS_BMW
-        Implements INotifyPropertyChanged
-
-        Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
-
-        Private _IsShowMissingFeatures As Boolean = True
-        ''' <summary>Whether the features of the CSV file missing in the program are listed after the export.</summary>
-        Public Property IsShowMissingFeatures As Boolean
-            Get
-                Return _IsShowMissingFeatures
-            End Get
-            Set(value As Boolean)
-                _IsShowMissingFeatures = value
-                RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(NameOf(IsShowMissingFeatures)))
-            End Set
-        End Property
     End Class
 
 End Namespace

@@ -29,6 +29,14 @@ Namespace Common.CADAccessLibrary.Enumerations
         UpdateStatus_TotalMatch
     End Enum
 
+    ''' <summary>Where the zero point of a runout point was taken from.</summary>
+    Public Enum ENUM_STATUS_RUNOUTPOINT As Integer
+        ''' <summary>The centre of the scanned point cloud.</summary>
+        ZeroPointCloudCenter
+        ''' <summary>The partner scan of the other runout side.</summary>
+        ZeroPointPartnerScan
+    End Enum
+
 End Namespace
 
 Namespace Common.CADAccessLibrary

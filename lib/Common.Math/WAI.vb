@@ -38,6 +38,11 @@ Namespace Common.Math.WAI
                 Return New Vektor3(I / l, J / l, K / l)
             End Function
 
+            ''' <summary>The unit vector of the same direction (see ToNormalizedVector); the vector itself is unchanged.</summary>
+            Public Function Normalize() As Vektor3
+                Return ToNormalizedVector()
+            End Function
+
             ''' <summary>True when the vectors point against each other (angle above 90°).</summary>
             Public Function IstGegenläufig(_Other As Vektor3) As Boolean
                 Return Dot(Me, _Other) < 0
@@ -105,6 +110,11 @@ Namespace Common.Math.WAI
                 Return a * f
             End Operator
 
+            ''' <summary>The point at the tip of the vector from the origin (e.g. a difference of two points as a point).</summary>
+            Public Shared Narrowing Operator CType(a As Vektor3) As Point
+                Return If(a Is Nothing, Nothing, a.ToPoint())
+            End Operator
+
             Public Overrides Function ToString() As String
                 Return $"({I}, {J}, {K})"
             End Function
@@ -122,7 +132,30 @@ Namespace Common.Math.WAI
             Public Shared Function DistancePointPlane(_Point As Point, _Plane As Plane) As Double
                 Return System.Math.Abs(Vektor3.Dot(_Point - _Plane.Point, _Plane.Vector))
             End Function
+
+            ''' <summary>
+            ''' The point that lies furthest along <paramref name="_Richtung"/> (the highest one in that
+            ''' direction); of equally high points the first. Nothing when there are no points.
+            ''' </summary>
+            Public Shared Function HoechsterPunkt(_Points As Point(), _Richtung As Vektor3) As Point
+                Dim best As Point = Nothing
+                Dim bestHeight As Double = Double.NegativeInfinity
+                For Each p In _Points
+                    If p Is Nothing Then Continue For
+                    Dim height = p.X * _Richtung.I + p.Y * _Richtung.J + p.Z * _Richtung.K
+                    If best Is Nothing OrElse height > bestHeight Then
+                        best = p
+                        bestHeight = height
+                    End If
+                Next
+                Return best
+            End Function
         End Class
+
+        ''' <summary>The highest of the points in the direction; see Point3.HoechsterPunkt.</summary>
+        Public Function HoechsterPunkt(_Points As Point(), _Richtung As Vektor3) As Point
+            Return Point3.HoechsterPunkt(_Points, _Richtung)
+        End Function
 
     End Module
 
@@ -147,9 +180,39 @@ Namespace Common.Math.WAI
             Return New PointData With {.X = X, .Y = Y, .Z = Z}
         End Function
 
+        ''' <summary>The position vector of the point (from the origin to it).</summary>
+        Public Function ToVector() As Vektor3
+            Return New Vektor3(X, Y, Z)
+        End Function
+
         ''' <summary>Foot of the perpendicular from this point onto the (endless) line.</summary>
         Public Function ProjectToLine(_Line As Line) As Point
             Return _Line.Point + _Line.Vector * Vektor3.Dot(Me - _Line.Point, _Line.Vector)
+        End Function
+
+        ''' <summary>Distance of this point from the (endless) line.</summary>
+        Public Function DistanceToLine(_Line As Line) As Double
+            Return (Me - ProjectToLine(_Line)).Lenght
+        End Function
+
+        ''' <summary>
+        ''' True when the foot of this point on the line lies on the line's length: not behind its start
+        ''' (against its direction) and at most Length from the start. The point itself may lie beside the line.
+        ''' </summary>
+        Public Function IsPointOnLine(_Line As Line) As Boolean
+            Dim t = Vektor3.Dot(Me - _Line.Point, _Line.Vector)
+            Return t >= 0 AndAlso t <= _Line.Length
+        End Function
+
+        ''' <summary>Largest distance from a line at which a point still counts as lying on it.</summary>
+        Public Const OnLineTolerance As Double = 0.001
+
+        ''' <summary>
+        ''' True when this point itself lies on the line between its start point and its end point
+        ''' (within OnLineTolerance of the line).
+        ''' </summary>
+        Public Function IsPointBetweenStartPointAndEndPoint(_Line As Line) As Boolean
+            Return IsPointOnLine(_Line) AndAlso DistanceToLine(_Line) <= OnLineTolerance
         End Function
 
         Public Shared Operator +(p As Point, v As Vektor3) As Point
@@ -160,6 +223,14 @@ Namespace Common.Math.WAI
         End Operator
         Public Shared Operator -(a As Point, b As Point) As Vektor3
             Return New Vektor3(a.X - b.X, a.Y - b.Y, a.Z - b.Z)
+        End Operator
+        ''' <summary>The point mirrored at the origin (its position vector reversed).</summary>
+        Public Shared Operator -(p As Point) As Point
+            Return New Point(-p.X, -p.Y, -p.Z)
+        End Operator
+        ''' <summary>The sum of the two position vectors; -A + B is the vector from A to B.</summary>
+        Public Shared Operator +(a As Point, b As Point) As Vektor3
+            Return New Vektor3(a.X + b.X, a.Y + b.Y, a.Z + b.Z)
         End Operator
 
         Public Overrides Function ToString() As String
@@ -310,6 +381,11 @@ Namespace Common.Math.WAI
         Public Sub New(_X As Double, _Y As Double, _Z As Double, _I As Double, _J As Double, _K As Double)
             Me.New(New Point(_X, _Y, _Z), New Vektor3(_I, _J, _K))
         End Sub
+
+        ''' <summary>The line from the point along its direction, as long as the direction vector.</summary>
+        Public Function ToLine() As Line
+            Return New Line(Point, Vector) With {.ID = ID}
+        End Function
 
         ''' <summary>The vector point moved <paramref name="_Distance"/> along its (unit) direction.</summary>
         Public Function MoveAlongVektor(_Distance As Double) As VectorPoint

@@ -93,6 +93,11 @@ Namespace Common.PCDWrapper
             X = _X : Y = _Y : Z = _Z
         End Sub
 
+        ''' <summary>A single size (diameter, length) put into all three components, as the host reads it from any of them.</summary>
+        Public Sub XYZ(_Value As Double)
+            XYZ(_Value, _Value, _Value)
+        End Sub
+
         Public Sub IJK(_I As Double, _J As Double, _K As Double)
             I = _I : J = _J : K = _K
         End Sub

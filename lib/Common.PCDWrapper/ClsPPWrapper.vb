@@ -36,6 +36,13 @@ Namespace Common.PCDWrapper
             End Get
         End Property
 
+        ''' <summary>The program's commands; Nothing without a program.</summary>
+        Public ReadOnly Property Cmds As Commands
+            Get
+                Return PP?.Commands
+            End Get
+        End Property
+
         Public ReadOnly Property EditWindow As EditWindow
             Get
                 Return PP?.EditWindow

@@ -98,6 +98,16 @@ Namespace Common.PCDWrapper
             Return Hi * 397 Xor Lo
         End Function
 
+        ''' <summary>Equal as Equals: the same Hi and Lo; two Nothing are equal, Nothing and an identity are not.</summary>
+        Public Shared Operator =(a As ClsUidBase, b As ClsUidBase) As Boolean
+            If a Is Nothing Then Return b Is Nothing
+            Return a.Equals(b)
+        End Operator
+
+        Public Shared Operator <>(a As ClsUidBase, b As ClsUidBase) As Boolean
+            Return Not a = b
+        End Operator
+
         Public Overrides Function ToString() As String
             Return $"{ID} ({Hi}/{Lo})"
         End Function

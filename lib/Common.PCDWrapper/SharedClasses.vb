@@ -284,6 +284,15 @@ Namespace Common.PCDWrapper.SharedClasses
             Return Nothing
         End Function
 
+        ''' <summary>The feature command with the ID in the program, wrapped; Nothing when the program has no feature of that ID.</summary>
+        Public Shared Function FeatureCommandFromPP(_ICmds As ICommands, _ID As String) As ClsCommandWrapper
+            Dim _Cmds = TryCast(_ICmds, Commands)
+            If _Cmds Is Nothing OrElse String.IsNullOrEmpty(_ID) Then Return Nothing
+            Dim cmd = _Cmds.Item(_ID)
+            If cmd Is Nothing OrElse Not cmd.IsFeature Then Return Nothing
+            Return New ClsCommandWrapper(cmd, _Cmds)
+        End Function
+
     End Class
 
 End Namespace

@@ -50,7 +50,7 @@ Namespace Common.Presentation.StatusBarViewModel
     Public Class ClsProgressBarPresenter
         Inherits ClsStatusBarPartPresenter
 
-        Private _Value As Double
+        Private _Value As String = "0"
         Private _Minimum As Double
         Private _Maximum As Double = 100
         Private _IsIndeterminate As Boolean
@@ -69,11 +69,12 @@ Namespace Common.Presentation.StatusBarViewModel
             Visibility = Visibility.Visible
         End Sub
 
-        Public Property Value As Double
+        ''' <summary>The bar position as text of a number, as the callers set it; the view binding reads it as the bar's value.</summary>
+        Public Property Value As String
             Get
                 Return _Value
             End Get
-            Set(value As Double)
+            Set(value As String)
                 SetValue(_Value, value)
             End Set
         End Property

@@ -166,15 +166,9 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         End Function
     End Class
 
-    ''' <summary>The commands of the alignment loop of a routine; its features are the feature commands among them.</summary>
+    ''' <summary>The commands of the alignment loop of a routine; the reader keeps its features in FeatureListWrapped.</summary>
     Public Class ClsAlignmentCommandsList
         Inherits ClsCommandsWrapper
-
-        Public Shadows ReadOnly Property FeatureListWrapped As List(Of ClsCommandWrapper)
-            Get
-                Return Me.Where(Function(x) x IsNot Nothing AndAlso x.IsFeature).ToList()
-            End Get
-        End Property
     End Class
 
     ''' <summary>

@@ -32,10 +32,13 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         Public Property CSVInputLine As String
         Public Property PCDFeatureBitmapSourceUri As Uri Implements ICSVFeature.PCDFeatureBitmapSourceUri
 
-        Public ReadOnly Property ID As String Implements ICSVFeature.ID
+        Public Property ID As String Implements ICSVFeature.ID
             Get
                 Return Name
             End Get
+            Set(value As String)
+                Name = value
+            End Set
         End Property
 
         Public ReadOnly Property CSVFileName As String Implements ICSVFeature.CSVFileName

@@ -118,25 +118,37 @@ Namespace Common.ProcessINSFile.ProcessINSFile
 #End Region
 
 #Region "Names"
-        Public ReadOnly Property MSTName As String
+        Public Property MSTName As String
             Get
                 Return MST?.MSTName
             End Get
+            Set(value As String)
+                If MST Is Nothing Then MST = New oCSV_MST
+                MST.MSTName = value
+            End Set
         End Property
         Public ReadOnly Property TOLName As String
             Get
                 Return TOL?.Name
             End Get
         End Property
-        Public ReadOnly Property TXTName As String
+        Public Property TXTName As String
             Get
                 Return TXT?.Name
             End Get
+            Set(value As String)
+                If TXT Is Nothing Then TXT = New CSV_TXT
+                TXT.Name = value
+            End Set
         End Property
-        ''' <summary>The ID the feature has in the program.</summary>
-        Public ReadOnly Property IDFullNameInPP As String
+        ''' <summary>
+        ''' The ID the feature has in the program. With the program's commands it is the ID as the
+        ''' program spells it when the program holds the feature; otherwise the feature's name.
+        ''' </summary>
+        Public ReadOnly Property IDFullNameInPP(Optional _Cmds As Commands = Nothing) As String
             Get
-                Return CSVFeatureName
+                Dim Cmd = _Cmds?.Item(CSVFeatureName)
+                Return If(Cmd Is Nothing, CSVFeatureName, Cmd.ID)
             End Get
         End Property
         Public ReadOnly Property Alignment_ID As String

@@ -58,10 +58,13 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         Public Property PCDFeatureBitmapSourceUri As Uri Implements ICSVFeature.PCDFeatureBitmapSourceUri
 #End Region
 
-        Public ReadOnly Property ID As String Implements ICSVFeature.ID
+        Public Property ID As String Implements ICSVFeature.ID
             Get
                 Return CSVFeatureName
             End Get
+            Set(value As String)
+                CSVFeatureName = value
+            End Set
         End Property
 
         ''' <summary>
@@ -89,6 +92,15 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         Public Function GetOriginalMessStrategyName() As String
             Return "TELRILIN_" & VWMP
         End Function
+
+        ''' <summary>The measuring principle of the name (GetOriginalMessStrategyName) as ENUM_VWMP; NONE when it is none of them.</summary>
+        Public ReadOnly Property EnumVWMP As ENUM_VWMP
+            Get
+                Dim value As ENUM_VWMP
+                If [Enum].TryParse(GetOriginalMessStrategyName(), True, value) AndAlso [Enum].IsDefined(GetType(ENUM_VWMP), value) Then Return value
+                Return ENUM_VWMP.NONE
+            End Get
+        End Property
 
 #Region "CoreView"
         ''' <summary>

@@ -31,8 +31,8 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         Public Property InspectionFiles As Global.Common.SerializableCommentClasses.IPP_DMS.ClsInspectionFiles
         ''' <summary>Lines of the import file kept in the program, read instead of the file by the operation CreateFeaturePPFromImportFile.</summary>
         Public Property ImportLinesFromCSVFileList As List(Of String)
-        ''' <summary>The result of reading a BMW CSV file; Nothing for files of this format.</summary>
-        Public Property EinlesenBMWCSV As Object
+        ''' <summary>The result of reading a BMW CSV file; Nothing when no BMW CSV file was read.</summary>
+        Public Property EinlesenBMWCSV As ClsEinlesenBMWCSV
         ''' <summary>A feature name read more than once, with the row that was left out.</summary>
         Public Property DuplicateFeaturesDictionary As New Dictionary(Of String, ClsCSVFeature)
         Public Property allALGCommands As New List(Of CSV_ALG)

@@ -75,7 +75,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         Public Property CSVSettings As oCSVSettings
         Public Property Operation As ENUM_OPERATION
         Public Property LastCSVFileDir As String
-        Public Property CSVFileHeader As New List(Of String)
+        Public Property CSVFileHeader As New ClsCSVFileHeader
         ''' <summary>Features and operations in the order of their lines, file after file.</summary>
         Public Property AllCSVFeaturesAndOperations As New ICSVFeatures
         Public Property FeaturesDictionary As New Dictionary(Of String, ClsCSVFeature)
@@ -295,6 +295,8 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                     Return
                 End If
                 Select Case sKey
+                    Case "VER"
+                        Target.CSVFileHeader.FileFormat = CInt(Val(Field(F, 1)))
                     Case "SET"
                         CurrentSet = New CSV_SET With {.Name = Field(F, 1)}
                     Case "OPR"
@@ -522,6 +524,26 @@ Namespace Common.ProcessINSFile.ProcessINSFile
             End Sub
         End Class
 
+    End Class
+
+    ''' <summary>
+    ''' The free text before the first record of a CSV file, line by line, and the format number of its VER record
+    ''' ("VER,format,version,program,version"; 0 when the file has none).
+    ''' </summary>
+    Public Class ClsCSVFileHeader
+        Inherits List(Of String)
+
+        ''' <summary>The format the converter writes itself.</summary>
+        Public Const CurrentFileFormat As Integer = 4
+
+        Public Property FileFormat As Integer
+
+        ''' <summary>The file was written in an older format than the converter writes, or has no VER record.</summary>
+        Public ReadOnly Property LanromexIsOldAssembly As Boolean
+            Get
+                Return FileFormat < CurrentFileFormat
+            End Get
+        End Property
     End Class
 
 End Namespace

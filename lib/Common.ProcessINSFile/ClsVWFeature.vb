@@ -16,7 +16,17 @@ Namespace Common.ProcessINSFile.ProcessINSFile
 
     ''' <summary>The features found in a part program, in the order they were found.</summary>
     Public Class VWFeatures
-        Inherits List(Of IVWFeature)
+        Inherits System.Collections.ObjectModel.Collection(Of IVWFeature)
+
+        Public Sub New()
+        End Sub
+
+        ''' <summary>A list of the features given, in their order.</summary>
+        Public Sub New(_Features As IEnumerable(Of IVWFeature))
+            For Each F In _Features
+                Add(F)
+            Next
+        End Sub
 
         ''' <summary>The first feature with the ID (ordinal), or Nothing.</summary>
         Public Function FindByFeatureID(_ID As String) As IVWFeature
@@ -46,9 +56,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
 
         ''' <summary>The list without the vector points written for alignments (IDs with "_PO").</summary>
         Public Function GetListWithoutPOPointFeatures() As VWFeatures
-            Dim Result As New VWFeatures
-            Result.AddRange(Me.Where(Function(x) x Is Nothing OrElse x.ID Is Nothing OrElse Not x.ID.Contains("_PO")))
-            Return Result
+            Return New VWFeatures(Me.Where(Function(x) x Is Nothing OrElse x.ID Is Nothing OrElse Not x.ID.Contains("_PO")))
         End Function
     End Class
 

@@ -186,6 +186,14 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         YZ_WORKPLANE = 2
     End Enum
 
+    ''' <summary>
+    ''' The kind of a clsErrorWarningMessage made by the checks; the value is the status type whose
+    ''' icon the message list shows.
+    ''' </summary>
+    Public Enum ENUM_ERROR_WARNING_TYPE
+        Warning = ENUM_STATUS_TYPE.ENUM_WARNING
+    End Enum
+
 End Namespace
 
 Namespace Common.ProcessINSFile
@@ -197,6 +205,61 @@ Namespace Common.ProcessINSFile
         CONTOURPOINT
         POINT
         STANDARDPART
+    End Enum
+
+    ''' <summary>
+    ''' The measuring principles (the last two letters of a feature name, see ClsCSVFeature.VWMP) by
+    ''' their strategy names; NONE for a name without one of them.
+    ''' </summary>
+    Public Enum ENUM_VWMP
+        NONE
+        TELRILIN_AA
+        TELRILIN_AC
+        TELRILIN_BA
+        TELRILIN_BD
+        TELRILIN_BF
+        TELRILIN_BH
+        TELRILIN_BK
+        TELRILIN_BM
+        TELRILIN_BN
+        TELRILIN_BP
+        TELRILIN_CA
+        TELRILIN_CB
+        TELRILIN_CD
+        TELRILIN_CF
+        TELRILIN_DG
+        TELRILIN_DH
+        TELRILIN_DI
+        TELRILIN_EG
+        TELRILIN_EH
+        TELRILIN_EI
+        TELRILIN_GA
+        TELRILIN_GB
+        TELRILIN_GC
+        TELRILIN_GD
+        TELRILIN_GK
+        TELRILIN_HA
+        TELRILIN_HB
+        TELRILIN_HD
+        TELRILIN_HM
+        TELRILIN_IG
+        TELRILIN_IH
+        TELRILIN_II
+        TELRILIN_LA
+        TELRILIN_LB
+        TELRILIN_LC
+        TELRILIN_LD
+        TELRILIN_LE
+        TELRILIN_LF
+        TELRILIN_LG
+        TELRILIN_VB
+        TELRILIN_VE
+        TELRILIN_VP
+        TELRILIN_XA
+        TELRILIN_XB
+        TELRILIN_XC
+        TELRILIN_XD
+        TELRILIN_ZZ
     End Enum
 
 End Namespace

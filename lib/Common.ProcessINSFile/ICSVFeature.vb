@@ -9,7 +9,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
     ''' where a feature's data is asked for.
     ''' </summary>
     Public Interface ICSVFeature
-        ReadOnly Property ID As String
+        Property ID As String
         ReadOnly Property CSVFileName As String
         ReadOnly Property VWMP As String
         ReadOnly Property TXT As CSV_TXT

@@ -25,9 +25,26 @@ Public NotInheritable Class CustomMessageBox
                                 Optional button As MessageBoxButton = MessageBoxButton.OK,
                                 Optional icon As MessageBoxImage = MessageBoxImage.None,
                                 Optional defaultResult As MessageBoxResult = MessageBoxResult.None) As MessageBoxResult
+        Return ShowCore(owner, messageBoxText, caption, button, icon, defaultResult, Nothing)
+    End Function
+
+    ''' <summary>
+    ''' As Show, with the window's background painted in the given brush (e.g. a colour that marks
+    ''' the kind of message); Nothing keeps the normal background.
+    ''' </summary>
+    Public Shared Function Show(messageBoxText As String,
+                                caption As String,
+                                button As MessageBoxButton,
+                                icon As MessageBoxImage,
+                                background As Media.Brush) As MessageBoxResult
+        Return ShowCore(Nothing, messageBoxText, caption, button, icon, MessageBoxResult.None, background)
+    End Function
+
+    Private Shared Function ShowCore(owner As Window, messageBoxText As String, caption As String, button As MessageBoxButton,
+                                     icon As MessageBoxImage, defaultResult As MessageBoxResult, background As Media.Brush) As MessageBoxResult
         Dim app As Application = Application.Current
         If app IsNot Nothing AndAlso Not app.Dispatcher.CheckAccess() Then
-            Return app.Dispatcher.Invoke(Function() Show(owner, messageBoxText, caption, button, icon, defaultResult))
+            Return app.Dispatcher.Invoke(Function() ShowCore(owner, messageBoxText, caption, button, icon, defaultResult, background))
         End If
 
         If owner Is Nothing AndAlso app IsNot Nothing Then
@@ -35,6 +52,7 @@ Public NotInheritable Class CustomMessageBox
         End If
 
         Dim box As New CustomMessageBoxWindow(messageBoxText, caption, button, icon, defaultResult)
+        If background IsNot Nothing Then box.Background = background
         If owner IsNot Nothing AndAlso owner.IsVisible AndAlso owner IsNot box Then
             box.Owner = owner
             box.WindowStartupLocation = WindowStartupLocation.CenterOwner

@@ -58,9 +58,10 @@ Namespace Common.WriteToPCD.WriteFeaturesToPP
             Return If(found Is Nothing, 0, Dbl(found.GetText(ENUM_FIELD_TYPES.efValue, 0)))
         End Function
 
-        ''' <summary>The tip command in force at the command (the nearest one at or above it); Nothing when none.</summary>
-        Public Function GetCurrentTipCommand(_Cmd As Command) As Command
-            Return FindAbove(_Cmd, Function(c) c.IsActiveTip)
+        ''' <summary>The tip command in force at the command (the nearest one at or above it), wrapped; Nothing when none.</summary>
+        Public Function GetCurrentTipCommand(_Cmd As Command) As ClsCommandWrapper
+            Dim tip = FindAbove(_Cmd, Function(c) c.IsActiveTip)
+            Return If(tip Is Nothing, Nothing, New ClsCommandWrapper(tip, tip.Parent))
         End Function
 
         Private Function FindAbove(_Cmd As Command, _Match As Func(Of Command, Boolean)) As Command

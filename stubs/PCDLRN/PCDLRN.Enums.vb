@@ -170,9 +170,9 @@ Namespace PCDLRN
         FT_NAME = 2027
         FT_P = 2028
         FT_PLANE = 2029
-        FT_TEXT_4 = 2030
-        FT_TEXT_5 = 2031
-        FT_TEXT_6 = 2032
+        FT_TEXT_4 = 4
+        FT_TEXT_5 = 5
+        FT_TEXT_6 = 6
         FT_V = 2033
         FT_W = 2034
         FT_X = 2035
@@ -187,6 +187,29 @@ Namespace PCDLRN
         PCD_FT_FIXTURE_TOL = 465
         PCD_FT_SMALL_INTEGER = 356
         PCD_FT_START_LABEL = 466
+        ' Spellings of one writer (FieldTypes.PCDCMD_…): the toggle it sets to 2 for a flipped point and 3
+        ' otherwise is field 41, the RMEAS expressions are those of pcdRMeasX..Z, and index 1 of the
+        ' operation text holds the "<ID>_PO" reference as REF_ID does in the parallel writer.
+        PCDCMD_TOGGLE_SENSIT_SHIFT = 41
+        PCDCMD_TEXT_CENTERPOINTRECTANGULARCOORDINATEMODE_X_SPIDER = 2044
+        PCDCMD_TEXT_CENTERPOINTRECTANGULARCOORDINATEMODE_Y_SPIDER = 2045
+        PCDCMD_TEXT_CENTERPOINTRECTANGULARCOORDINATEMODE_Z_SPIDER = 2046
+        PCDCMD_TEXT_OPERATION_SHORT = 2048
+        PCDCMD_TEXT_UNIT_WITH_LOWER_DEVIATION = 2053
+        PCDCMD_TEXT_ROTARY_ELEMENT_HEIGHT_X = 2054
+        PCDCMD_TEXT_ROTARY_ELEMENT_RADIUS = 2055
+        PCDCMD_TEXT_ROTARY_ELEMENT_CIRCUMFERENCE_ANGLE = 2056
+        PCDCMD_TOGGLE_SENSIT_PLANE = 2057
+        PCDCMD_TOGGLE_CALCULATION_MODE = 2058
+        PCDCMD_TOGGLE_MODE = 2059
+        PCDCMD_TEXT_ONTHEFLYOUTPUTOFSURFACESURFACEDEVIATION = 2060
+        PCDCMD_TOGGLE_WITHDRAWAL_MODE = 2061
+        PCDCMD_TEXT_MESS_STRATEGY = 2062
+        PCDCMD_TEXT_RETRACTION_DISTANCE_MULTIPLICATOR = 2063
+        PCDCMD_TEXT_CORRECTION_FACTOR = 2064
+        PCDCMD_TEXT_SPEED_WITHDRAWAL = 2065
+        PCDCMD_TEXT_RETRACTION_FACTOR = 2066
+        PCDCMD_TOGGLE_FILTER = 2067
         pcdHeadingComment = 2041
         pcdReference = 2042
         pcdReferencedPlane = 2043
@@ -506,6 +529,7 @@ Namespace PCDLRN
         WPL_NEW = 2132
         WPL_ROT = 2133
         WPL_SHIFTZ = 2134
+        REFERENCE_PLANE = 2135
     End Enum
 
     Public Enum PAXISTYPE
@@ -526,6 +550,35 @@ Namespace PCDLRN
     Public Enum UNITTYPE
         INCH = 1
         MM = 2
+    End Enum
+
+    ''' <summary>Command types under the names one caller uses (PCDmis.CommandConstants.pcdOBType…); the values are those of OBTYPE.</summary>
+    Public Enum CommandConstants
+        pcdOBTypeComment = OBTYPE.OBTYPE_COMMENT
+        pcdOBTypeFlow = OBTYPE.LABEL
+        pcdOBTypeReferencePlane = OBTYPE.REFERENCE_PLANE
+    End Enum
+
+    ''' <summary>Feature data kinds under the names one caller uses; the values are those of FDATA_TYPES.</summary>
+    Public Enum ENUM_FDATA_TYPES
+        X_COORDINATE = FDATA_TYPES.FDATA_XYZ
+        VECTOR = FDATA_TYPES.FDATA_VECTOR
+    End Enum
+
+    ''' <summary>Feature data sets under the names one caller uses: the construction and the auxiliary data of a constructed feature.</summary>
+    Public Enum ENUM_FDATA_DATASETS
+        DATASETCONSTRUCT = 112
+        DATASETAUXILIARY = 113
+    End Enum
+
+    ''' <summary>Coordinate systems under the names one caller uses; the values are those of FDATA_COORDSYS.</summary>
+    Public Enum ENUM_FDATA_COORDSYS
+        WORKPART = FDATA_COORDSYS.FDATA_PART
+    End Enum
+
+    ''' <summary>Values of the measurement-type toggle (field 41) that a caller compares with.</summary>
+    Public Enum ENUM_MT
+        MT_PLANE = 100
     End Enum
 
 End Namespace

@@ -55,6 +55,22 @@ Public Class MathTests
     End Sub
 
     <Fact>
+    Public Sub AutoMoveRules_HighestPointAndPositionOnALine()
+        Dim a As New Point(0, 0, 5), b As New Point(9, 9, 7), c As New Point(1, 1, 7)
+        ' Highest along the direction; of equally high points the first.
+        Assert.Same(b, Structures.Point3.HoechsterPunkt({a, b, c}, New Vektor3(0, 0, 1)))
+        Assert.Same(a, Structures.HoechsterPunkt({a, b, c}, New Vektor3(0, 0, -1)))
+        Dim l As New Line(New Point(0, 0, 0), New Vektor3(0, 0, 1), 10, "")
+        Near(3, New Point(3, 0, 5).DistanceToLine(l))
+        ' On the line: foot within the length; between start and end: the point itself on it.
+        Assert.True(New Point(3, 0, 5).IsPointOnLine(l))
+        Assert.False(New Point(3, 0, 5).IsPointBetweenStartPointAndEndPoint(l))
+        Assert.True(New Point(0, 0, 5).IsPointBetweenStartPointAndEndPoint(l))
+        Assert.False(New Point(0, 0, -1).IsPointOnLine(l))
+        Assert.False(New Point(0, 0, 11).IsPointOnLine(l))
+    End Sub
+
+    <Fact>
     Public Sub VectorPoint_MovesAlongItsDirection()
         Dim vp As New VectorPoint(1, 2, 3, 0, 0, 2) With {.ID = "VP"}
         Dim moved = vp.MoveAlongVektor(5)

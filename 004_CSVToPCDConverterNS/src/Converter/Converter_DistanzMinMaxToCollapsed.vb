@@ -35,7 +35,7 @@ Namespace Converter
                 ' member casts without error and stays Visible.
                 Dim config As ENUM_MERKMALART = CType(CInt(value), ENUM_MERKMALART)
                 Select Case config
-                    Case ENUM_MERKMALART.ABSTAND, ENUM_MERKMALART.ABSTAND_2D
+                    Case ENUM_MERKMALART.DISTANZMAX, ENUM_MERKMALART.DISTANZMIN
                         vis = Visibility.Collapsed
                 End Select
 

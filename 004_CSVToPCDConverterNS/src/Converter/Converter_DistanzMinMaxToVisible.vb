@@ -10,7 +10,7 @@ Imports System.Windows
 Namespace Converter
 
     ''' <summary>
-    ''' Counterpart to Converter_DistanzMinMaxToCollapsed: Visible only for ABSTAND and ABSTAND_2D,
+    ''' Counterpart to Converter_DistanzMinMaxToCollapsed: Visible only for DISTANZMAX and DISTANZMIN,
     ''' Collapsed otherwise.
     ''' </summary>
     Public Class Converter_DistanzMinMaxToVisible
@@ -34,7 +34,7 @@ Namespace Converter
                 ' Collapsed. An unconvertible value is caught and also stays Collapsed.
                 Dim config As ENUM_MERKMALART = CType(CInt(value), ENUM_MERKMALART)
                 Select Case config
-                    Case ENUM_MERKMALART.ABSTAND, ENUM_MERKMALART.ABSTAND_2D
+                    Case ENUM_MERKMALART.DISTANZMAX, ENUM_MERKMALART.DISTANZMIN
                         vis = Visibility.Visible
                 End Select
 

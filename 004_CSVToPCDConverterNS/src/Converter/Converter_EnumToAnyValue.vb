@@ -147,8 +147,8 @@ Namespace Converter
                 Dim enum_changecase As ENUM_FILTER_ESFMATCHCAD = CType(value, ENUM_FILTER_ESFMATCHCAD)
 
                 Select Case enum_changecase
-                    ' NoFilter hides the element. Any active filter value shows it.
-                    Case ENUM_FILTER_ESFMATCHCAD.NoFilter : retObjekt = Visibility.Collapsed
+                    ' AUS (no filter) hides the element. Any active filter value shows it.
+                    Case ENUM_FILTER_ESFMATCHCAD.AUS : retObjekt = Visibility.Collapsed
                     Case Else : retObjekt = Visibility.Visible
                 End Select
 

@@ -49,7 +49,7 @@ Public NotInheritable Class BenchmarkHelpers
         Try
             Dim csv As ViewModel_CSVFeatures = Nothing
             Try
-                csv = New ViewModel_CSVFeatures(Nothing)
+                csv = New ViewModel_CSVFeatures(CType(Nothing, ViewModel_Workspace))
             Catch
                 ' A bare object gets no constructor and no field initializers, so VM_CSVSettings
                 ' is normally Nothing and the Firma step below is skipped.
@@ -186,7 +186,7 @@ Public NotInheritable Class BenchmarkHelpers
             ' Create CSV presenter, falling back to an uninitialized object
             Dim csv As ViewModel_CSVFeatures = Nothing
             Try
-                csv = New ViewModel_CSVFeatures(Nothing)
+                csv = New ViewModel_CSVFeatures(CType(Nothing, ViewModel_Workspace))
             Catch ex As Exception
                 csv = CType(System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ViewModel_CSVFeatures)), ViewModel_CSVFeatures)
             End Try

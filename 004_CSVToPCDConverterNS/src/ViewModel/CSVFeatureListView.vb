@@ -30,7 +30,7 @@ Namespace ViewModel
                 ' Items are copied one by one and the list passed in is not kept, so later changes
                 ' to that list do not reach this pane. If the list is Nothing, the loop throws and
                 ' the Catch leaves the pane empty, with no icon and no view model.
-                For Each item In _CSVFeatureList
+                For Each item As Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature In _CSVFeatureList
                     MyBase.Add(item)
                 Next
                 VM_CSVFeatures = _VM_CSVFeatures

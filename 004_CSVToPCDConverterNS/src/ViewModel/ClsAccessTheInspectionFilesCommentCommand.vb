@@ -1099,7 +1099,7 @@ Namespace ViewModel
         Private Shared Function GetPathInsideFolder(baseFolder As String, fileName As String) As String
             Dim fullBase = IO.Path.GetFullPath(baseFolder)
             Dim fullPath = IO.Path.GetFullPath(IO.Path.Combine(fullBase, fileName))
-            Dim relativePath = IO.Path.GetRelativePath(fullBase, fullPath)
+            Dim relativePath = PathPolyfill.GetRelativePath(fullBase, fullPath)
             ' A rooted relative path shows up when the combined path lands on another drive or
             ' root, because GetRelativePath then returns the absolute target. Checking both
             ' separator characters covers "..\" as well as "../".

@@ -925,7 +925,7 @@ Namespace ViewModel
                                                                                                             PresenterServices.PumpEvents()
 
                                                                                                             If WorkspacePresenter IsNot Nothing Then
-                                                                                                                WorkspacePresenter.Files.Remove(Me)
+                                                                                                                WorkspacePresenter._files.Remove(Me)
                                                                                                             End If
 
                                                                                                         Catch ex As Exception

@@ -323,25 +323,25 @@ Return_Label:
             Dim msg As String = $"{ConstMethodName} - {_Line.ToString} : {GetFormattedTime()}"
             Trace.WriteLine($"{msg}")
 
-            Dim _Settings As New ViewModel.CadAccessSettingsViewModel
+            Dim _Settings As New Common.CADAccessLibrary.ViewModel.CadAccessSettingsViewModel
 
             ' The feature is always named "P1" and carries the original point and vector; the
             ' length only affects the range check.
-            Dim _PCDFeature As New CADAccessLibrary.ClsPCDFeature($"P{1}", VectorPoint.Point, VectorPoint.Vector)
-            _Settings.CadAccessSettings = New CADAccessLibrary.ClsCADAccessSettings With {
+            Dim _PCDFeature As New Common.CADAccessLibrary.ClsPCDFeature($"P{1}", VectorPoint.Point, VectorPoint.Vector)
+            _Settings.CadAccessSettings = New Common.CADAccessLibrary.ClsCADAccessSettings With {
                 .PCDFeature = _PCDFeature
             }
 
             ' The intersection runs with a fresh view model. Messages are switched off so the
             ' classification produces no prompts.
-            Dim _CadAccessViewModel As New ViewModel.CadAccessViewModel(_Settings, AutoMovePresenter.CADAccessView.PP) With {
+            Dim _CadAccessViewModel As New Common.CADAccessLibrary.ViewModel.CadAccessViewModel(_Settings, AutoMovePresenter.CADAccessView.PP) With {
                 .SelectedGeometryFilter = PCDLRN.ENUM_CAD_GEOMETRY_FILTER_FLAGS.cadGeomFltLine,
                 .SelectedCadVectorOption = PCDLRN.ENUM_CAD_VECTOR_OPTION.annMiddle,
                 .SelectedCadSurfaceBoundaryOption = PCDLRN.ENUM_CAD_SURFACE_BOUNDARY_OPTION.annEnclosedByEntities,
                 .SelectedCadLineIntersectFlag = PCDLRN.ENUM_CAD_LINE_INTERSECT_FLAGS.cadIntersectBoth,
                 .IsShowMessage = False
             }
-            _CadAccessViewModel.PCDFeatureView = New ViewModel.PCDFeatureView(_Settings, _CadAccessViewModel.PP, _PCDFeature)
+            _CadAccessViewModel.PCDFeatureView = New Common.CADAccessLibrary.ViewModel.PCDFeatureView(_Settings, _CadAccessViewModel.PP, _PCDFeature)
             _CadAccessViewModel.Command_CADIntersectLine.Execute(Nothing)
             If _CadAccessViewModel.ProjectedPointView.CADResult = PCDLRN.ENUM_CAD_RESULT.cadHit Then
                 'berechneter schnittpunkt

@@ -1542,7 +1542,7 @@ Namespace ViewModel
 
         Select Case VM_CSVFeature.CSVFeature.CSVSettings.Firma
           Case ENUM_COMPANIES.Audi
-            CompareModule.Compare_IsChangeOnAudiDistanceDimensions(VM_CSVFeature, FeatureToCompare)
+            CompareModule.Compare_IsChangeOnValviviaDistanceDimensions(VM_CSVFeature, FeatureToCompare)
           Case ENUM_COMPANIES.BMW, ENUM_COMPANIES.BMW_LANROMEX
             CompareModule.Compare_IsChangeOnBMWIppDistanceDimensions(VM_CSVFeature, FeatureToCompare)
           Case Else
@@ -2052,7 +2052,7 @@ Namespace ViewModel
                 .SortDescriptions.Clear()
                 ' Sorting by IndexInPP places the deletion candidates added by
                 ' ProcessDeletionCandidates at their positions in the part program.
-                .SortDescriptions.Add(New SortDescription(NameOf(SortedListOfAllFeaturesAndOperations.IndexInPP), ListSortDirection.Ascending))
+                .SortDescriptions.Add(New SortDescription(NameOf(ViewModel_FeatureAndOperation.IndexInPP), ListSortDirection.Ascending))
               End With
               Me.CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.IsPPEingelesen = True
             End If

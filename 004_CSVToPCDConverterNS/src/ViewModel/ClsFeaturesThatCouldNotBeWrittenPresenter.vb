@@ -3,6 +3,7 @@ Imports System.Windows
 Imports Common.BasisKlassen.RelayCommand
 Imports Common.Localization.CSVConverterView.ViewModel
 Imports Common.WpfCustomControlLib
+Imports CommunityToolkit.Mvvm.Messaging
 Imports CSVToPCDConverter_NS.Messages
 
 Namespace ViewModel

@@ -114,7 +114,7 @@ Public Class ClsIPESinglePresenter
             Dim sMessage = String.Format("{0}{1}{2}{3} - {4}", ex.Message, Environment.NewLine, Environment.NewLine, Me.IppDMSFeatureView.SystemID, Me.IppDMSFeatureView.CSVFeature.ToString)
             ' Constructor errors go out over the weak-reference messenger, while the other methods
             ' show CustomMessageBox directly.
-            Dim ScrMessagboxMessage = New Messages.SentMessagboxMessage(sMessage, sTitle, MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            Dim ScrMessagboxMessage = New Common.BasisKlassen.Messages.SentMessagboxMessage(sMessage, sTitle, MessageBoxButton.OK, MessageBoxImage.Exclamation)
             CommunityToolkit.Mvvm.Messaging.WeakReferenceMessenger.Default.Send(ScrMessagboxMessage)
         End Try
     End Sub

@@ -32,7 +32,7 @@ Public Class ClsIPESymmetricPointPresenter
         Catch ex As Exception
             Dim sTitle = String.Format("{0} - Sub New()", ConstClassName)
             Dim sMessage = String.Format("{0}{1}{2}{3} - {4}", ex.Message, Environment.NewLine, Environment.NewLine, Me.IppDMSFeatureView.SystemID, Me.IppDMSFeatureView.CSVFeature.ToString)
-            Dim ScrMessagboxMessage = New Messages.SentMessagboxMessage(sMessage, sTitle, MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            Dim ScrMessagboxMessage = New Common.BasisKlassen.Messages.SentMessagboxMessage(sMessage, sTitle, MessageBoxButton.OK, MessageBoxImage.Exclamation)
             CommunityToolkit.Mvvm.Messaging.WeakReferenceMessenger.Default.Send(ScrMessagboxMessage)
 
         End Try

@@ -56,7 +56,7 @@ Partial Public Class ClsIppDMSGeometricObjectPresenter
                 Dim PartPresenterDictionary As ConcurrentDictionary(Of String, ClsIppDMSPartPresenter) = ImportIppDms.IppDMSProductStructure.PartPresenterDictionary
                 Dim PartPresenterBySystemIdDictionary As ConcurrentDictionary(Of String, ClsIppDMSPartPresenter) = ImportIppDms.IppDMSProductStructure.PartPresenterByFeatureSystemIdDictionary
                 Dim PositionedPartDictionary As ConcurrentDictionary(Of String, PositionedPart) = ImportIppDms.IppDMSProductStructure.PositionedPartDictionary
-                Dim PositionedPartAssemblyDictionary As ConcurrentDictionary(Of String, Part_Assembly) = ImportIppDms.IppDMSProductStructure.PositionedPartAssemblyDictionary
+                Dim PositionedPartAssemblyDictionary As ConcurrentDictionary(Of String, ClsIppDMSPartAssemblyPresenter) = ImportIppDms.IppDMSProductStructure.PositionedPartAssemblyDictionary
 
                 Dim PartPresenter As ClsIppDMSPartPresenter = Nothing
                 Dim PositionedPart As PositionedPart = Nothing

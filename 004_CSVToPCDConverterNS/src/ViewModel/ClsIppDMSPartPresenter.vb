@@ -41,7 +41,7 @@ Public Class ClsIppDMSPartPresenter
 
             ' SelectedItemsChanged is a shared event. Every presenter that gets this far is held
             ' by the event and receives every change.
-            AddHandler ClsIppDMSProductStructurePresenter.SelectedItemsChanged, AddressOf SelectedItemsHasChanged
+            AddHandler ClsIppDMSProductStructurePresenter.SelectedItemsChangedEvent, AddressOf SelectedItemsHasChanged
 
         Catch ex As Exception
             Dim strObjektName As String = $"{ConstClassName} - Sub New()"

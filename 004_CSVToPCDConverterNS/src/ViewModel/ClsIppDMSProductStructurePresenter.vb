@@ -318,11 +318,11 @@ Namespace ViewModel
                 Dim MyMethodName As String
                 MyMethodName = String.Format("{0} - Sub New(2)", ConstClassName)
                 Dim errormessage As String = ex.Message
-                Dim msg As Messages.SentMessagboxMessage = New Messages.SentMessagboxMessage(errormessage, MyMethodName, MessageBoxButton.OK, MessageBoxImage.Warning)
+                Dim msg As Common.BasisKlassen.Messages.SentMessagboxMessage = New Common.BasisKlassen.Messages.SentMessagboxMessage(errormessage, MyMethodName, MessageBoxButton.OK, MessageBoxImage.Warning)
                 ' Constructor errors go out through the messenger instead of a message box. The
                 ' pane stays half-initialised, and the worker never starts if the failure happens
                 ' before RunWorkerAsync.
-                WeakReferenceMessenger.Default.Send(Of Messages.SentMessagboxMessage)(msg)
+                WeakReferenceMessenger.Default.Send(Of Common.BasisKlassen.Messages.SentMessagboxMessage)(msg)
             End Try
         End Sub
 

@@ -81,7 +81,7 @@ Public Class ClsIppDMSQCGroupPresenter
       Catch ex As Exception
          Dim sTitel As String = $"{ConstClassName} - Sub New()"
          Dim sMsg As String = $"{ex.Message}{Environment.NewLine}{Environment.NewLine}{FeatureAndOperationView.ID} - {FeatureAndOperationView.CSVFeature.ToString}"
-         Dim VMMessage = New Messages.SentMessagboxMessage(sMsg, sTitel, MessageBoxButton.OK, MessageBoxImage.Warning)
+         Dim VMMessage = New Common.BasisKlassen.Messages.SentMessagboxMessage(sMsg, sTitel, MessageBoxButton.OK, MessageBoxImage.Warning)
          ' The message goes through the messenger, so a box appears only if a recipient is
          ' registered for SentMessagboxMessage.
          WeakReferenceMessenger.Default.Send(VMMessage)

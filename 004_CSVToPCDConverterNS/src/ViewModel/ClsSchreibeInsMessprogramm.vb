@@ -172,9 +172,9 @@ Public Class ClsSolveExpressions
             Me.Add(New ClsSolveExpression(Me.Cmds, "GETPROGRAMINFO", {"PARTPATH"}))
             Me.Add(New ClsSolveExpression(Me.Cmds, "GETPROGRAMINFO", {"TEMP", "TEMPZ"}))
 
-            Me.Add(New ClsSolveExpression(Me.Cmds, "PCDMISAPPLICATIONPATH"))
-            Me.Add(New ClsSolveExpression(Me.Cmds, "PCDMISSYSTEMVISIBLEDATAPATH"))
-            Me.Add(New ClsSolveExpression(Me.Cmds, "PCDMISSYSTEMHIDDENDATAPATH"))
+            Me.Add(New ClsSolveExpression(Me.Cmds, "PCDMISAPPLICATIONPATH", {}))
+            Me.Add(New ClsSolveExpression(Me.Cmds, "PCDMISSYSTEMVISIBLEDATAPATH", {}))
+            Me.Add(New ClsSolveExpression(Me.Cmds, "PCDMISSYSTEMHIDDENDATAPATH", {}))
 
             ' Repeats of earlier entries are kept; the collection allows duplicates and reads each
             ' entry on its own.

@@ -1,6 +1,7 @@
 Imports System.ComponentModel
 Imports System.Windows
 Imports System.Windows.Data
+Imports Threading = System.Threading
 Imports Common.PCDWrapper
 Imports Common.WpfCustomControlLib
 Imports CommunityToolkit.Mvvm

@@ -99,6 +99,9 @@ Namespace ViewModel
         UNIQUE_COORDINATE
         MULTIPLE_COORDINATE
         NOT_MAPPED
+        ''' <summary>Point-ID modes of a single feature that MultiConverter_IsResetButtonVisible treats like MULTIPLE_POINTID.</summary>
+        SingleMULTIPLE_POINTID
+        SingleDOUBLEORMOREPOINTIDS
     End Enum
 
     ''' <summary>

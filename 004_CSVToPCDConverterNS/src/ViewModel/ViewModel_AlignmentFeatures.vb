@@ -211,7 +211,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_RemoveAlignmentFromPCD As AsyncRelayCommand
             Get
                 If _Command_RemoveAlignmentFromPCD Is Nothing Then
-                    _Command_RemoveAlignmentFromPCD = New AsyncRelayCommand(AddressOf Command_RemoveAlignmentFromPCDFkt, AddressOf CommandDeleteAlignmentCanExecuteFkt)
+                    _Command_RemoveAlignmentFromPCD = New AsyncRelayCommand(Function(o) Command_RemoveAlignmentFromPCDFkt(), Function(o) CommandDeleteAlignmentCanExecuteFkt())
                 End If
                 Return _Command_RemoveAlignmentFromPCD
             End Get
@@ -371,7 +371,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_SetExecutionBlock As RelayCommand
             Get
                 If _Command_SetExecutionBlock Is Nothing Then
-                    _Command_SetExecutionBlock = New RelayCommand(New Action(Of Object)(AddressOf Command_SetExecutionBlockFkt), New Predicate(Of Object)(Function(a0) True))
+                    _Command_SetExecutionBlock = New RelayCommand(New Action(Of Object)(Sub(o) Command_SetExecutionBlockFkt()), New Predicate(Of Object)(Function(a0) True))
                 End If
                 Return _Command_SetExecutionBlock
             End Get
@@ -407,7 +407,7 @@ Namespace ViewModel
             Get
                 If _Command_ReplacePOAlignment Is Nothing Then
                     ' Enabled only while the presenter and its ReplacePOVectorPoints exist.
-                    _Command_ReplacePOAlignment = New AsyncRelayCommand(AddressOf Command_ReplacePOAlignmentFkt, Function() CSVFeaturesPresenter IsNot Nothing AndAlso CSVFeaturesPresenter.ReplacePOVectorPoints IsNot Nothing)
+                    _Command_ReplacePOAlignment = New AsyncRelayCommand(Function(o) Command_ReplacePOAlignmentFkt(), Function() CSVFeaturesPresenter IsNot Nothing AndAlso CSVFeaturesPresenter.ReplacePOVectorPoints IsNot Nothing)
                 End If
                 Return _Command_ReplacePOAlignment
             End Get
@@ -434,7 +434,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_WritePOAlignment As AsyncRelayCommand
             Get
                 If _Command_WritePOAlignment Is Nothing Then
-                    _Command_WritePOAlignment = New AsyncRelayCommand(AddressOf Command_WritePOAlignmentFkt, Function() CSVFeaturesPresenter IsNot Nothing AndAlso CSVFeaturesPresenter.WritePOAlignment IsNot Nothing)
+                    _Command_WritePOAlignment = New AsyncRelayCommand(Function(o) Command_WritePOAlignmentFkt(), Function() CSVFeaturesPresenter IsNot Nothing AndAlso CSVFeaturesPresenter.WritePOAlignment IsNot Nothing)
                 End If
                 Return _Command_WritePOAlignment
             End Get

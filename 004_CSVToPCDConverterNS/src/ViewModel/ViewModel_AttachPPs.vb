@@ -14,7 +14,7 @@ Namespace ViewModel
   ''' ViewModel_AttachPPs enthält eine Anzahl von ViewModel_AttachPP
   ''' </summary>
   Public Class ViewModel_AttachPPs
-    Inherits MTObservableCollection.MTObservableCollection(Of ViewModel_AttachPP)
+    Inherits Common.MTObservableCollection.MTObservableCollection(Of ViewModel_AttachPP)
 
 #Region "Fields"
     ''' <summary>

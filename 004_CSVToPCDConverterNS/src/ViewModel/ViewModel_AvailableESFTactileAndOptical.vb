@@ -75,7 +75,7 @@ Public Class ViewModel_AvailableESFTactileAndOptical
     <DebuggerBrowsable(DebuggerBrowsableState.Never)>
     Protected _ESF As AvailableESF
 
-    Public ReadOnly Property Localize As Localization.CSVConverterView.ViewModel.LocalizeCSV
+    Public ReadOnly Property Localize As Common.Localization.CSVConverterView.ViewModel.LocalizeCSV
         Get
             Return VM_AvailableESFsTactileAndOptical.CSVFeaturesPresenter.Localize
         End Get

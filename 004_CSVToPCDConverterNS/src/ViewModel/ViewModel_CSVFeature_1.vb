@@ -114,14 +114,14 @@ Namespace ViewModel
                        ByRef VM_FeatureAndOperation As ViewModel_FeatureAndOperation,
                        ByRef _VM_ESFs As ViewModel_ESF
                        )
-            ' Unlike the first constructor, this one assigns i_VM_FeatOrOPR and takes
+            ' Unlike the first constructor, this one assigns _VM_FeatOrOPR and takes
             ' VM_CSVFeatures from the ESF presenter. It does not attach the debug handler, does
             ' not build the Lanromex, BMW or company-specific attributes, and does not add anything to
             ' ReferencedInFeatAndOPRList.
             Const ConstProcedureName As String = "Sub New(5)"
             Try
                 InitializeView(CSVFeature)
-                i_VM_FeatOrOPR = VM_FeatureAndOperation
+                _VM_FeatOrOPR = VM_FeatureAndOperation
                 _VM_CSVFeatures = _VM_ESFs.CSVFeaturesPresenter
 
                 _VM_CSV_MST = New ViewModel_CSV_MST(_CSVFeature.MST, Me)

@@ -124,10 +124,10 @@ Namespace ViewModel
 
                         If liststring(0) IsNot Nothing = True Then
                             Dim File = liststring(0)
-                            ' The comment mode decides whether anything is imported. eNo_Comment
+                            ' The comment mode decides whether anything is imported. NOT_FOUND
                             ' skips both the product structure and the plan.
                             ImportIppDms.ProductStructureUpdateCommentMode = ImportIppDms.GetProductStructureFileStatus(liststring)
-                            If ImportIppDms.ProductStructureUpdateCommentMode <> ClsIppDms.ENUM_HEADER_COMMENT.eNo_Comment Then
+                            If ImportIppDms.ProductStructureUpdateCommentMode <> ClsImportIppDms.ENUM_PRODUCT_STRUCTURE.NOT_FOUND Then
                                 ' The product structure is imported before the plan is compared.
                                 ' It is read from ImportIppDms.FIProductStructure, not from the
                                 ' picked file.

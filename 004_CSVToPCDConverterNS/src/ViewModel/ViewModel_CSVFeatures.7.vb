@@ -684,7 +684,7 @@ Namespace ViewModel
         ''' <summary>
         ''' Raises this class's own PropertyChanged event, which is declared in the region below.
         ''' </summary>
-        Protected Sub OnPropertyChanged(propertyName As String)
+        Protected Sub OnPropertyChanged(<System.Runtime.CompilerServices.CallerMemberName> Optional propertyName As String = Nothing)
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
         End Sub
 

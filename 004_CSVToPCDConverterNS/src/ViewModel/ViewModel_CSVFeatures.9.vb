@@ -241,7 +241,7 @@ Namespace ViewModel
                         ImportIppDms.ProductStructureUpdateCommentMode = ImportIppDms.GetProductStructureFileStatus(paths.Select(Function(f) f.FullName).ToList)
                         ' With no product structure update needed, the method stops here, and the
                         ' imported file list in the settings keeps its previous value.
-                        If ImportIppDms.ProductStructureUpdateCommentMode = ENUM_ProductStructureUpdateComment.None Then
+                        If ImportIppDms.ProductStructureUpdateCommentMode = ClsImportIppDms.ENUM_PRODUCT_STRUCTURE.NOT_FOUND Then
                             Return
                         End If
                         ' The product structure is imported before the plan file is read.

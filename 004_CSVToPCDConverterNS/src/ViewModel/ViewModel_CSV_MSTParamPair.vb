@@ -159,7 +159,7 @@ Namespace ViewModel
                 Next
 
             Catch ex As Exception
-                WpfCustomControlLib.CustomMessageBox.Show(ex.Message, NameOf(FindByRoleName), MessageBoxButton.OK, MessageBoxImage.Warning)
+                Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, NameOf(FindByRoleName), MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
 
             Return Found

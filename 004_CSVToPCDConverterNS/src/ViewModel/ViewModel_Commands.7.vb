@@ -155,7 +155,7 @@ Partial Public Class ViewModel_Commands
                                    ' True remains until Command_VerifyAll resets it.
                                    For Each vm_FoA As ViewModel_FeatureAndOperation In FoAs
 
-                                       Dim F As ClsWrappedFeature = CSVFeaturesPresenter.WrappedPPs.FindFeatureByID(vm_FoA.ID)
+                                       Dim F As Common.PCDWrapper.ClsCommandWrapper = CSVFeaturesPresenter.WrappedPPs.FindFeatureByID(vm_FoA.ID)
                                        Dim VectorPointID As String = String.Empty
 
                                        ' A feature found under its own ID counts as present, and

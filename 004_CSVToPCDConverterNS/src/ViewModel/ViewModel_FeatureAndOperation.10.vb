@@ -368,7 +368,7 @@ Namespace ViewModel
                 If colMatches.Count = 0 Then
                     Return False
                 End If
-                AusrichtKommentarAufT1 = Get_AlignmentCommentFromCSVFeature(sTComment)
+                AusrichtKommentarAufT1 = Get_AlignmentCommentFromCSVFeature({sTComment})
                 ' Only the first identifier match is used for the feature number.
                 match = colMatches(0)
                 Dim RegexFeatureAlignmentAxis As String = SharedPattern.RegexPattern.RPSMainAlignAxis

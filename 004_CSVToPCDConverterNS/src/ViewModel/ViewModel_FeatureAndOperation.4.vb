@@ -435,7 +435,7 @@ Namespace ViewModel
                 ' This must come after the feature list is filled. In this constructor the list
                 ' holds at most the single feature added above, so the alignment list has zero or
                 ' one entry.
-                ListCSVFeatureInAlignmentView = VM_CSVFeatureList.Where(Of ViewModel_CSVFeature)(Function(x) IsCSVFeatureUseableInAlignment(x)).ToList
+                ListCSVFeatureInAlignmentView = VM_CSVFeatureList.Where(Function(x) IsCSVFeatureUseableInAlignment(x)).ToList
 
                 AddHandler EventPOPointWasAdded, AddressOf POPointWasAddedHandler
 

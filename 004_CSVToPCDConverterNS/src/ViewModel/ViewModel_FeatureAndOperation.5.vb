@@ -576,7 +576,7 @@ Namespace ViewModel
 
         Private Sub AddToCSVFeaturePresenterList(ByVal _CSVFeaturePresenter As ViewModel_CSVFeature)
 
-            Dim methodName As String = $"{ConstClassName} - {New Diagnostics.StackTrace().GetFrame(0).GetMethod().Name}"
+            Dim methodName As String = $"{ConstClassName} - {New System.Diagnostics.StackTrace().GetFrame(0).GetMethod().Name}"
             Dim MethodeName As String = $"{ConstClassName} - {"AddToCSVFeaturePresenterList"}"
 
             Try

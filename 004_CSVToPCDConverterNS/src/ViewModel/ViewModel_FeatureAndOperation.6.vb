@@ -199,10 +199,10 @@ Namespace ViewModel
                     'mark or unmark feature
                     tmpVM_Feature.IsMarkedForFlipVector = value
 
-                    ' The command text is read only when a VW feature is attached. Nothing else in
+                    ' The command is read only when a VW feature is attached. Nothing else in
                     ' this setter depends on it.
                     If tmpVM_Feature.VWFeature IsNot Nothing Then
-                        Dim tmpPCDCmd As String = tmpVM_Feature.VWFeature.PCDCmd
+                        Dim tmpPCDCmd As PCDLRN.Command = tmpVM_Feature.VWFeature.PCDCmd
                     End If
 
                     'flip or unflip vector

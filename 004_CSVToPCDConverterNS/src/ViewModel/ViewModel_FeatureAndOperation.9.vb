@@ -53,14 +53,14 @@ Namespace ViewModel
                     IsAln_fy = _StatusAlignmentFeature.IsAln_Y
                     IsAln_fz = _StatusAlignmentFeature.IsAln_Z
                 Else
-                    ' ITERATION fills the IsAln_f* flags, while DKF and EZ fill IsAln_X/Y/Z. For
+                    ' ITERATION fills the IsAln_f* flags, while RPS and 3-2-1 fill IsAln_X/Y/Z. For
                     ' any other alignment type, both sets keep their previous values.
                     Select Case _CSVFeatureInAlignmentView.StatusAlignmentFeatureView.AlGCommandView.AlignmentType
                         Case ENUM_ALIGNMENT_FROMCSVFILE_TYPE.ITERATION
                             IsAln_fx = _StatusAlignmentFeature.IsAln_X
                             IsAln_fy = _StatusAlignmentFeature.IsAln_Y
                             IsAln_fz = _StatusAlignmentFeature.IsAln_Z
-                        Case ENUM_ALIGNMENT_FROMCSVFILE_TYPE.DKF, ENUM_ALIGNMENT_FROMCSVFILE_TYPE.EZ
+                        Case ENUM_ALIGNMENT_FROMCSVFILE_TYPE.RPS, ENUM_ALIGNMENT_FROMCSVFILE_TYPE.DREI_ZWEI_EINS
                             IsAln_X = _StatusAlignmentFeature.IsAln_X
                             IsAln_Y = _StatusAlignmentFeature.IsAln_Y
                             IsAln_Z = _StatusAlignmentFeature.IsAln_Z

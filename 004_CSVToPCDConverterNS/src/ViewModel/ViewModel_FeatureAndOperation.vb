@@ -812,13 +812,13 @@ Partial Public Class ViewModel_FeatureAndOperation
 #Region "PP Functions with more Parameters"
 
     ''' <summary>
-    ''' These events are Private, so only code in this class can raise or handle them.
+    ''' Only this class raises these events. The execution-order list handles the two public ones.
     ''' </summary>
-    Private Event EventTrackIsAlreadyPresent As EventTrackIsAlreadyPresentEventHandler
+    Public Event EventTrackIsAlreadyPresent As EventTrackIsAlreadyPresentEventHandler
 
     Private Event EventPOPointWasAdded As EventPOPointWasAddedEventHandler
 
-    Private Event EventIsSelectedHasChanged As EventIsSelectedHasChangedEventHandler
+    Public Event EventIsSelectedHasChanged As EventIsSelectedHasChangedEventHandler
 
 #End Region ' Added To PP
 

@@ -36,7 +36,7 @@ Imports Common.PCDmis
 Imports Common.PCDmis.ProbeData
 Imports Common.PCDmis.ProbeData.Probe
 Imports CSVToPCDConverter_NS.ViewModel.Services.PresenterServices
-Imports Common.MTObservableCollection.MTObservableCollection
+Imports Common.MTObservableCollection.MTObservableCollection(Of CSVToPCDConverter_NS.ViewModel.ViewModel_FeatureAndOperation)
 
 Namespace ViewModel
     Partial Public Class ViewModel_FeaturesAndOperationsInExecutionOrder
@@ -419,7 +419,7 @@ Namespace ViewModel
                     '' Das VM verfügt über zusätzlich Eigenschaften, die zur Darstellung und Änderung dienen.
                     Add(_Feature)
                     'Überprüfung VM_CSVFeaturemit rFeature, ein zusätzlicher Test zur Sicherheit.
-                    Dim bisrfeature As Boolean = _Feature.VM_CSV.VM_RmeasFeature
+                    Dim bisrfeature As Boolean = _Feature.VM_CSV.VM_RmeasFeature IsNot Nothing
                 End If
 
                 If AsyncWorker IsNot Nothing And AsyncWorker.IsBusy = True Then

@@ -13,6 +13,7 @@ Imports Common.CADAccessLib
 Imports Common.CommonEnumerations
 Imports Common.Helper
 Imports Common.Helper.AlnoTro
+Imports Common.PCDWrapper
 Imports Common.PCDWrapper.ClsCommandsWrapper
 Imports Common.PCDWrapper.ClsCPFCommandPresenter
 Imports Common.PCDWrapper.ClsOPRCommandPresenter
@@ -27,7 +28,7 @@ Imports Common.ProcessThePPCommands.SharedPattern
 Namespace ViewModel
 
     Partial Public Class ViewModel_FeaturesAndOperationsInExecutionOrder
-        Inherits MTObservableCollection.MTObservableCollection(Of ViewModel_FeatureAndOperation)
+        Inherits Common.MTObservableCollection.MTObservableCollection(Of ViewModel_FeatureAndOperation)
         Implements IDisposable
         Implements AvalonDock.Presentation.ViewModel.IAvalonPane
         Implements INotifyPropertyChanged
@@ -39,7 +40,7 @@ Namespace ViewModel
         ' CSVFeatures wird im Konstruktor von CSVFeatures erstellt.
         ' Hier wird "assigned" die erste Stufe der Ausgabegröße ViewModel_FeaturesAndOperationsInExecutionOrder festgelegt 
         ' Wird bei CSV-Import aufgerufen: 
-        Public Sub New(ByRef VM_FeaturesAndOperations As MTObservableCollection.MTObservableCollection(Of ViewModel_FeatureAndOperation), ByRef _CSVFeaturePresenter As ViewModel_CSVFeatures)
+        Public Sub New(ByRef VM_FeaturesAndOperations As Common.MTObservableCollection.MTObservableCollection(Of ViewModel_FeatureAndOperation), ByRef _CSVFeaturePresenter As ViewModel_CSVFeatures)
             MyBase.New()
             Dim strFunctionName As String = $"ConstClassName - Sub New(2)"
             Try

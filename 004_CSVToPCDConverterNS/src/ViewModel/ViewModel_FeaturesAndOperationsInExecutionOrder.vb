@@ -45,7 +45,7 @@ Namespace ViewModel
         Private _VM_UnsupportedFeaturesForFlipOperation As List(Of ViewModel_FeatureAndOperation)
         Private _UnsupportedFeaturesMode As ENUM_UNSUPPORTED_FEATURES
 
-        Private _Thread As Threading.Thread
+        Private _Thread As System.Threading.Thread
 
         Private _IPEUidMappen As Common.SerializableCommentClasses.IPP_DMS.ClsIPEMappenItem
 

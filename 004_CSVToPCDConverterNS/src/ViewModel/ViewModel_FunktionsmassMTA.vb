@@ -739,7 +739,7 @@ Namespace ViewModel
             Dim h_wndCurrent As IntPtr
             ' Find first of all windows (parent window) that matches a certain caption.
             h_wndCurrent = NativeMethods.GetDesktopWindow()
-            h_wndCurrent = NativeMethods.GetWindow(h_wndCurrent, NativeMethods.GW_CHILD)
+            h_wndCurrent = NativeMethods.GetWindow(h_wndCurrent, NativeMethods.GetWindowConstants.GW_CHILD)
 
             Try
                 ' Nun haben wir erstes Fenster
@@ -753,7 +753,7 @@ Namespace ViewModel
 
                     ' Only top-level windows that have child windows and are visible are examined,
                     ' because the dialog's buttons are its child windows.
-                    Dim h_wndTmp As IntPtr = NativeMethods.GetWindow(h_wndCurrent, NativeMethods.GW_CHILD)
+                    Dim h_wndTmp As IntPtr = NativeMethods.GetWindow(h_wndCurrent, NativeMethods.GetWindowConstants.GW_CHILD)
                     If Not h_wndTmp.ToInt32 = 0 Then
                         Dim h_style As Integer = NativeMethods.GetWindowLong(h_wndCurrent, NativeMethods.GWL_STYLE)
                         If (h_style And NativeMethods.WS_VISIBLE) = NativeMethods.WS_VISIBLE Then
@@ -783,7 +783,7 @@ Namespace ViewModel
                     End If
                     ' GW_CHILD of the desktop gave the first top-level window. GW_HWNDNEXT walks
                     ' its siblings until the handle becomes zero.
-                    h_wndCurrent = NativeMethods.GetWindow(h_wndCurrent, NativeMethods.GW_HWNDNEXT)
+                    h_wndCurrent = NativeMethods.GetWindow(h_wndCurrent, NativeMethods.GetWindowConstants.GW_HWNDNEXT)
                 End While
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message, "ViewModel_Funktionsmass - Click_ButtonToCloseTheCommandDialog()", MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -793,7 +793,7 @@ Namespace ViewModel
         Private Sub Click_ButtonsInDialog(ByVal lhWndParent As Integer)
             Dim h_wndCurrent As IntPtr
             Try
-                h_wndCurrent = NativeMethods.GetWindow(New IntPtr(lhWndParent), NativeMethods.GW_CHILD)
+                h_wndCurrent = NativeMethods.GetWindow(New IntPtr(lhWndParent), NativeMethods.GetWindowConstants.GW_CHILD)
                 While (Not h_wndCurrent.ToInt32 = 0)
                     If (NativeMethods.GetWindowLong(h_wndCurrent, NativeMethods.GWL_STYLE) And NativeMethods.WS_VISIBLE) = NativeMethods.WS_VISIBLE Then
 
@@ -822,7 +822,7 @@ Namespace ViewModel
 
                         End If
                     End If
-                    h_wndCurrent = NativeMethods.GetWindow(h_wndCurrent, NativeMethods.GW_HWNDNEXT)
+                    h_wndCurrent = NativeMethods.GetWindow(h_wndCurrent, NativeMethods.GetWindowConstants.GW_HWNDNEXT)
                 End While
 
                 ' The down and up messages together act as one left click on the found button.

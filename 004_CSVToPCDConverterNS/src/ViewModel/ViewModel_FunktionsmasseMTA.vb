@@ -374,7 +374,7 @@ Namespace ViewModel
             Dim myRetValue = False
             Try
                 Dim vmList As List(Of ViewModel_Funktionsmasse) = New List(Of ViewModel_Funktionsmasse)
-                For Each item In VM_CSVFeatures.VM_AvalonWorkspace._files
+                For Each item As Object In VM_CSVFeatures.VM_AvalonWorkspace._files
                     If TypeOf item Is ViewModel_Funktionsmasse Then
                         vmList.Add(DirectCast(item, ViewModel_Funktionsmasse))
                     End If

@@ -320,7 +320,7 @@ Namespace ViewModel
                                                                          "Command_TestPerformance")
                             Try
 
-                                Dim colWrapped As System.Collections.ObjectModel.ObservableCollection(Of ClsWrappedCommand) = Me.VM_CSVFeatures.WrappedCommands
+                                Dim colWrapped As ClsCommandsWrapper = Me.VM_CSVFeatures.WrappedCommands
                                 Dim StartTime = Now()
                                 For Each IppDMSVWfeatures As ViewModel_FeatureAndOperation In Me.VM_CSVFeatures.VM_FeaturesAndOperationsInExecutionOrder.
                                     CollectionView_FeatureAndOperation

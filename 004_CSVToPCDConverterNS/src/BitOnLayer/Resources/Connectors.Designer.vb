@@ -1,0 +1,28 @@
+Option Strict On
+Option Explicit On
+
+Namespace BitOnLayer.Resources
+
+    ''' <summary>
+    ''' The texts of the filter connectors (Connector of LambdaExpressionBuilder.Common), keyed by the
+    ''' member name; read through ResourceManager (see Connectors.resx).
+    ''' </summary>
+    Public Class Connectors
+
+        Private Shared resourceMan As Global.System.Resources.ResourceManager
+
+        Friend Sub New()
+        End Sub
+
+        Public Shared ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    resourceMan = New Global.System.Resources.ResourceManager("CSVToPCDConverter_NS.Connectors", GetType(Connectors).Assembly)
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+    End Class
+
+End Namespace
