@@ -20,6 +20,10 @@ Namespace Common.Math
         Public Function Floor(d As Decimal) As Decimal
             Return System.Math.Floor(d)
         End Function
+        ''' <summary>The magnitude; a threshold kept as text converts to its number here.</summary>
+        Public Function Abs(d As Double) As Double
+            Return System.Math.Abs(d)
+        End Function
     End Module
 
 End Namespace

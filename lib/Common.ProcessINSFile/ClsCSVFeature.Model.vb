@@ -54,10 +54,15 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         ''' <summary>Attributes of IXVIVAN, BMW and MTA inspection plans; Nothing for a feature of a CSV file.</summary>
         Public Property IXVIVANAttributes As Object
         Public Property BMWAttributes As Object
-        Public Property MathAttibutesMTA As Object
+        ''' <summary>The hole geometry of the feature, computed from its current values.</summary>
+        Public ReadOnly Property MathAttibutesMTA As VWLochmessung.ClsMathAttibutesMTA
+            Get
+                Return New VWLochmessung.ClsMathAttibutesMTA(Me)
+            End Get
+        End Property
         Public Property FeatureData As Object
         ''' <summary>The hit pattern of a VW hole measurement, set by the program.</summary>
-        Public Property Hitpattern As Object
+        Public Property Hitpattern As VWLochmessung.ClsHitPattern
         Public Property IppDmsFeature As IppDMSServiceLibraryNS.IppDMSwh.IppDmsFeature
         Public Property IppDmsPlan As IppDMSServiceLibraryNS.IppDMSwh.IPlan
         Public Property AvailableESFOptical As Global.Common.ProcessINSFile.AvailableESF

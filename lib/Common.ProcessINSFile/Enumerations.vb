@@ -194,19 +194,6 @@ Namespace Common.ProcessINSFile.ProcessINSFile
         Warning = ENUM_STATUS_TYPE.ENUM_WARNING
     End Enum
 
-End Namespace
-
-Namespace Common.ProcessINSFile
-
-    ''' <summary>The kind of feature an available ESF (measuring principle) stands for.</summary>
-    Public Enum ENUM_AVAILABLE_ESFTYPE
-        UNKOWN
-        HOLE
-        CONTOURPOINT
-        POINT
-        STANDARDPART
-    End Enum
-
     ''' <summary>
     ''' The measuring principles (the last two letters of a feature name, see ClsCSVFeature.VWMP) by
     ''' their strategy names; NONE for a name without one of them.
@@ -260,6 +247,19 @@ Namespace Common.ProcessINSFile
         TELRILIN_XC
         TELRILIN_XD
         TELRILIN_ZZ
+    End Enum
+
+End Namespace
+
+Namespace Common.ProcessINSFile
+
+    ''' <summary>The kind of feature an available ESF (measuring principle) stands for.</summary>
+    Public Enum ENUM_AVAILABLE_ESFTYPE
+        UNKOWN
+        HOLE
+        CONTOURPOINT
+        POINT
+        STANDARDPART
     End Enum
 
 End Namespace

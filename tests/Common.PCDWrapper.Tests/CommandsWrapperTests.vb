@@ -38,6 +38,7 @@ Public Class CommandsWrapperTests
         Assert.Equal("F1", uidF1.FindCommandFromUid().ID)
         Assert.Equal(5, uidF1.IndexInPP)
         Assert.True(uidF1.Equals(New Common.PCDWrapper.ClsUID(cmds.Item("F1"))))
+        Assert.True(uidF1 = New Common.PCDWrapper.ClsUID(cmds.Item("F1")) AndAlso uidF1 <> New Common.PCDWrapper.ClsUID(cmds.Item("F2")))
 
         ' The cursor behind F1: the next command follows it; above F1: the next one precedes it.
         uidF1.FindCommandAndPositionCursorBehindIt()

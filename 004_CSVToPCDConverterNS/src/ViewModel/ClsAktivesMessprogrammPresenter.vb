@@ -781,7 +781,7 @@ Namespace ViewModel
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
         End Sub
 
-        Public Event PropertyChanged As PropertyChangedEventHandler Implements IAvalonPane.PropertyChanged, INotifyPropertyChanged.PropertyChanged
+        Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
 #End Region
 

@@ -161,7 +161,7 @@ Public Class ClsAttachPartProgramPresenter
     ''' the pane property names raised here, not the collection's own Count and indexer notices.
     ''' Item changes still arrive through CollectionChanged.
     ''' </summary>
-    Public Shadows Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged, IAvalonPane.PropertyChanged
+    Public Shadows Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
     Protected Sub OnPropertyChanged(propertyName As String)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub

@@ -1393,10 +1393,14 @@ Namespace ViewModel
             End Set
         End Property
 
-        Public ReadOnly Property SelectedItem As ViewModel_FeatureAndOperation
+        Public Property SelectedItem As ViewModel_FeatureAndOperation
             Get
                 Return _SelectedItem
             End Get
+            Set(value As ViewModel_FeatureAndOperation)
+                _SelectedItem = value
+                OnPropertyChanged(New PropertyChangedEventArgs("SelectedItem"))
+            End Set
         End Property
 
         Public Property IsPresentPartially As Boolean

@@ -1,3 +1,4 @@
+Imports Common
 Imports Common.PCDmis
 
 Namespace ViewModel

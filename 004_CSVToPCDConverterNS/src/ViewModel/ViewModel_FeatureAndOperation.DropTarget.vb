@@ -1,4 +1,5 @@
 Imports GongSolutions.Wpf.DragDrop
+Imports GongSolutions.Wpf.DragDrop.Utilities
 
 Namespace ViewModel
 
