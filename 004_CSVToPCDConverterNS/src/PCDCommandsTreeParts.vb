@@ -16,9 +16,30 @@ Public Class Behavior
     End Sub
 End Class
 
-''' <summary>The tree item of a part-program command in Window_PCDCommands.</summary>
+''' <summary>The tree of Window_PCDCommands, whose items are TreeViewItemPCDCommand as its item style expects.</summary>
+Public Class TreeViewPCDCommands
+    Inherits TreeView
+
+    Protected Overrides Function GetContainerForItemOverride() As DependencyObject
+        Return New TreeViewItemPCDCommand()
+    End Function
+
+    Protected Overrides Function IsItemItsOwnContainerOverride(item As Object) As Boolean
+        Return TypeOf item Is TreeViewItemPCDCommand
+    End Function
+End Class
+
+''' <summary>The tree item of a part-program command in Window_PCDCommands; its children are of the same kind.</summary>
 Public Class TreeViewItemPCDCommand
     Inherits TreeViewItem
+
+    Protected Overrides Function GetContainerForItemOverride() As DependencyObject
+        Return New TreeViewItemPCDCommand()
+    End Function
+
+    Protected Overrides Function IsItemItsOwnContainerOverride(item As Object) As Boolean
+        Return TypeOf item Is TreeViewItemPCDCommand
+    End Function
 End Class
 
 ''' <summary>
