@@ -22,22 +22,37 @@ Public Class CSVFeaturesChecksTests
         "PT,P1_AA,0,0,0,0,0,1,,,,,,,,,,,,,,M1",
         "PT,P2_AA,1,0,0,0,0,1,,,,,,,,,,,,,,M2",
         "PT,F1,2,0,0,1,0,0",
-        "PT,E1_BA,2,0,0,1,0,0",
+        "PT,E1_BA,2,0,0,1,0,0,,,,,,,,,,,,PL1",
         "OPR,E1_BA,EDGE,2,TELRILIN_PRE_PROBING_PT1,F1,TELRILIN_FORM_PT1,P2_AA",
         "OPR,X9,SYM,2,P1_AA,MISSING",
         "OPR,NOROW,SYM,1,P1_AA",
         "PT,P1_AA,5,5,5,0,0,1",
         "ALG,A1,RPS,WKS,1,5,0.01",
-        "RFT,A1,P1_AA,X"}
+        "RFT,A1,P1_AA,X",
+        "OPR,E1_BA2,EDGE,2,F1",
+        "MST,M2,TELRILIN_OFFSET_PROBING_PT,4",
+        "MST,M3,TELRILIN_OFFSET_PROBING_PT",
+        "PLN,PL1,2,0,0,1,0,0"}
 
     <Fact>
     Public Sub Reading_LinksOperationsAndReferences_AndKeepsWhatItLeavesOut()
         Dim All As New ClsCSVFeatures(New oCSVSettings With {.Firma = ENUM_COMPANIES.VW})
         Dim IsOK = All.Einlesen_CSVDatei(WriteCSV(Lines), All, All.CSVSettings, ENUM_OPERATION.SelectCSVDIALOGIPPFile, Nothing, CancellationToken.None)
+        Dim Distances As New MemoryStream
+        All.StreamWriter_DistancesToSectionCutPlanes = New StreamWriter(Distances)
         All.Create_TheExecutionOrderedLists(CancellationToken.None, Nothing)
+        All.StreamWriter_DistancesToSectionCutPlanes.Flush()
 
         Assert.False(IsOK)
+        ' The duplicate feature, the operation with too few fields, the MST defined twice and the MST
+        ' with an odd field count are reported while reading; the operations left out after it.
+        Assert.Equal({10, 13, 14, 15, 8, 8, 9}, All.StatusCSVImport.Select(Function(x) x.CSVFeature.LineNumberInCSVFile))
+        ' The features of the operations left out stand on their own; the plane goes to the planes.
+        Assert.Equal({"P1_AA", "E1_BA"}, All.AllCSVFeaturesAndOperationsInExecutionOrder.Select(Function(x) x.ID))
+        Assert.Equal({"PL1"}, All.PlaneFeatureDictionary.Keys)
         Dim OPR = Assert.Single(All.AllCSVFeaturesAndOperationsInExecutionOrder.OfType(Of CSV_OPR))
+        Assert.Equal({"PL1;F1;0.000", "PL1;P2_AA;-1.000"}, Text.Encoding.UTF8.GetString(Distances.ToArray()).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries))
+        Assert.False(All.Verify_ThatAllPointsLayInSectionCutPlane(OPR.CSVFeature.SectionCutPlane, OPR.FeatureInExecutionOrder, Nothing))
         Assert.Equal({"TELRILIN_PRE_PROBING_PT1:F1", "TELRILIN_FORM_PT1:P2_AA"}, OPR.Pairs.Select(Function(p) $"{p.RoleName}:{p.FeatureName}"))
         Assert.Same(OPR, All.FindCSVFeatureByName("F1").OPR)
         Assert.Same(OPR, OPR.CSVFeature.OPR)
@@ -48,6 +63,7 @@ Public Class CSVFeaturesChecksTests
         Assert.Equal({"NOROW"}, All.IncompleteOPRCommands.Select(Function(x) x.Name))
         Assert.False(All.Verify_ThatAllOPRAreDefinedCompletely())
         Assert.Equal({"P1_AA"}, All.DuplicateFeaturesDictionary.Keys)
+        Assert.Equal("0", All.FindCSVFeatureByName("P1_AA").X)
         Assert.True(All.AreDuplicateFeaturesPresentInTheCSVFiles)
         Dim RFT = Assert.Single(Assert.Single(All.allALGCommands).RFTFeatureCommandList)
         Assert.Equal("P1_AA X", RFT.ReferenceFeature & " " & String.Join(" ", RFT.Parameters))
