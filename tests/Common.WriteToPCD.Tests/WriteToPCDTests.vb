@@ -29,7 +29,7 @@ Public Class WriteToPCDTests
     <Fact>
     Public Sub Feature_IsWrittenWithTipAutoFeatureAndDimension_InThatOrder()
         Dim cmd = NewProgram()
-        Dim f = Feature("CIR", "H1", "10.5", "20", "-3", "0", "0", "1")
+        Dim f = Feature("CIR", "H1", "10.5", "20", "-3", "1", "0", "0")
         f.Var1 = "8"
         f.ArmAssignment = ENUM_ARMASSIGNMENT.SLAVE
         f.TG = New CSV_TG()
@@ -47,7 +47,8 @@ Public Class WriteToPCDTests
         Dim cmds = cmd.Parent
         Assert.Equal(New OBTYPE() {OBTYPE.LABEL, OBTYPE.SET_ACTIVE_TIP, OBTYPE.eFeatAutoCircle, OBTYPE.OBTYPE_COMMENT, OBTYPE.DIMENSION_START_LOCATION,
                       OBTYPE.DIMENSION_X_LOCATION, OBTYPE.DIMENSION_D_LOCATION, CType(1001, OBTYPE)}, Types(cmds).ToArray())
-        Assert.Equal("T2A0B0", cmds.Item(2).ActiveTipCommand.TipID)
+        ' The tip angles follow the feature vector.
+        Assert.Equal("T2A90B90", cmds.Item(2).ActiveTipCommand.TipID)
 
         Dim circle = cmds.Item("H1")
         Assert.True(circle.SlaveArm)
@@ -62,15 +63,6 @@ Public Class WriteToPCDTests
         Assert.Equal({8.0, 0.2, -0.1}, {writer.CM_DimensionCommand.DIMENSION_D_LOCATION.NOMINAL, writer.CM_DimensionCommand.D_UpTol, writer.CM_DimensionCommand.D_LoTol})
         Assert.Same(anchor.Parent, cmds)
         Assert.Equal(8, cmds.IndexOf(anchor))
-    End Sub
-
-    <Fact>
-    Public Sub Tip_AnglesFollowTheVectorAndTheIncrement()
-        Dim cmd = NewProgram()
-        Dim f = Feature("PT", "P1", "0", "0", "0", "1", "0", "0")
-        Dim writer As New ClsWritePCDCommandsFromCSVFeature(f, Nothing)
-        writer.Schreibe_Taster(cmd, 1, 0)
-        Assert.Equal("T1A90B90", cmd.ActiveTipCommand.TipID)
     End Sub
 
     <Fact>
