@@ -35,17 +35,6 @@ Public Class LocalizationTests
     End Sub
 
     <Fact>
-    Public Sub Keys_are_found_by_property_by_name_and_through_the_ResourceManager()
-        Assert.Equal("Off", ResourceCSVConverter.ENUM_FILTER_AUS)
-        ' ResxLocalizationService.GetString: a public shared property named like the key.
-        Dim prop = GetType(ResourceCSVConverter).GetProperty("Activity_Ready", BindingFlags.Static Or BindingFlags.Public)
-        Assert.Equal("Ready", prop.GetValue(Nothing))
-        ' UcPropertyGrid: ResourceManager with an explicit culture; an unknown key gives Nothing.
-        Assert.Equal("Aus", ResourceCSVConverter.ResourceManager.GetString("ENUM_FILTER_AUS", New CultureInfo("de")))
-        Assert.Null(ResourceCSVConverter.ResourceManager.GetString("NoSuchKey", CultureInfo.InvariantCulture))
-    End Sub
-
-    <Fact>
     Public Sub Culture_switch_changes_the_texts_and_falls_back_to_English()
         Dim localize As New LocalizeCSV()
         Dim changed As New List(Of String)

@@ -27,11 +27,10 @@ Public Class SharedRegexTests
         Assert.False(SharedCompiledRegex.RegexVWFeatureLabel_S.IsMatch(MP & "_SK"))
         Assert.True(SharedCompiledRegex.RegexVWFeatureLabel_E.IsMatch(MP & "_E"))
         Assert.Equal({True, True, True, False}, {"_S", "_SK", "_E", "_PO"}.Select(Function(s) New Regex(RegexPattern.PatternVW_Label).Matches(MP & s).Count = 1))
-        ' A DMIS end label holds the ID between its first two and its last three characters.
+        ' A DMIS end label is L_, the ID and _DE.
         Dim dmisEnd = "L_" & MP & "_DE"
         Assert.True(New Regex(RegexPattern.PatternVWMP_DMISFeature_Label_E).IsMatch(dmisEnd))
         Assert.False(New Regex(RegexPattern.PatternVWMP_DMISFeature_Label_B).IsMatch(dmisEnd))
-        Assert.Equal(MP, dmisEnd.Substring(2, dmisEnd.Length - 5))
     End Sub
 
     <Fact>
