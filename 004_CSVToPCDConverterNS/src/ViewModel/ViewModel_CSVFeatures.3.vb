@@ -571,6 +571,7 @@ Namespace ViewModel
             End Get
             Set(value As ClsAccessTheInspectionFilesCommentCommand)
                 _AccessTheInspectionFilesComment = value
+                OnPropertyChanged(NameOf(AccessTheInspectionFilesComment))
             End Set
         End Property
 
@@ -599,6 +600,7 @@ Namespace ViewModel
             End Get
             Set(value As ClsInspectionPlanMappen)
                 _MappingPlanFeatureToCommandsPresenter = value
+                OnPropertyChanged(NameOf(MappingPlanFeatureToCommandsPresenter))
             End Set
         End Property
 

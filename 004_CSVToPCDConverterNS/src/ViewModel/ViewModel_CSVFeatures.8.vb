@@ -375,8 +375,8 @@ Namespace ViewModel
         Private Sub WriteToCommentCommand()
             Dim methodName As String = String.Format("{0} - {1}", ConstClassName, "Command_WriteToCommentCommand")
             Try
-                Dim commentCommand As New ClsAccessTheInspectionFilesCommentCommand(Me)
-                VM_AvalonWorkspace._files.Add(commentCommand)
+                AccessTheInspectionFilesComment = New ClsAccessTheInspectionFilesCommentCommand(Me)
+                VM_AvalonWorkspace._files.Add(AccessTheInspectionFilesComment)
             Catch ex As Exception
                 s_dialogService.ShowError(ex.Message, methodName)
             End Try
