@@ -132,11 +132,29 @@ Namespace Common.CADAccessLibrary.ViewModel
 
         Private _UpdateStatus As ENUM_UPDATE_STATUS
         Private _LCV_AllCADPoints As ListCollectionView
+        Private _PCDFeatureView As PCDFeatureView
+        Private _ProjectedPointView As New ProjectedPointView
 
         Public ReadOnly Property Settings As CadAccessSettingsViewModel
         Public ReadOnly Property PP As PartProgram
         Public Property PCDFeatureView As PCDFeatureView
-        Public Property ProjectedPointView As New ProjectedPointView
+            Get
+                Return _PCDFeatureView
+            End Get
+            Set(value As PCDFeatureView)
+                _PCDFeatureView = value
+                RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(NameOf(PCDFeatureView)))
+            End Set
+        End Property
+        Public Property ProjectedPointView As ProjectedPointView
+            Get
+                Return _ProjectedPointView
+            End Get
+            Set(value As ProjectedPointView)
+                _ProjectedPointView = value
+                RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(NameOf(ProjectedPointView)))
+            End Set
+        End Property
         Public Property CADSliceView As CADSliceView
         ''' <summary>The CAD points found for the features read so far.</summary>
         Public ReadOnly Property CADPointsListForAllFeaturePoints As New List(Of VectorPoint)
