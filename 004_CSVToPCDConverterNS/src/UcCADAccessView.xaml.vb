@@ -6,7 +6,7 @@ Partial Public Class UcCADAccessView
 #Region "Constructors"
 
   ''' <summary>
-  ''' The XAML defines no content, so the view stays empty until children are added.
+  ''' Loads the XAML: the CAD access commands and the values of the feature read last.
   ''' </summary>
   Public Sub New()
 

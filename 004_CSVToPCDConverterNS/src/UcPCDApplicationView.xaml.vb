@@ -1,7 +1,7 @@
 Imports System.Windows.Controls
 
 ''' <summary>
-''' The XAML only declares namespaces and no visual content, so nothing is drawn.
+''' Shows the host application of a PCDApplicationPresenter and its wrapped part programs.
 ''' </summary>
 Public Class UcPCDApplicationView
     Inherits UserControl

@@ -16,7 +16,7 @@ Imports CSVToPCDConverter_VM
 Partial Public Class UcFumDateiView
 
     ''' <summary>
-    ''' Loads the XAML; the markup is an empty Grid with nothing named to reference.
+    ''' Loads the XAML: the FUM toolbar and the elements of the file.
     ''' </summary>
     Sub New()
         InitializeComponent()

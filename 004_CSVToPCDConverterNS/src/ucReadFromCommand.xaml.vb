@@ -16,7 +16,7 @@ Imports CSVToPCDConverter_VM
 Partial Public Class UcReadFromCommand
 
     ''' <summary>
-    ''' Loads the XAML, whose only content is an empty Grid without named elements.
+    ''' Loads the XAML: the expressions of the pane, each with its read command.
     ''' </summary>
     Sub New()
         InitializeComponent()

@@ -16,7 +16,7 @@ Imports CSVToPCDConverter_VM
 Partial Public Class UcWriteToCommentCommand
 
     ''' <summary>
-    ''' Loads the XAML; its only content is an empty Grid, so nothing named exists.
+    ''' Loads the XAML: the comment commands, the stored files and the comment previews.
     ''' </summary>
     Sub New()
         InitializeComponent()
