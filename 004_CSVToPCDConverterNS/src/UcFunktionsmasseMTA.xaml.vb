@@ -5,7 +5,7 @@ Imports System.Windows.Input
 Imports WindowDialogServices = Common.Presentation.WindowDialogServices
 
 ''' <summary>
-''' MTA variant of the panel, bound to Funktionsmasse_MTAs. The image and copy handlers match the
+''' MTA variant of the panel, bound to ListCollectionView_FunktionsmasseMTA. The image and copy handlers match the
 ''' other panel.
 ''' </summary>
 Public Class UcFunktionsmasseMTA
@@ -29,7 +29,7 @@ Public Class UcFunktionsmasseMTA
     Private Sub Image_MouseDown(sender As Object, e As MouseButtonEventArgs)
         Try
             If e.ClickCount <> 2 Then Exit Sub
-            Dim vm As ViewModel.ViewModel_Funktionsmass = CType(DGV.SelectedItem, ViewModel.ViewModel_Funktionsmass)
+            Dim vm As ViewModel.ViewModel_FunktionsmassMTA = CType(DGV.SelectedItem, ViewModel.ViewModel_FunktionsmassMTA)
             vm.Command_F9.Execute(Nothing)
 
         Catch ex As Exception
