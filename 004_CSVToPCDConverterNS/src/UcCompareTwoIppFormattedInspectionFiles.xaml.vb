@@ -1,5 +1,6 @@
 ''' <summary>
-''' Both file pickers bind straight to InspectionFile_A and InspectionFile_B.
+''' The file pickers show the paths of InspectionFileOneView and InspectionFileTwoView; below them a
+''' UcInspectionFileToCompare lists the features of each file.
 ''' </summary>
 Public Class UcCompareTwoIppFormattedInspectionFiles
 

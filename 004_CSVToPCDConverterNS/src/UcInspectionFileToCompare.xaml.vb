@@ -1,5 +1,5 @@
 ''' <summary>
-''' Header, context menu and file list all bind to the DataContext.
+''' Header and feature list bind to the DataContext, a ViewModel_InspectionFileToCompare.
 ''' </summary>
 Public Class UcInspectionFileToCompare
 

@@ -3,8 +3,8 @@ Imports System.Windows.Controls
 Namespace CustomControls
 
     ''' <summary>
-    ''' List of recently used inspection files (UcInspectionFileToCompare binds its ItemsSource).
-    ''' Each entry is shown by its text; the selected entry is available through SelectedItem.
+    ''' List of the features of one inspection file in a comparison (UcInspectionFileToCompare binds
+    ''' its ItemsSource and its item template); the selected entry is available through SelectedItem.
     ''' </summary>
     Public Class UcFlieListRecent
         Inherits ListBox
