@@ -1,7 +1,8 @@
 Imports System.Windows.Controls
 
 ''' <summary>
-''' Layout lives in XAML; LastChildFill is off, so the CloneFilter button keeps its own size.
+''' Layout lives in XAML: the group's add button above its statements and groups, which take the
+''' templates of the enclosing UcFilter.
 ''' </summary>
 Public Class UcFilterGroup
 End Class
