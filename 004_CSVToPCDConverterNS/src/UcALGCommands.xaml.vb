@@ -1,5 +1,5 @@
 ''' <summary>
-''' Code-behind for a view whose XAML holds only an empty Grid.
+''' The ALG commands of ClsALGCommandsPresenter and the features of the selected one, with its toolbar; all layout is in the XAML.
 ''' </summary>
 Class UcALGCommands
 

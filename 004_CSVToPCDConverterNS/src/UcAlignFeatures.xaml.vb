@@ -1,5 +1,5 @@
 ''' <summary>
-''' Code-behind for a view whose XAML holds only an empty Grid.
+''' The alignment features of ViewModel_AlignmentFeatures with its toolbar; all layout is in the XAML.
 ''' </summary>
 Class UcAlignFeatures
 

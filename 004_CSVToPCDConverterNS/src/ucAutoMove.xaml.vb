@@ -1,5 +1,5 @@
 ''' <summary>
-''' Code-behind for an auto-move view; its XAML holds only an empty Grid.
+''' The auto-move pane of ClsAutoMovePresenter: its commands and its lines; all layout is in the XAML.
 ''' </summary>
 Class ucAutoMove
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Code-behind for an auto-move view; its XAML holds only an empty Grid.
+''' One ClsAutoMoveLinePresenter: its commands, its start and end point and its CICO step points; all layout is in the XAML.
 ''' </summary>
 Class ucAutoMoveLine
 

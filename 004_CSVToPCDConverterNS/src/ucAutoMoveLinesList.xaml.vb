@@ -1,5 +1,5 @@
 ''' <summary>
-''' Code-behind for an auto-move view; its XAML holds only an empty Grid.
+''' The lines of a ClsAutoMoveLinesPresenter with its commands; all layout is in the XAML.
 ''' </summary>
 Class ucAutoMoveLinesList
 

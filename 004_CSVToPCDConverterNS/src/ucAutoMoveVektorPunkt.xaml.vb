@@ -1,5 +1,5 @@
 ''' <summary>
-''' This panel only draws a fixed diagonal line and needs no code.
+''' One ClsAutoMoveVectorPointPresenter: its coordinates and its write and delete commands; needs no code.
 ''' </summary>
 Public Class ucAutoMoveVektorPunkt
 

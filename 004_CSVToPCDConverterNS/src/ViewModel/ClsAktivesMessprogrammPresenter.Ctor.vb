@@ -10,6 +10,8 @@ Namespace ViewModel
             Messprogramm = _Messprogramm
             CSVFeaturesPresenter = _Messprogramm?.CSVFeaturesPresenter
             ContentId = ConstClassName
+            Title = If(CSVFeaturesPresenter?.Localize?.Title.Messprogramm, _Title)
+            CanClose = True
             _SettingsPresenter = New ClsAktivesMessprogrammSettingsPresenter(Me)
         End Sub
 

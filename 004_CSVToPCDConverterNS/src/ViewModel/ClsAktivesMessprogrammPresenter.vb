@@ -958,16 +958,16 @@ Namespace ViewModel
         Private _Command_EinlesenMessprogramm As RelayCommand
         Public ReadOnly Property Command_EinlesenMessprogramm As RelayCommand
             Get
-                If _Command_EinlesenMessprogramm Is Nothing Then _Command_EinlesenMessprogramm = New RelayCommand(Sub()
+                If _Command_EinlesenMessprogramm Is Nothing Then _Command_EinlesenMessprogramm = New RelayCommand(Async Sub()
 
                                                                                                                        Trace.WriteLine($"{NameOf(Command_EinlesenMessprogramm)} : {DateHelper.GetFormattedTime()}")
 
                                                                                                                        Dim _Messprogramm = New ClsMessprogramm(CSVFeaturesPresenter)
-                                                                                                                       ' Wait blocks the calling thread until the routine
-                                                                                                                       ' has been read. Messprogramm is replaced only after
-                                                                                                                       ' that, so the old routine stays assigned while
-                                                                                                                       ' reading.
-                                                                                                                       _Messprogramm.LeseMessprogrammAsync(True, False, CancellationToken.None).Wait()
+                                                                                                                       ' Awaited, not waited on: the read resumes on the UI
+                                                                                                                       ' thread, which a blocking Wait would hold. Messprogramm
+                                                                                                                       ' is replaced only after the read, so the old routine
+                                                                                                                       ' stays assigned while reading.
+                                                                                                                       Await _Messprogramm.LeseMessprogrammAsync(True, False, CancellationToken.None)
                                                                                                                        Me.Messprogramm = _Messprogramm
 
                                                                                                                        Trace.WriteLine($"{NameOf(Command_EinlesenMessprogramm)} Done at : {DateHelper.GetFormattedTime()}")

@@ -272,6 +272,7 @@ Namespace ViewModel
             Dim features As List(Of ClsFeatureCommandWrapper) = {firstFeature, lastFeature}.ToList()
             Dim autoMovePresenter As New ClsAutoMovePresenter(Me, features)
             autoMovePresenter.Command_AddAutoMovesToPCD.Execute(Nothing)
+            VM_AvalonWorkspace._files.Add(autoMovePresenter)
             ' After the auto moves are added, the later row takes its index again from its wrapped
             ' command.
             SelectedPOPointsList.Last().IndexInPP = SelectedPOPointsList.Last().WrappedCmd.IndexInPP
