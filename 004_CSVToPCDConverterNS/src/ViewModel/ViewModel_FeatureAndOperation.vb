@@ -54,16 +54,7 @@ Partial Public Class ViewModel_FeatureAndOperation
     Public ReadOnly Property Command_SetExecutionBlock() As RelayCommand
         Get
             If _Command_SetExecutionBlock Is Nothing Then
-                _Command_SetExecutionBlock = New RelayCommand(
-                    Sub(obj As ViewModel_FeatureAndOperation)
-                        Const CONST_Method_Name As String = "Command_SetExecutionBlock"
-                        Dim message As String = $"{ConstClassName} - {CONST_Method_Name}"
-                    End Sub,
-                    Function(obj As ViewModel_FeatureAndOperation)
-                        ' CanExecute ignores its parameter and tests this instance's IsSelected.
-                        ' The command is enabled only while this item is not selected.
-                        Return Not IsSelected
-                    End Function)
+                _Command_SetExecutionBlock = New RelayCommand(AddressOf Execute_SetExecutionBlock, AddressOf CanExecute_SetExecutionBlock)
             End If
             Return _Command_SetExecutionBlock
         End Get
@@ -73,16 +64,7 @@ Partial Public Class ViewModel_FeatureAndOperation
     Public ReadOnly Property Command_RemoveFeatureFromPCD() As RelayCommand
         Get
             If _Command_RemoveFeatureFromPCD Is Nothing Then
-                _Command_RemoveFeatureFromPCD = New RelayCommand(
-                    Sub(obj As ViewModel_FeatureAndOperation)
-                        Const CONST_Method_Name As String = "Command_RemoveFeatureFromPCD"
-                        Dim message As String = $"{ConstClassName} - {CONST_Method_Name}"
-                    End Sub,
-                    Function(obj As ViewModel_FeatureAndOperation)
-                        ' Like Command_SetExecutionBlock, this is enabled only while this item is
-                        ' not selected, whatever the parameter.
-                        Return Not IsSelected
-                    End Function)
+                _Command_RemoveFeatureFromPCD = New RelayCommand(AddressOf OnClickExecute_Command_RemoveFeatureFromPCD, AddressOf OnCanExecute_Command_RemoveFeatureFromPCD)
             End If
             Return _Command_RemoveFeatureFromPCD
         End Get
