@@ -26,7 +26,7 @@ Public Class Window_MissingReferenceFeaturesInOPRCommandsNew
         Try
             VM_Workspace = _VM_Workspace
             ' XAML bindings resolve against this, including the Localize texts and
-            ' AllCSVFeatures.MissingReferenceFeaturesInOPRCommands.
+            ' VM_CSVFeatures.CSVFeatures.MissingReferenceFeaturesInOPRCommands.
             Me.DataContext = _VM_Workspace
             LayoutDocument_MissingReferenceFeaturesOnOPR.Title = VM_Workspace.Localize.Title.LayoutDocument_MissingReferenceFeaturesOnOPR
         Catch ex As Exception

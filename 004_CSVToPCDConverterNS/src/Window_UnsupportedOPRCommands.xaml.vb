@@ -8,7 +8,7 @@ Imports WindowDialogServices
 
 ''' <summary>
 ''' Lists OPR statements that cannot be imported. The constructor sets no DataContext, so the grid's
-''' AllCSVFeatures binding depends on the caller setting one.
+''' VM_CSVFeatures.CSVFeatures binding depends on the caller setting one.
 ''' </summary>
 Public Class Window_UnsupportedOPRCommands
 
