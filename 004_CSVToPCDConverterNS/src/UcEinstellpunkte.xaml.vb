@@ -1,5 +1,5 @@
 ''' <summary>
-''' Code-behind adds no members; the XAML holds a single DataGrid, DGV.
+''' Code-behind adds no members; the XAML holds the pane's toolbar and the DataGrid DGV.
 ''' </summary>
 Class UcEinstellpunkte
 

@@ -3,7 +3,7 @@
 ''' </summary>
 Partial Public Class Window_FeaturesCouldNotBeWritten
     ''' <summary>
-    ''' Only builds the XAML; this window has no content or handlers.
+    ''' Only builds the XAML, whose content is the UcFeaturesThatCouldNotBeWritten view; no handlers.
     ''' </summary>
     Public Sub New()
         InitializeComponent()

@@ -22,4 +22,19 @@ Partial Public Class UcESFMatchCAD
         InitializeComponent()
     End Sub
 
+    ''' <summary>
+    ''' Keeps the view model's SelectedFeatAndOPR equal to the rows selected in DGV; the mark and
+    ''' match-selected commands read that list.
+    ''' </summary>
+    Private Sub DGV_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles DGV.SelectionChanged
+        Dim presenter As ViewModel.ViewModel_ESFMatchCAD = TryCast(DataContext, ViewModel.ViewModel_ESFMatchCAD)
+        If presenter Is Nothing Then Return
+        For Each item As ViewModel.ViewModel_FeatureAndOperation In e.RemovedItems
+            presenter.SelectedFeatAndOPR.Remove(item)
+        Next
+        For Each item As ViewModel.ViewModel_FeatureAndOperation In e.AddedItems
+            presenter.SelectedFeatAndOPR.Add(item)
+        Next
+    End Sub
+
 End Class

@@ -16,7 +16,7 @@ Imports CSVToPCDConverter_VM
 Partial Public Class UcFeaturesThatCouldNotBeWritten
 
     ''' <summary>
-    ''' Loads the XAML, which holds only an empty Grid, so no named elements exist.
+    ''' Loads the XAML; it names no elements.
     ''' </summary>
     Sub New()
         InitializeComponent()
