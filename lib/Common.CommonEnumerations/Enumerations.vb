@@ -19,7 +19,6 @@ Namespace Common.CommonEnumerations
         BMW_IPPExtended
         BMW_IPPSublotList
         BMW_LANROMEX
-        BMWCompany
         BMWCused
         BMWDECZ
         BMWDEDM
@@ -148,14 +147,16 @@ Namespace Common.CommonEnumerations
         ZF
     End Enum
 
+    ''' <summary>Whether an import builds its panes; YES (0) is the default of a fresh ViewModel_CSVFeatures.</summary>
     Public Enum ENUM_CREATE_PRESENTERS
-        NO
         YES
+        NO
     End Enum
 
+    ''' <summary>The same values under the names the importers compare ViewModel_CSVFeatures.CreatePresentersMode with.</summary>
     Public Enum ENUM_CREATE_PRESENTERS_MODE
-        DO_NOT_CREATE
-        FeaturesAndOperationList_ExecutionOrder
+        FeaturesAndOperationList_ExecutionOrder = ENUM_CREATE_PRESENTERS.YES
+        DO_NOT_CREATE = ENUM_CREATE_PRESENTERS.NO
     End Enum
 
     Public Enum ENUM_CSVFILE_TYPE
@@ -205,43 +206,29 @@ Namespace Common.CommonEnumerations
         BMWExportIPPInspectionFile
         Change
         CNC_FEATURES_AND_ALIGNMENT
-        colFeatures_For_EachOF_ColOperation
-        COMPARE_CSVDATA
-        CompareTwoExternalInspectionFiles
         CreateFeaturePPFromImportFile
-        eCompareInworkPlan
-        ExportToBMWIpp
         FeaturesNeedsCOPModus
         Find_Next_Operation
         GewindeTexte_FILE
         HAUPT_CSV_EINLESEN
         HAUPT_FEATURE_REPLACE_BESTFIT
-        IMPORT
         Import_InspectionFiles
         IMPORT_IPP_DMS
-        Import_Num
         ImportBMWCvsWithMeasurementResults
         ImportDistancesToPlanesForALGCmd
         ImportINS_AND_CVS_File_AND_CompareWithIpp
         ImportIPP
-        ImportToIppDMS
-        ImportToIppDMSwithSelectedTemplate
         INS_File_Changed
         INS_FromFusion
         INS_FromFusion_ShowVWMP
-        IPP_COMMENTLINE
         IPPFIRSTFEATURES2IPD
         IPPLASTFEATURES2IPD
         IsRemoveAlignmentFromCSVFile
         IsReplaceAlignmentFromCSVFile
         MEASUREMENT_ROUTINE
-        MERGE_CSV_FILE_TO_AKTIV_PP_WITH_IPPDMSPRGNAME
         MergeTwoIppFormattedFiles_WithGPN
         MLPSHBestFit
         MoveTo
-        OPEN_CSV_FILES_AT_START
-        OPEN_FILE_IN_AKTIVE_PP
-        Optimization_Translation_Rotation
         PCDVersion
         PreCompleted
         printout_Best_Fit_Alignment
@@ -250,10 +237,6 @@ Namespace Common.CommonEnumerations
         REPLACE_FE_BY_PO_FOR_REPLACEFEATURE_IN_ALG
         REPLACE_FE_BY_PO_FOR_REPLACEFEATURE_IN_INS
         Replace_Popunkt_By_Feature_At_EINSTELLPUNKT
-        ResumeFromComment
-        ResumeIppDmsFromComment
-        S_COMPAREIPPEXTINT
-        S_COMPAREIPPTWOFILES
         SelectCSVDIALOGIPPFile
         SelectCSVDIALOGIPPFileONLYCALYPSO
         ShowDifferenceOfTwoIppFormattedFiles
@@ -272,6 +255,26 @@ Namespace Common.CommonEnumerations
         PNIMPORT
         Write_NominalValues
         OPERATION_WRITE_ALIGNMENT
+        ' Further names the callers use for the operations above, each with the value of the operation
+        ' whose branches in ClsImportCSV, ClsImportIppDms and the compare view handle it.
+        IMPORT = SelectCSVDIALOGIPPFile
+        Import_Num = SelectCSVDIALOGIPPFile
+        ImportToIppDMS = SelectCSVDIALOGIPPFile
+        ResumeFromComment = SelectCSVDIALOGIPPFileONLYCALYPSO
+        IPP_COMMENTLINE = CreateFeaturePPFromImportFile
+        MERGE_CSV_FILE_TO_AKTIV_PP_WITH_IPPDMSPRGNAME = ImportDistancesToPlanesForALGCmd
+        COMPARE_CSVDATA = ShowDifferenceOfTwoIppFormattedFiles
+        CompareTwoExternalInspectionFiles = ShowDifferenceOfTwoIppFormattedFiles
+        S_COMPAREIPPTWOFILES = ShowDifferenceOfTwoIppFormattedFiles
+        Optimization_Translation_Rotation = ImportINS_AND_CVS_File_AND_CompareWithIpp
+        S_COMPAREIPPEXTINT = ImportINS_AND_CVS_File_AND_CompareWithIpp
+        OPEN_CSV_FILES_AT_START = ImportINS_AND_CVS_File_AND_CompareWithIpp
+        ExportToBMWIpp = BMWExportIPPInspectionFile
+        colFeatures_For_EachOF_ColOperation = IMPORT_IPP_DMS
+        eCompareInworkPlan = IMPORT_IPP_DMS
+        ImportToIppDMSwithSelectedTemplate = IMPORT_IPP_DMS
+        ResumeIppDmsFromComment = UPDATE_FROM_IPP_DMS
+        OPEN_FILE_IN_AKTIVE_PP = Import_InspectionFiles
     End Enum
 
     Public Enum ENUM_SPECIAL_FOLDER

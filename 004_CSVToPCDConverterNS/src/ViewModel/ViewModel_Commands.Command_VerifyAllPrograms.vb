@@ -165,7 +165,7 @@ Namespace ViewModel
                                         ' needs either an embedded inspection file of type
                                         ' measured features, or an active program that contains
                                         ' the import label command.
-                                        If Me.CSVFeaturesPresenter.VM_CSVSettings.Firma = ENUM_COMPANIES.BMWCompany Then
+                                        If Me.CSVFeaturesPresenter.VM_CSVSettings.Firma = ENUM_COMPANIES.BMW Then
                                             If Me.CSVFeaturesPresenter.Command_ImportImbedded.CanExecute(Nothing) _
                                         AndAlso Me.CSVFeaturesPresenter.AccessTheInspectionFilesComment IsNot Nothing _
                                         AndAlso Me.CSVFeaturesPresenter.AccessTheInspectionFilesComment.InspectionFilesType = ClsInspectionFiles.ENUM_INPECTIONFILES_TYPE.BMWIppMeasuredFeatures Then
