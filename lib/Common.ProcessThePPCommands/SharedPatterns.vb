@@ -54,8 +54,8 @@ Namespace Common.ProcessThePPCommands.SharedPattern
 
         ''' <summary>Start of the labels of BMW IPP features (BMWIPP_X_HOLE1, BMWIPP_IMPORT_GROUP, BMWIPP_HEADER).</summary>
         Public Const BMWIppFeatureLabelIndicator As String = "BMWIPP_"
-        ''' <summary>Label of the imported BMW IPP features.</summary>
-        Public Const BMWIppImportLabelIndicator As String = BMWIppFeatureLabelIndicator & "IMPORT"
+        ''' <summary>Label behind which a BMW IPP import keeps its CSV file in the program (BMWIppExport.BMWImbeddedIppCSVFileLabel).</summary>
+        Public Const BMWIppImportLabelIndicator As String = BMWIppFeatureLabelIndicator & "CSVFILE"
         ''' <summary>Start of a comment line holding BMW IPP feature data (seven characters).</summary>
         Public Const BMWIppFeatureCommentIndicator As String = "BMWIPP:"
         ''' <summary>Start of a comment line holding a Fides CSV line (six characters, then a blank).</summary>

@@ -139,6 +139,8 @@ Public Class WriteToPCDTests
 
         Schreibe_BMWIpp.Schreibe_BMWIppHeaderAssignments(cmds.LastCommand, Nothing, files)
         Schreibe_BMWIpp.Schreibe_BMWIppImportComments(cmds, Nothing, ENUM_ARMASSIGNMENT.MASTER, Nothing, files)
+        ' The label the BMW IPP export command of 004 looks for before it offers the export.
+        Assert.NotNull(cmds.Item(Global.Common.ProcessThePPCommands.SharedPattern.SharedStrings.BMWIppImportLabelIndicator))
         Dim p1 = Schreibe_AutoVectorFeature_WithACTLThickness(Feature("PT", "P1", "1", "2", "3", "0", "0", "1"), cmds.LastCommand, "1", "2", "3", "0", "0", "1")
         p1.FeatureCommand.PutData(New PointData With {.X = 1.25, .Y = 2, .Z = 3}, FDATA_TYPES.FDATA_CENTROID, FDATA_DATASET.FDATA_ACTUAL)
         p1.FeatureCommand.PutData(New PointData With {.K = 1}, FDATA_TYPES.FDATA_VECTOR, FDATA_DATASET.FDATA_ACTUAL)
