@@ -171,6 +171,9 @@ Partial Public Class ClsImportCSV
             ' exception leaves the method early.
             CSVFeaturesPresenter.TimeItTakesList.Add(timeItTakes)
 
+            ' Features read from other formats (ImportFeatures.vb) come here without InitializeImportCommon.
+            If WorkspaceSpacePresenter Is Nothing Then WorkspaceSpacePresenter = CSVFeaturesPresenter.VM_AvalonWorkspace
+
             Select Case CSVFeaturesPresenter.Operation
 
                 Case ENUM_OPERATION.ImportDistancesToPlanesForALGCmd

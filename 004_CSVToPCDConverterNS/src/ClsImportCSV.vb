@@ -31,8 +31,9 @@ Imports RecentFileListLib_NS.Common
 ''' Imports inspection-plan files into the state held by CSVFeaturesPresenter in three phases:
 ''' InitializeImportCommon, then ExecuteReadAndProcessCore for reading and ordering, then
 ''' FinalizeImportCommonAsync for panes and status. StatusBarPresenter, WorkspaceSpacePresenter and
-''' i_CSVFileNames are only set by InitializeImportCommon, so the later phases must not run until it
-''' has returned True.
+''' i_CSVFileNames are only set by InitializeImportCommon (WorkspaceSpacePresenter also by
+''' CreatePresentersAsync when it is missing), so the later phases must not run until it has
+''' returned True.
 ''' </summary>
 Public Class ClsImportCSV
 

@@ -10,10 +10,17 @@ Imports CSVToPCDConverter_NS.ViewModel
 ''' <summary>Shows features read from another file format the way a CSV import shows its features.</summary>
 Friend Module ImportedFeatures
 
-    ''' <summary>Appends the features to the presenter's feature list and builds the feature panes again.</summary>
+    ''' <summary>
+    ''' Appends the features to the presenter's feature lists (a feature of a name already there takes
+    ''' its place in FeaturesDictionary) and builds the feature panes again.
+    ''' </summary>
     Friend Async Function ShowImportedFeaturesAsync(CSVFeaturesPresenter As ViewModel_CSVFeatures, Features As IEnumerable(Of ICSVFeature)) As Task
+        Dim CSVFeatures As ClsCSVFeatures = CSVFeaturesPresenter.CSVFeatures
         For Each feature In Features
-            CSVFeaturesPresenter.CSVFeatures.AllCSVFeaturesAndOperationsInExecutionOrder.Add(feature)
+            Dim CSVFeature = TryCast(feature, ClsCSVFeature)
+            If CSVFeature IsNot Nothing Then CSVFeatures.FeaturesDictionary(CSVFeature.CSVFeatureName) = CSVFeature
+            CSVFeatures.AllCSVFeaturesAndOperations.Add(feature)
+            CSVFeatures.AllCSVFeaturesAndOperationsInExecutionOrder.Add(feature)
         Next
         CSVFeaturesPresenter.Operation = ENUM_OPERATION.SelectCSVDIALOGIPPFile
         Await CSVFeaturesPresenter.ImportCSV.CreatePresentersAsync()
