@@ -40,6 +40,12 @@ Public Class ClsExportToBMWIppDMS
 
     Private Shared s_dialogService As IUserDialogService = New MessageBoxUserDialogService()
     Private Shared s_fileDialogService As IFileDialogService = New CommonFileDialogService()
+    Private Shared s_localizationService As ILocalizationService = New ResxLocalizationService()
+
+    Public Delegate Sub OpenFileOrFolderDelegate(VM_CSVFeatures As ViewModel_CSVFeatures)
+
+    ''' <summary>Offers the written file to the user; ClsMessageListener invokes it for OpenBMWIppDMSFileOrFolderTaskDialog.</summary>
+    Public ReadOnly Property DelegateOpenFileOrFolder As OpenFileOrFolderDelegate = AddressOf TaskDialog_OpenFileOrFolder
 
     ''' <summary>Errors are shown, not rethrown, so the instance can exist without its presenter.</summary>
     Public Sub New(_CSVFeaturesPresenter As ViewModel_CSVFeatures)
@@ -162,6 +168,30 @@ Public Class ClsExportToBMWIppDMS
         Finally
             StatusBarPresenter.Hauptaktivität.Text = CSVFeaturesPresenter.Localize.Activity.Ready
             MainWindowPresenter.Cursor = Cursors.Arrow
+        End Try
+    End Sub
+
+    ''' <summary>Asks whether to open the written file or its folder, and opens the one chosen.</summary>
+    Private Sub TaskDialog_OpenFileOrFolder(VM_CSVFeatures As ViewModel_CSVFeatures)
+        Try
+            Dim result = TaskDialogInterop.TaskDialog.Show(New TaskDialogInterop.TaskDialogOptions With {
+                .AllowDialogCancellation = True,
+                .Owner = Application.Current.MainWindow,
+                .Title = VM_CSVFeatures.VM_MainWindow.Title,
+                .MainInstruction = "I++ DMS Export",
+                .Content = $"{s_localizationService.GetString("TaskDialog_OpenBMWIppFileOrFolder_Content_1")} :{Environment.NewLine}{Environment.NewLine}{FIOutputFile.Name}",
+                .CommandButtons = {s_localizationService.GetString("MenuItem_OpenFile_Header"), s_localizationService.GetString("MenuItem_OpenFileFolder_Header")},
+                .MainIcon = TaskDialogInterop.VistaTaskDialogIcon.Information,
+                .CommonButtons = TaskDialogInterop.TaskDialogCommonButtons.Cancel})
+            ' CommandButtonResult is the index of the chosen button, -1 after Cancel.
+            Dim target As String = Nothing
+            Select Case result.CommandButtonResult
+                Case 0 : target = FIOutputFile.FullName
+                Case 1 : target = FIOutputFile.DirectoryName
+            End Select
+            If target IsNot Nothing Then Process.Start(New ProcessStartInfo With {.FileName = target, .UseShellExecute = True, .ErrorDialog = True})
+        Catch ex As Exception
+            s_dialogService.ShowError(ex.Message, $"{ConstClassName} - {NameOf(TaskDialog_OpenFileOrFolder)}")
         End Try
     End Sub
 

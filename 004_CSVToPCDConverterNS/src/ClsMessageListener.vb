@@ -447,6 +447,11 @@ Public Class ClsMessageListener
                 InvokeTaskDialogSafely(msg.ExportToBMWIpp.DelegateOpenBMWIppFileOrFolder, New Object() {msg.CSVFeaturesPresenter})
             End Sub)
 
+        Messenger.Register(Of OpenBMWIppDMSFileOrFolderTaskDialog)(Me,
+            Sub(r, msg)
+                InvokeTaskDialogSafely(msg.ExportToBMWIppDMS.DelegateOpenFileOrFolder, New Object() {msg.CSVFeaturesPresenter})
+            End Sub)
+
         Messenger.Register(Of OpenXYZFolderTaskDialog)(Me,
                Sub(r, msg)
                    InvokeTaskDialogSafely(msg.ExportToXYZFiles.DelegateOpenXYZFolder, New Object() {msg.CSVFeaturesPresenter})
