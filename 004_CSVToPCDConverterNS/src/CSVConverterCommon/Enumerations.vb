@@ -22,10 +22,13 @@ Namespace Global.CSVConverter.Common
 
     Public NotInheritable Class Enumerations
 
-        ''' <summary>Alignment types; the values are those of ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.</summary>
+        ''' <summary>
+        ''' Alignment types; the values are those of ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE. The
+        ''' iterative alignment is the vector best fit, whose loop counts WKS_LOOP_CNT up.
+        ''' </summary>
         Public Enum ENUM_ALIGNMENTTYPES
             VektorBestFit = 0
-            Iterativ = 1
+            Iterativ = VektorBestFit
         End Enum
 
     End Class
