@@ -257,16 +257,15 @@ Partial Public Class ViewModel_CSVFeatures
                                     dirInfo = directoryInfo
                                 End If
                             End If
-                            ' Multiselect is False, so exactly one file, the newer data set, is
-                            ' picked here. The comparison itself runs inside the import under
-                            ' COMPARE_CSVDATA.
+                            ' The two files to compare are picked together. The comparison itself
+                            ' runs inside the import under COMPARE_CSVDATA, which needs two files.
                             Dim selectedCsvFiles As IReadOnlyList(Of FileInfo) = s_fileDialogService.PickOpenFiles(New FileDialogOptions() With {
                                                                            .Title = s_localizationService.GetString("Öffnen_NeuerDatenstand_Text"),
                                                        .InitialDirectory = dirInfo,
                                                        .DefaultExtension = "csv",
                                                        .LegacyFilter = s_localizationService.GetString("odlgImportSOL_Filter"),
                                                        .EnsureFileExists = True,
-                                                       .Multiselect = False
+                                                       .Multiselect = True
                                                    })
                             If selectedCsvFiles.Count > 0 Then
                                 Dim ct = BeginImportOperation()
