@@ -102,7 +102,7 @@ Public Class ClsExportToDCA3Plus
             If st_LastSelectedFileForExportToDCA3Plus = String.Empty Then
                 st_LastSelectedFileForExportToDCA3Plus = Environment.GetFolderPath(System.Environment.SpecialFolder.MyDocuments)
 #If DEBUG Then 
-                Debugger.Break()
+                If Debugger.IsAttached Then Debugger.Break()
 #End If
             End If
             Dim fi_LastSelectedFileForExportToDCA3Plus = New FileInfo(st_LastSelectedFileForExportToDCA3Plus)
@@ -382,7 +382,7 @@ Public Class ClsExportToDCA3Plus
                 Case 0
                     If FIOutputFile.Exists Then
 #If DEBUG Then
-                        Debugger.Break()
+                        If Debugger.IsAttached Then Debugger.Break()
 #End If
                         OpenFileOrFolder = FIOutputFile.FullName
                     End If

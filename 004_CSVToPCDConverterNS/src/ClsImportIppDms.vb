@@ -515,7 +515,7 @@ Public Class ClsImportIppDms
                     ' The error and warning view model is built only when the status list has
                     ' entries.
                     If statusMessage.Count > 0 Then
-                        System.Diagnostics.Debugger.Break()
+                        If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
                             Me.CSVFeaturesPresenter.VM_ErrorWarningMessages =
                                         New ViewModel_ErrorsWarningsMessages(Me.CSVFeaturesPresenter.CSVFeatures, Me.CSVFeaturesPresenter)
                         End If

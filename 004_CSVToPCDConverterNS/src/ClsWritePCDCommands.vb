@@ -1969,6 +1969,15 @@ ExitValidate_RMEASReferences:
     End Sub
 
     ''' <summary>
+    ''' Writes the selected features, which the caller has marked, as PO vector points behind the
+    ''' current command. The writer runs on the UI thread, which its progress and dialogs need.
+    ''' </summary>
+    Public Function WriteSelectedPOPointsInPCDAsync() As Task
+        Return Application.Current.Dispatcher.InvokeAsync(
+            Sub() Call New ClsSingleWritePOVectorPointFromCommand(CSVFeaturesPresenter).Write_ThePOFeatures_FromBackgroundWorker(CSVFeaturesPresenter, True, ENUM_INSERT_COMMAND_AT.AfterCurrentCmd)).Task
+    End Function
+
+    ''' <summary>
     ''' Entry point for writing marked features. It checks units, applies IPD defaults, verifies,
     ''' runs the RMEAS and support dialogs, and checks COP and dimension insertion points. It then
     ''' writes on a worker thread and finishes on the UI thread. Any early exit leaves without

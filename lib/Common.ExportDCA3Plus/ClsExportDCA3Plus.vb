@@ -6,9 +6,10 @@ Imports PCDLRN
 Namespace Common.ExportDCA3Plus
 
     ''' <summary>
-    ''' Builds the lines of a DCA3+ measurement file from the features of the active part program: one
-    ''' line per feature with its ID, nominal and actual position and vector, and the deviation of the
-    ''' actual from the nominal position along the nominal vector. Fields are separated by ';', numbers
+    ''' Builds the lines of a DCA3+ measurement file from the features of the active part program that
+    ''' its IPE map table comment maps to an inspection plan element: one line per feature with its ID,
+    ''' nominal and actual position and vector, and the deviation of the actual from the nominal
+    ''' position along the nominal vector. Fields are separated by ';', numbers
     ''' are written with a decimal point. The caller writes the lines to FileName.
     ''' </summary>
     Public Class ClsExportDCA3Plus
@@ -48,21 +49,22 @@ Namespace Common.ExportDCA3Plus
                 End If
                 Dim worker = TryCast(_Sender, BackgroundWorker)
                 Dim cmds = pp.Commands
+                Dim mapped = MappedItems(cmds)
                 If _IsWithHeaderLine Then CSVLinesForExport.Add(HeaderLine)
-                Dim info As ClsStatusBarInfo = If(worker IsNot Nothing AndAlso worker.WorkerReportsProgress, New ClsStatusBarInfo(cmds.Count), Nothing)
+                Dim info As ClsStatusBarInfo = If(worker IsNot Nothing AndAlso worker.WorkerReportsProgress, New ClsStatusBarInfo(mapped.Count), Nothing)
                 Dim nFeatures As Integer = 0
-                For n As Integer = 1 To cmds.Count
+                For n As Integer = 1 To mapped.Count
                     If worker IsNot Nothing AndAlso worker.CancellationPending Then
                         If _E IsNot Nothing Then _E.Cancel = True
                         errors.Add(ENUM_ERROR.CANCELLED)
                         Return errors
                     End If
-                    Dim cmd = cmds.Item(n)
-                    If cmd.IsFeature AndAlso Not String.IsNullOrEmpty(cmd.ID) Then
+                    Dim cmd = cmds.FindByUniqueID(mapped(n - 1).PCDUidHi, mapped(n - 1).PCDUidLo)
+                    If cmd IsNot Nothing AndAlso cmd.IsFeature AndAlso Not String.IsNullOrEmpty(cmd.ID) Then
                         CSVLinesForExport.Add(FeatureLine(cmd))
                         nFeatures += 1
                     End If
-                    info?.ReportProgressAbsoluteInUpdateInterval(worker, n, cmds.Count)
+                    info?.ReportProgressAbsoluteInUpdateInterval(worker, n, mapped.Count)
                 Next
                 If nFeatures = 0 Then errors.Add(ENUM_ERROR.NOFEATURES)
             Catch ex As Exception
@@ -71,6 +73,16 @@ Namespace Common.ExportDCA3Plus
             End Try
             If errors.Count = 0 Then errors.Add(ENUM_ERROR.NOERROR)
             Return errors
+        End Function
+
+        ''' <summary>
+        ''' The items of the IPE map table (the comment behind the command named
+        ''' ClsInspectionFiles.Const_IPEUIDTable_Comment) that are mapped to a command; none without the table.
+        ''' </summary>
+        Private Shared Function MappedItems(_Cmds As Commands) As List(Of ClsIPEMappenItem)
+            Dim cmd = _Cmds.Item(ClsInspectionFiles.Const_IPEUIDTable_Comment)
+            If cmd Is Nothing OrElse Not cmd.Next() OrElse Not cmd.IsComment Then Return New List(Of ClsIPEMappenItem)
+            Return ClsIPEMappenItems.ReadFromComment(cmd.CommentCommand.Comment).IPEMappedItemList.Where(Function(x) x.PCDUidHi <> -1).ToList()
         End Function
 
         Private Shared Function FeatureLine(_Cmd As Command) As String

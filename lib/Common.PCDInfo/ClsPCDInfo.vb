@@ -12,8 +12,9 @@ Namespace Common.PCDInfo
     ''' </summary>
     Public Class ClsPCDInfo
 
-        ''' <summary>Without a host executable (no version, no user settings).</summary>
+        ''' <summary>The host last described by its executable (the one the converter connected to); none before that.</summary>
         Public Sub New()
+            Me.New(s_LastPcdFullName)
         End Sub
 
         ''' <param name="_PcdFullName">Full path of the host executable (the host's Application.FullName).</param>
@@ -21,8 +22,11 @@ Namespace Common.PCDInfo
             PcdFullName = _PcdFullName
             If Not String.IsNullOrEmpty(_PcdFullName) AndAlso File.Exists(_PcdFullName) Then
                 PcdFileVersionInfo = FileVersionInfo.GetVersionInfo(_PcdFullName)
+                s_LastPcdFullName = _PcdFullName
             End If
         End Sub
+
+        Private Shared s_LastPcdFullName As String = String.Empty
 
         Public ReadOnly Property PcdFullName As String = String.Empty
 

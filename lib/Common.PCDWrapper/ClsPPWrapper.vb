@@ -78,14 +78,14 @@ Namespace Common.PCDWrapper
         End Function
 
         ''' <summary>
-        ''' Wraps a part program and, when asked, reads its commands. A given list of program wrappers
-        ''' gets the new wrapper added.
+        ''' Wraps a part program and reads its commands when asked or when it is the host's active
+        ''' program. A given list of program wrappers gets the new wrapper added.
         ''' </summary>
         Public Shared Async Function CreateAsync(_Parent As ClsPPsWrapper, _IsCreateWrappedCommands As Boolean, _PP As PartProgram,
                                                  _Progress As IProgress(Of ClsStatusBarInfo), _CancellationToken As CancellationToken) As Task(Of ClsPPWrapper)
             If _PP Is Nothing Then Return Nothing
             Dim w As New ClsPPWrapper(_PP)
-            If _IsCreateWrappedCommands Then Await w.InitAsync(_Progress, _CancellationToken)
+            If _IsCreateWrappedCommands OrElse _PP Is _PP.Application?.ActivePartProgram Then Await w.InitAsync(_Progress, _CancellationToken)
             _Parent?.Add(w)
             Return w
         End Function
@@ -179,7 +179,7 @@ Namespace Common.PCDWrapper
             Return w
         End Function
 
-        ''' <summary>Wraps every open part program; with <paramref name="_IsCreateWrappedCommands"/> their commands are read too.</summary>
+        ''' <summary>Wraps every open part program and reads the active one's commands; with <paramref name="_IsCreateWrappedCommands"/> those of all.</summary>
         Public Shared Async Function CreateAsync(_IsCreateWrappedCommands As Boolean, _PartPrograms As PartPrograms,
                                                  _Progress As IProgress(Of ClsStatusBarInfo), _CancellationToken As CancellationToken) As Task(Of ClsPPsWrapper)
             If _PartPrograms Is Nothing Then Return Nothing

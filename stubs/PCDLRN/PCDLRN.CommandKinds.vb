@@ -28,7 +28,9 @@ Namespace PCDLRN
             Return parts.Any(Function(x) n.Contains(x))
         End Function
 
+        ''' <summary>The group start ALIGNMENT_G_321 only bears the word in its name.</summary>
         Public Function IsAlignment(t As OBTYPE) As Boolean
+            If t = OBTYPE.ALIGNMENT_G_321 Then Return False
             Return Alignments.Contains(CInt(t)) OrElse
                 Named(t, "ALIGN", "ALGN", "ALN_", "TRANSOFF", "TRANS_OFF", "ROT_OFF", "ANGRA", "GEOSYS", "TRAFO", "MIRROR", "SCALING")
         End Function
@@ -45,8 +47,9 @@ Namespace PCDLRN
             Return FlowControls.Contains(CInt(t)) OrElse Named(t, "BRANCH", "BREAKOUT", "SKIP", "BLOCKEND", "FLOWCONTROL")
         End Function
 
+        ''' <summary>Commands whose label is their ID: labels and skips.</summary>
         Public Function IsLabel(t As OBTYPE) As Boolean
-            Return CInt(t) = 72
+            Return CInt(t) = 72 OrElse t = OBTYPE.obICFLOWCONTROL_SKIP
         End Function
 
         Public Function IsMove(t As OBTYPE) As Boolean

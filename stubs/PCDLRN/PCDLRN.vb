@@ -108,7 +108,7 @@ Namespace PCDLRN
             End Get
         End Property
 
-        ''' <summary>Creates a new, empty part program and makes it the active one.</summary>
+        ''' <summary>Creates a new part program (its start-up alignment only) and makes it the active one.</summary>
         Public Function Add(FileName As String, Optional Units As UNITTYPE = UNITTYPE.MM, Optional MachineName As String = "", Optional ProbeName As String = "") As PartProgram
             Dim pp As New PartProgram(Me, FileName) With {.Units = Units}
             _list.Add(pp)
@@ -119,7 +119,7 @@ Namespace PCDLRN
 
         ''' <summary>
         ''' Opens a part program: one already held under that file name is made active again; otherwise
-        ''' the stand-in, which reads no program files, starts an empty program under that name.
+        ''' the stand-in, which reads no program files, starts a new program under that name.
         ''' </summary>
         Public Function Open(FileName As String, Optional MachineName As String = "") As PartProgram
             Dim pp = _list.FirstOrDefault(Function(p) String.Equals(p.FullName, FileName, StringComparison.OrdinalIgnoreCase))
@@ -162,6 +162,9 @@ Namespace PCDLRN
             FullName = fileName
             Serial = Threading.Interlocked.Increment(_serial)
             Commands = New Commands(Me)
+            ' Like a program of the host, it starts with its start-up alignment STARTUP (start and end).
+            Commands.InsertRecord(New CmdRecord With {.Type = OBTYPE.OB_ALIGNMENT, .ID = "STARTUP"})
+            Commands.InsertRecord(New CmdRecord With {.Type = OBTYPE.OB_ALIGNMENT_END})
             CadModel = New CadModel(Me)
             EditWindow = New EditWindow(Me)
         End Sub
@@ -814,9 +817,11 @@ Namespace PCDLRN
         ''' <summary>The comment text of the feature.</summary>
         Public Property FeatureComment As String = ""
 
-        ' Points and vectors of the feature by kind and data set (kept apart from PutData's data).
+        ' Points and vectors of the feature by kind and data set; the last one put is also the centroid
+        ' or vector that GetData reads for that data set.
         Public Function PutPoint(PointType As FPOINT_TYPES, DataSet As FDATA_DATASET, X As Double, Y As Double, Z As Double) As Boolean
             _data("P" & CInt(PointType).ToString() & "|" & CInt(DataSet).ToString()) = New PointData With {.X = X, .Y = Y, .Z = Z}
+            _data(CInt(FDATA_TYPES.FDATA_CENTROID).ToString() & "|" & CInt(DataSet).ToString()) = New PointData With {.X = X, .Y = Y, .Z = Z}
             Return True
         End Function
         Public Function GetPoint(PointType As FPOINT_TYPES, DataSet As FDATA_DATASET, ByRef X As Double, ByRef Y As Double, ByRef Z As Double) As Boolean
@@ -827,6 +832,7 @@ Namespace PCDLRN
         End Function
         Public Function PutVector(VectorType As FVECTOR_TYPES, DataSet As FDATA_DATASET, I As Double, J As Double, K As Double) As Boolean
             _data("V" & CInt(VectorType).ToString() & "|" & CInt(DataSet).ToString()) = New PointData With {.I = I, .J = J, .K = K}
+            _data(CInt(FDATA_TYPES.FDATA_VECTOR).ToString() & "|" & CInt(DataSet).ToString()) = New PointData With {.I = I, .J = J, .K = K}
             Return True
         End Function
         Public Function GetVector(VectorType As FVECTOR_TYPES, DataSet As FDATA_DATASET, ByRef I As Double, ByRef J As Double, ByRef K As Double) As Boolean
@@ -1019,7 +1025,7 @@ Namespace PCDLRN
 
     ''' <summary>
     ''' Flow control (IF, GOTO, labels, assignments). The sides of an assignment are its fields
-    ''' ENUM_FIELD_ASSIGN_LEFT/RIGHT; the label of a label command is its ID.
+    ''' ENUM_FIELD_ASSIGN_LEFT/RIGHT; the label of a label or skip command is its ID.
     ''' </summary>
     Public Class FlowControlCmd
         Inherits CommandView

@@ -4,7 +4,7 @@ Imports PCDLRN
 ''' <summary>Reading a part program into wrappers and finding its commands again through their identity.</summary>
 Public Class CommandsWrapperTests
 
-    ''' <summary>A program: comment, label L1, a group G1 holding feature F1, the feature F2.</summary>
+    ''' <summary>A program: its start-up alignment, comment, label L1, a group G1 holding feature F1, the feature F2.</summary>
     Private Shared Function NewProgram(ByRef _Cmds As Commands) As PartProgram
         Dim app As New PCDLRN.Application()
         Dim pp = app.PartPrograms.Add("C:\Programs\Test.PRG")
@@ -24,19 +24,19 @@ Public Class CommandsWrapperTests
         Dim pp = NewProgram(cmds)
         Dim wrapped = Common.PCDWrapper.ClsCommandsWrapper.CreateAsync(pp, Nothing, CancellationToken.None).Result
 
-        Assert.Equal({"", "L1", "G1", "F1", "", "F2"}, wrapped.Select(Function(w) w.ID).ToArray())
-        Assert.Equal({0, 1, 2, 3, 4, 5}, wrapped.Select(Function(w) w.I).ToArray())
-        Assert.Equal("G1", wrapped(3).BelongingGroup)
-        Assert.Equal("", wrapped(5).BelongingGroup)
+        Assert.Equal({"STARTUP", "", "", "L1", "G1", "F1", "", "F2"}, wrapped.Select(Function(w) w.ID).ToArray())
+        Assert.Equal({0, 1, 2, 3, 4, 5, 6, 7}, wrapped.Select(Function(w) w.I).ToArray())
+        Assert.Equal("G1", wrapped(5).BelongingGroup)
+        Assert.Equal("", wrapped(7).BelongingGroup)
         Assert.Equal({"L1"}, wrapped.LabelListWrapped.Select(Function(w) w.ID).ToArray())
 
         ' Commands inserted in front move F1 back; its identity still finds it.
-        Dim uidF1 = wrapped(3).Uid
+        Dim uidF1 = wrapped(5).Uid
         cmds.InsertionPointAfter(Nothing)
         cmds.InsertionPointAfter(cmds.Item(1))
         cmds.Add(OBTYPE.LABEL, True).ID = "NEW"
         Assert.Equal("F1", uidF1.FindCommandFromUid().ID)
-        Assert.Equal(5, uidF1.IndexInPP)
+        Assert.Equal(7, uidF1.IndexInPP)
         Assert.True(uidF1.Equals(New Common.PCDWrapper.ClsUID(cmds.Item("F1"))))
         Assert.True(uidF1 = New Common.PCDWrapper.ClsUID(cmds.Item("F1")) AndAlso uidF1 <> New Common.PCDWrapper.ClsUID(cmds.Item("F2")))
 
@@ -45,12 +45,21 @@ Public Class CommandsWrapperTests
         cmds.Add(OBTYPE.LABEL, True).ID = "BEHIND"
         uidF1.FindCommandAndPositionCursorAboveIt()
         cmds.Add(OBTYPE.LABEL, True).ID = "ABOVE"
-        Assert.Equal({"G1", "ABOVE", "F1", "BEHIND"}, Enumerable.Range(4, 4).Select(Function(n) cmds.Item(n).ID).ToArray())
+        Assert.Equal({"G1", "ABOVE", "F1", "BEHIND"}, Enumerable.Range(6, 4).Select(Function(n) cmds.Item(n).ID).ToArray())
 
         ' Once F1 is removed its identity finds nothing.
         Assert.True(uidF1.Remove())
         Assert.Null(uidF1.FindCommandFromUid())
         Assert.Null(uidF1.IndexInPP)
+    End Sub
+
+    <Fact>
+    Public Sub ReadingTheOpenPrograms_TheActiveProgramsWrapperHoldsItsCommands()
+        Dim cmds As Commands = Nothing
+        Dim pp = NewProgram(cmds)
+        ' As job 11 (ClsEinlesenMessprogramm) wraps the open programs: not asking for every program's commands.
+        Dim wrapped = Common.PCDWrapper.ClsPPsWrapper.CreateAsync(False, pp.Parent, Nothing, CancellationToken.None).Result
+        Assert.Equal("F2", wrapped.WrappedPPList.Single().WrappedCommands.Last().ID)
     End Sub
 
     <Fact>
@@ -61,13 +70,13 @@ Public Class CommandsWrapperTests
         cmds.InsertionPointAfter(cmds.Item("F1"))
         cmds.Add(OBTYPE.CMD_EDIT_BEGIN_GROUP, True).ID = "G2"
         cmds.Add(OBTYPE.CMD_EDIT_END_GROUP, True).ID = "G2_END"
-        Dim outerEnd = cmds.Item(7)
+        Dim outerEnd = cmds.Item(9)
 
         Dim uidG1 As New Common.PCDWrapper.ClsUID(cmds.Item("G1"))
         Assert.True(uidG1.Group.FindEndGroupUid().Equals(New Common.PCDWrapper.ClsUID(outerEnd)))
 
         Assert.True(uidG1.DeleteGroup())
-        Assert.Equal({"", "L1", "F2"}, Enumerable.Range(1, cmds.Count).Select(Function(n) cmds.Item(n).ID).ToArray())
+        Assert.Equal({"STARTUP", "", "", "L1", "F2"}, Enumerable.Range(1, cmds.Count).Select(Function(n) cmds.Item(n).ID).ToArray())
     End Sub
 
     <Fact>
@@ -84,10 +93,10 @@ Public Class CommandsWrapperTests
         Assert.Null(f2.WComment)
 
         ' A comment's text is its lines joined with LF; a shorter text leaves no old lines behind.
-        Dim comment = New Common.PCDWrapper.ClsCommandWrapper(cmds.Item(1), cmds).WComment
+        Dim comment = New Common.PCDWrapper.ClsCommandWrapper(cmds.Item(3), cmds).WComment
         Assert.True(comment.IsFidesComment)
         comment.Comment = "a" & vbLf & "b" & vbLf & "c"
-        Assert.Equal("b", cmds.Item(1).CommentCommand.GetLine(2))
+        Assert.Equal("b", cmds.Item(3).CommentCommand.GetLine(2))
         comment.Comment = "x"
         Assert.Equal("x", comment.Comment)
         Assert.False(comment.IsFidesComment)

@@ -47,4 +47,23 @@ Public Class PCDConnectTests
         Assert.False(vm.IsPPAccessible)
     End Sub
 
+    <Fact>
+    Public Sub ProbeFileSelection_ReadsTheProbeDataOfTheConnectedHost()
+        Dim vm As New ViewModel_PCDConnect(True, False)
+        vm.IsPCDConnectFromSwitch = True
+        ' The host's data folder: CommonApplicationData\company\product\major.minor.
+        Dim vi = vm.PCDInfo.PcdFileVersionInfo
+        Dim sDir = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), vi.CompanyName, vi.ProductName, $"{vi.FileMajorPart}.{vi.FileMinorPart}")
+        Dim sFile = IO.Path.Combine(sDir, "usrprobe.dat")
+        IO.Directory.CreateDirectory(sDir)
+        IO.File.WriteAllLines(sFile, {"TESASTAR_M HEAD", "  OFFSET 0 0 -50"})
+        Try
+            ' As the probe file selection (job 59) reads it: the host described without arguments.
+            Dim probe As New Common.MeasuredFeatures.ViewModel.Calculation.clsProbeData(New Common.PCDInfo.ClsPCDInfo())
+            Assert.Equal({"OFFSET 0 0 -50"}, probe.LinesPerItemDictionary("TESASTAR_M HEAD").ToArray())
+        Finally
+            IO.File.Delete(sFile)
+        End Try
+    End Sub
+
 End Class

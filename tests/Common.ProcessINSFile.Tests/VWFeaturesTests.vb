@@ -73,4 +73,15 @@ Public Class VWFeaturesTests
         Assert.Equal({"P1_AA", "E1_BA"}, List.GetListWithoutPOPointFeatures().Select(Function(x) x.ID))
     End Sub
 
+    <Fact>
+    Public Sub SectionCutPlane_WrittenAsPlane_IsReadBackWithItsPointAndVector()
+        Dim Cmds = New Application().PartPrograms.Add("t.prg").Commands
+        Dim CSV As New ClsCSVFeature With {.CSVFeatureType = "PLN", .CSVFeatureName = "SCP1", .X = "10", .Y = "-20", .Z = "30", .I = "0", .J = "1", .K = "0"}
+        ' Written as the section cut planes (job 41) write it, read as the change manager reads a feature.
+        Dim Plane = New ClsSchreibeNachPCD(CSV).Feature.AutoPlane(Cmds.LastCommand)
+        Dim VW As New ClsVWFeature(Plane)
+        ClsVWFeature.Read_VWFeatureFromIsFeatureCmd(Nothing, VW, Nothing, Nothing, Nothing, Nothing, Plane, Nothing, Nothing)
+        Assert.Equal({10.0, -20, 30, 0, 1, 0}, {VW.THEO.X, VW.THEO.Y, VW.THEO.Z, VW.THEO.I, VW.THEO.J, VW.THEO.K})
+    End Sub
+
 End Class

@@ -16,12 +16,23 @@ Public Class ExportTests
     End Function
 
     <Fact>
-    Public Sub DCA3Plus_OneLinePerFeatureWithTheDeviationAlongTheVector()
+    Public Sub DCA3Plus_OneLinePerMappedFeatureWithTheDeviationAlongTheVector()
         Dim app As New Application()
         Dim cmds = app.PartPrograms.Add("P.PRG").Commands
-        AddFeature(cmds, "P1", {1, 2, 3, 0, 0, 1}, {1, 2, 3.25})
+        Dim p1 = AddFeature(cmds, "P1", {1, 2, 3, 0, 0, 1}, {1, 2, 3.25})
         cmds.Add(OBTYPE.OBTYPE_COMMENT, True)
-        AddFeature(cmds, "P2", {0, 0, 0, 1, 0, 0}, {-0.5, 7, 7})
+        Dim p2 = AddFeature(cmds, "P2", {0, 0, 0, 1, 0, 0}, {-0.5, 7, 7})
+        AddFeature(cmds, "P3", {0, 0, 0, 0, 0, 1}, {0, 0, 1})
+        ' The IPE map table maps P1 and P2; P3 and the element E3 are not mapped.
+        Dim items As New List(Of ClsIPEMappenItem)
+        For Each mapped In {("E1", p1), ("E2", p2)}
+            Dim hi, lo As Integer
+            mapped.Item2.GetUniqueID(hi, lo)
+            items.Add(New ClsIPEMappenItem("uuid-" & mapped.Item1, mapped.Item1) With {.PCDUidHi = hi, .PCDUidLo = lo})
+        Next
+        items.Add(New ClsIPEMappenItem("uuid-E3", "E3"))
+        cmds.Add(OBTYPE.LABEL, True).ID = ClsInspectionFiles.Const_IPEUIDTable_Comment
+        cmds.Add(OBTYPE.OBTYPE_COMMENT, True).CommentCommand.Comment = XmlHelper.ToPCDComment(New ClsIPEMappenItems(items))
 
         Dim export As New ClsExportDCA3Plus("out.txt", app)
         Assert.Equal(New ClsExportDCA3Plus.ENUM_ERROR() {ClsExportDCA3Plus.ENUM_ERROR.NOERROR}, export.Export(True, Nothing, Nothing).ToArray())

@@ -10,7 +10,7 @@ Imports PCDLRN
 
 Public Class WriteToPCDTests
 
-    ''' <summary>An empty program with one label to write behind.</summary>
+    ''' <summary>A new program (its start-up alignment) with one label to write behind.</summary>
     Private Shared Function NewProgram() As Command
         Dim pp = New Application().PartPrograms.Add("Test.PRG")
         Dim start = pp.Commands.Add(OBTYPE.LABEL, True)
@@ -45,9 +45,9 @@ Public Class WriteToPCDTests
         writer.Schreibe_Dimension(anchor)
 
         Dim cmds = cmd.Parent
-        Assert.Equal(New OBTYPE() {OBTYPE.LABEL, OBTYPE.SET_ACTIVE_TIP, OBTYPE.eFeatAutoCircle, OBTYPE.OBTYPE_COMMENT, OBTYPE.DIMENSION_START_LOCATION,
+        Assert.Equal(New OBTYPE() {OBTYPE.OB_ALIGNMENT, OBTYPE.OB_ALIGNMENT_END, OBTYPE.LABEL, OBTYPE.SET_ACTIVE_TIP, OBTYPE.eFeatAutoCircle, OBTYPE.OBTYPE_COMMENT, OBTYPE.DIMENSION_START_LOCATION,
                       OBTYPE.DIMENSION_X_LOCATION, OBTYPE.DIMENSION_D_LOCATION, CType(1001, OBTYPE)}, Types(cmds).ToArray())
-        Assert.Equal("T2A0B0", cmds.Item(2).ActiveTipCommand.TipID)
+        Assert.Equal("T2A0B0", cmds.Item(4).ActiveTipCommand.TipID)
 
         Dim circle = cmds.Item("H1")
         Assert.True(circle.SlaveArm)
@@ -56,12 +56,12 @@ Public Class WriteToPCDTests
         circle.FeatureCommand.GetData(d, FDATA_TYPES.FD_DIA, FDATA_DATASET.FDATA_THEO)
         Assert.Equal({10.5, 20.0, -3.0, 8.0}, {p.X, p.Y, p.Z, d.X})
 
-        Assert.Equal("1 Bohrung links", cmds.Item(4).CommentCommand.GetLine(1))
-        Dim dimX = cmds.Item(6).DimensionCommand
+        Assert.Equal("1 Bohrung links", cmds.Item(6).CommentCommand.GetLine(1))
+        Dim dimX = cmds.Item(8).DimensionCommand
         Assert.Equal({10.5, 0.5, -0.5}, {dimX.NOMINAL, dimX.Plus, dimX.Minus})
         Assert.Equal({8.0, 0.2, -0.1}, {writer.CM_DimensionCommand.DIMENSION_D_LOCATION.NOMINAL, writer.CM_DimensionCommand.D_UpTol, writer.CM_DimensionCommand.D_LoTol})
         Assert.Same(anchor.Parent, cmds)
-        Assert.Equal(8, cmds.IndexOf(anchor))
+        Assert.Equal(10, cmds.IndexOf(anchor))
     End Sub
 
     <Fact>
@@ -88,8 +88,8 @@ Public Class WriteToPCDTests
         Dim last = Schreibe_AlleVierAbstandMerkmale(cmd, opr, opr.CSVFeature, True)
 
         Dim cmds = cmd.Parent
-        Assert.Equal({"D1X", "D1Y", "D1Z", "D13D"}, cmds.Cast(Of Command).Skip(3).Select(Function(c) c.ID).ToArray())
-        Assert.Equal({3.0, 4.0, 12.0, 13.0}, cmds.Cast(Of Command).Skip(3).Select(Function(c) c.DimensionCommand.NOMINAL).ToArray())
+        Assert.Equal({"D1X", "D1Y", "D1Z", "D13D"}, cmds.Cast(Of Command).Skip(5).Select(Function(c) c.ID).ToArray())
+        Assert.Equal({3.0, 4.0, 12.0, 13.0}, cmds.Cast(Of Command).Skip(5).Select(Function(c) c.DimensionCommand.NOMINAL).ToArray())
         Assert.Equal(OBTYPE.DIM_DISTANCE, last.Type)
         Assert.Equal({"A", "B"}, {last.DimensionCommand.Feat1, last.DimensionCommand.Feat2})
         Assert.Throws(Of ArgumentException)(Function() Schreibe_AlleVierAbstandMerkmale(cmd, New CSV_OPR With {.Name = "X"}, opr.CSVFeature))
@@ -106,12 +106,47 @@ Public Class WriteToPCDTests
         cmd = Write_FlowControlCommands.Schreibe_GOTO_COMMANDEx(cmd, "ALG_S")
 
         Dim cmds = cmd.Parent
-        Assert.Equal(New OBTYPE() {OBTYPE.LABEL, OBTYPE.CMD_EDIT_BEGIN_GROUP, OBTYPE.LABEL, OBTYPE.OBTYPE_IF, OBTYPE.OBTYPE_ASSIGNMENT, OBTYPE.OBTYPE_GOTO,
+        Assert.Equal(New OBTYPE() {OBTYPE.OB_ALIGNMENT, OBTYPE.OB_ALIGNMENT_END, OBTYPE.LABEL, OBTYPE.CMD_EDIT_BEGIN_GROUP, OBTYPE.LABEL, OBTYPE.OBTYPE_IF, OBTYPE.OBTYPE_ASSIGNMENT, OBTYPE.OBTYPE_GOTO,
                       OBTYPE.OBTYPE_ENDIF, OBTYPE.CMD_EDIT_END_GROUP}, Types(cmds).ToArray())
         Assert.Equal("CHK == 1", uIf.Cmd.FlowControlCommand.Expression)
-        Assert.Equal("ALG_S", cmds.Item(6).FlowControlCommand.Label)
-        Assert.Equal({"CHK", "0"}, {cmds.Item(5).FlowControlCommand.GetLeftSideOfExpression(), cmds.Item(5).FlowControlCommand.GetRightSideOfExpression()})
+        Assert.Equal("ALG_S", cmds.Item(8).FlowControlCommand.Label)
+        Assert.Equal({"CHK", "0"}, {cmds.Item(7).FlowControlCommand.GetLeftSideOfExpression(), cmds.Item(7).FlowControlCommand.GetRightSideOfExpression()})
         Assert.Equal(uE, uS.Group.FindEndGroupUid())
+    End Sub
+
+    <Fact>
+    Public Sub Update_FindsTheStartUpAlignment_NotTheGroupStartInFrontOfTheFeature()
+        ' A feature written into a new program, in a group started as ClsGroupCommands starts it.
+        Dim cmd = NewProgram()
+        Dim cmds = cmd.Parent
+        cmds.Add(OBTYPE.ALIGNMENT_G_321, True).ID = "P1_TELRILIN"
+        Dim writer As New ClsWritePCDCommandsFromCSVFeature(Feature("PT", "P1", "1", "2", "3", "0", "0", "1"), Nothing)
+        writer.Schreibe_AutoFeature(cmds.CurrentCommand)
+
+        ' The update (ClsUpdate) takes the CAD values into the alignment in effect at the feature.
+        cmds.InsertionPointAfter(cmds.Item("P1"))
+        Dim alignment As Command = cmds.CurrentAlignment
+        Assert.Equal(2, cmds.IndexOf(alignment))
+        Assert.True(alignment.AlignmentCommand.CadToPartMatrix.TransformDataForward(New PointData With {.X = 1}, CType(0, ENUM_TRANSFORMATION_TYPES), CType(0, ENUM_PLANE_TYPE)))
+    End Sub
+
+    <Fact>
+    Public Sub SkipFlag_WrittenInFrontOfTheFeature_IsFoundAgainAndRemoved()
+        Dim cmd = NewProgram()
+        Dim writer As New ClsWritePCDCommandsFromCSVFeature(Feature("PT", "P1", "1", "2", "3", "0", "0", "1"), Nothing)
+        writer.Schreibe_AutoFeature(cmd)
+        Dim cmds = cmd.Parent
+
+        ' As ClsChangeManagerPPFlag inserts it: a skip labelled <ID>_NOCM directly in front of the feature.
+        Dim feat = cmds.Item("P1")
+        feat.Prev()
+        cmds.InsertionPointAfter(feat)
+        cmds.Add(OBTYPE.obICFLOWCONTROL_SKIP, True).FlowControlCommand.Label = "P1_NOCM"
+
+        Dim flag = cmds.Item("P1_NOCM")
+        Assert.Equal(cmds.IndexOf(cmds.Item("P1")) - 1, cmds.IndexOf(flag))
+        Assert.True(flag.Remove())
+        Assert.Null(cmds.Item("P1_NOCM"))
     End Sub
 
     <Fact>
@@ -119,14 +154,14 @@ Public Class WriteToPCDTests
         Dim cmd = NewProgram()
         Dim f = Feature("PT", "P1", "1", "2", "3", "0", "0", "1")
         Assert.Null(Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature(cmd, f, Nothing, ENUM_DIM_OUTPUTTYPE.DIM_BOTH))
-        Assert.Equal(1, cmd.Parent.Count)
+        Assert.Equal(3, cmd.Parent.Count)
 
         f.TG = New CSV_TG()
         f.TG.TolItems.Add(New CSV_TOL With {.Type = "12", .Lower = "-1", .Upper = "1"})
         Dim info = Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature(cmd, f, "P1_PO", ENUM_DIM_OUTPUTTYPE.DIM_BOTH)
         Assert.Equal("DIM_P1", info.ID)
         Assert.Equal({"Z"}, info.AxisList)
-        Assert.Equal("P1_PO", cmd.Parent.Item(3).DimensionCommand.Feat1)
+        Assert.Equal("P1_PO", cmd.Parent.Item(5).DimensionCommand.Feat1)
     End Sub
 
     <Fact>

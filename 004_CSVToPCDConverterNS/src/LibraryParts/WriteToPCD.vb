@@ -18,8 +18,9 @@ Namespace Global.Common.WriteToPCD.WriteFeaturesToPP
     Public Class ClsSchreibeCSVFeature
 
         ''' <summary>
-        ''' Writes the probe (when the settings ask for it) and the auto feature. Afterwards Cmd is the
-        ''' feature's command, and the row has its UID, is present and no longer marked for writing.
+        ''' Writes the labels ID_S and ID_E (unless the program has them) and between them the probe
+        ''' (when the settings ask for it) and the auto feature. Afterwards Cmd is the feature's command,
+        ''' and the row has its UID, is present and no longer marked for writing.
         ''' </summary>
         ''' <param name="IsInsertAfterCmd">The commands go behind Cmd; otherwise at the current insertion point.</param>
         ''' <returns>False when the feature's command is not in the part program afterwards.</returns>
@@ -28,6 +29,7 @@ Namespace Global.Common.WriteToPCD.WriteFeaturesToPP
             Dim cmds As PCDLRN.Commands = Cmd.Parent
             If IsInsertAfterCmd Then cmds.InsertionPointAfter(Cmd)
             Dim writer As New ClsWritePCDCommandsFromCSVFeature(CSVFeature, Nothing)
+            Cmd = writer.CommandLabel.SchreibeLabels(Cmd)
             If CSVFeature.CSVSettings.IsWriteTip Then writer.Schreibe_Taster(Cmd, 2, CSVFeature.CSVSettings.InkrementB)
             writer.Schreibe_AutoFeature(Cmd)
 
@@ -47,7 +49,11 @@ Namespace Global.Common.WriteToPCD.WriteFeaturesToPP
 
     End Class
 
-    ''' <summary>Writes the features of an operation, in the operation's execution order.</summary>
+    ''' <summary>
+    ''' Writes an operation between the labels of its own feature: its features, in the operation's
+    ''' execution order and each between its own labels, then the operation's commands (the four
+    ''' distances of a DIST, the midpoint of a SYM). Afterwards Cmd is the last command written.
+    ''' </summary>
     Public Class ClsSchreibeOPR
 
         Private ReadOnly SchreibeCSVFeature As New ClsSchreibeCSVFeature
@@ -55,9 +61,17 @@ Namespace Global.Common.WriteToPCD.WriteFeaturesToPP
         ''' <returns>False when one of the features could not be written; the features after it are not written.</returns>
         Public Function Schreibe_OPR(VM_Feature As ViewModel_FeatureAndOperation, OPR As CSV_OPR, ByRef Cmd As PCDLRN.Command,
                                      IsInsertAfterCmd As Boolean, StatusBarInfo As ClsStatusBarInfo, Progress As IProgress(Of ClsStatusBarInfo)) As Boolean
-            For Each feature In OPR.FeatureInExecutionOrder.Where(Function(f) f IsNot Nothing)
+            Cmd = New ClsCommandLabel(OPR.CSVFeature).SchreibeLabels(Cmd)
+            Dim features = OPR.FeatureInExecutionOrder.Where(Function(f) f IsNot Nothing).ToList()
+            For Each feature In features
                 If Not SchreibeCSVFeature.Schreibe_CSVFeature(VM_Feature, feature, Cmd, IsInsertAfterCmd, StatusBarInfo, Progress) Then Return False
+                Cmd = If(Cmd.Parent.Item(New ClsCommandLabel(feature).FeatureLabel.Label_E), Cmd)
             Next
+            Dim oprFeature = OPR.CSVFeature
+            Select Case OPR.OperationType
+                Case "DIST" : Cmd = Schreibe_AlleVierAbstandMerkmale(Cmd, OPR, oprFeature)
+                Case "SYM" : Cmd = ClsSharedSchreibeFeature.CONST_MID_POINT(Cmd, oprFeature.Center, oprFeature.Vector, features(0).ID, features(1).ID, oprFeature.ID, OPR.ArmAssignment)
+            End Select
             Return True
         End Function
 
@@ -70,10 +84,11 @@ Friend Module ClsWriteFeaturesToPPExtensions
 
     ''' <summary>
     ''' Writes the rows' features and operations behind Cmd: each in a group of its own when
-    ''' IsWriteGroups, followed by its dimension comment and dimension when IsWriteDimensions and the
-    ''' settings create dimensions. The rows are taken in the order given when
-    ''' AddFeaturesInMarkedIndexOrder, otherwise in the execution order of CSVFeatures. Every written
-    ''' command is added to RecentAddedCommands. Stops at the first row that could not be written.
+    ''' IsWriteGroups, between its labels ID_S and ID_E, followed by its dimension comment and
+    ''' dimension when IsWriteDimensions and the settings create dimensions. The rows are taken in the
+    ''' order given when AddFeaturesInMarkedIndexOrder, otherwise in the execution order of
+    ''' CSVFeatures. Every written command is added to RecentAddedCommands. Stops at the first row
+    ''' that could not be written.
     ''' </summary>
     <Extension>
     Public Sub Schreibe_CSVFeaturesInsMessprogramm(Writer As ClsWriteFeaturesToPP, VM_Features As List(Of ViewModelBase_Feature), CSVFeatures As ClsCSVFeatures,
@@ -92,6 +107,7 @@ Friend Module ClsWriteFeaturesToPPExtensions
             CancellationToken.ThrowIfCancellationRequested()
             Dim row = rows(index)
             Dim info As New ClsStatusBarInfo(rows.Count) With {.Value = index + 1, .ForProgressbar = ClsStatusBarInfo.ENUM_PROGRESSBAR.ONE}
+            Dim rowStart As Integer = cmds.IndexOf(Cmd)
 
             Dim groupStart As ClsUID = Nothing
             Dim groupEnd As ClsUID = Nothing
@@ -109,7 +125,6 @@ Friend Module ClsWriteFeaturesToPPExtensions
                 row.IsFeatureCouldNotBeWritten = True
                 Exit For
             End If
-            RecentAddedCommands?.Add(New ClsCommandWrapper(Cmd, cmds))
 
             If IsWriteDimensions AndAlso feature IsNot Nothing AndAlso feature.CSVSettings.CreateDimensions Then
                 Dim dimensionWriter As New ClsWritePCDCommandsFromCSVFeature(feature, Nothing)
@@ -118,7 +133,11 @@ Friend Module ClsWriteFeaturesToPPExtensions
             End If
 
             If groupStart IsNot Nothing Then groupStart.CloseGroup()
-            If groupEnd IsNot Nothing Then Cmd = groupEnd.FindCommandAndPositionCursorBehindIt()
+            ' The next row follows the end of this one: its group end, or its label ID_E.
+            Cmd = If(groupEnd?.FindCommandAndPositionCursorBehindIt(), If(cmds.Item(New ClsCommandLabel(feature).FeatureLabel.Label_E), Cmd))
+            For n As Integer = rowStart + 1 To cmds.IndexOf(Cmd)
+                RecentAddedCommands?.Add(New ClsCommandWrapper(cmds.Item(n), cmds))
+            Next
         Next
     End Sub
 

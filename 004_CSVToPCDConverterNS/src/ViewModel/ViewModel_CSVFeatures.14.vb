@@ -127,7 +127,7 @@ Partial Public Class ViewModel_CSVFeatures
 
                             Dim listAllreadyPresent As List(Of ClsMappedIPEItem) = MappingPlanFeatureToCommandsPresenter.LCVFromCommentIPEUidTable.Cast(Of ClsMappedIPEItem).Where(Function(x) x.IsAlreadyPresentInPP = True).ToList
 
-                            Debugger.Break()
+                            If Debugger.IsAttached Then Debugger.Break()
                         Catch ex As Exception
                             s_dialogService.ShowError(ex.Message, strMethodeName)
 

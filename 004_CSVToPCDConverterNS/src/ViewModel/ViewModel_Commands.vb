@@ -332,7 +332,7 @@ Namespace ViewModel
                                ' this command still persists the settings. The exception is always
                                ' caught below and reported in a message box.
                                My.Settings.Save()
-                               Debugger.Break()
+                               If Debugger.IsAttached Then Debugger.Break()
                                Throw New Exception("Not supported any longer")
                            Catch ex As Exception
                                CustomMessageBox.Show(ex.Message, $"{NameOf(Command_ImportPPT)} - OnClickExecute_ImportPPT()", MessageBoxButton.OK, MessageBoxImage.Exclamation)

@@ -134,7 +134,7 @@ Namespace ViewModel
 					Select Case vmFeature.CSVFeature.CSVSettings.Firma
 						Case ENUM_COMPANIES.GM
 							If String.IsNullOrEmpty(vmFeature.GMAttributesPresenter.DirectionOfCheck) Then
-								Debugger.Break()
+								If Debugger.IsAttached Then Debugger.Break()
 							End If
 							sRet = vmFeature.GMAttributesPresenter.DirectionOfCheck
 							Return sRet

@@ -140,9 +140,9 @@ Partial Public Class ViewModel_FeatureAndOperation
                             Dim clsWriteVect As New ClsWritePCDCommands(CSVFeaturesPresenter)
                             ' The task is started and not awaited, so this handler returns at
                             ' once. The Try only covers the steps up to starting the task.
-                            ' Failures inside WritePCDCommandsAsync never reach this
+                            ' Failures inside WriteSelectedPOPointsInPCDAsync never reach this
                             ' Catch.
-                            Task.Run(Function() clsWriteVect.WritePCDCommandsAsync(False))
+                            Task.Run(AddressOf clsWriteVect.WriteSelectedPOPointsInPCDAsync)
                         Catch ex As Exception
                             CustomMessageBox.Show(ex.Message, message, MessageBoxButton.OK, MessageBoxImage.Warning)
                             Return

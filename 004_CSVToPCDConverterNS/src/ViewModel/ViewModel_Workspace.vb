@@ -276,7 +276,7 @@ Namespace ViewModel
                             Try
                                 Dim _Cmd As ClsCommandWrapper = Me.RecentAddedCommandsList.FirstOrDefault
                                 Dim _Cmd2 As ClsCommandWrapper = Me.RecentAddedCommandsList.LastOrDefault
-                                Debugger.Break()
+                                If Debugger.IsAttached Then Debugger.Break()
                                 If _Cmd IsNot Nothing AndAlso _Cmd2 IsNot Nothing Then
                                     ' The whole block between the first and the last recorded
                                     ' command is removed from the routine, using the first entry's
@@ -637,7 +637,7 @@ Namespace ViewModel
                         Sub(xmlLayout As String)
                             Dim sMessageHeader As String = String.Format("{0} - {1}", ConstClassName, "Command_SaveLayout")
                             Try
-                                Debugger.Break()
+                                If Debugger.IsAttached Then Debugger.Break()
                                 Dim StartTime As Date = Now
                                 Me.ADLayout.Command_SaveWorkspaceLayoutToString.Execute(Nothing)
                                 Trace.WriteLine(String.Format("{0} {1}", sMessageHeader,
