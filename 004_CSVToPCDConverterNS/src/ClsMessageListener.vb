@@ -186,7 +186,7 @@ Public Class ClsMessageListener
 
                                                                        Catch ex As Exception
                                                                            Trace.WriteLine($"[#2500] {methodName} - Deserialize FAILED: {ex.Message}")
-                                                                           Debugger.Break()
+                                                                           If Debugger.IsAttached Then Debugger.Break()
                                                                            ' On a failed deserialize, the stored layout file is
                                                                            ' deleted so that the same layout text is not kept
                                                                            ' on disk. If LayoutFileName is Nothing or empty,

@@ -36,7 +36,7 @@ Public Class ClsIppDMSPartPresenter
                 _LCVFeatures = New ListCollectionView(oc)
             End If
             If oc.Count > 1 Then
-                Stop
+                If Debugger.IsAttached Then Stop
             End If
 
             ' SelectedItemsChanged is a shared event. Every presenter that gets this far is held
