@@ -12,13 +12,7 @@ Partial Public Class UcMappen
     ''' </summary>
     Private Sub DGV_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles DGV.SelectionChanged
         Dim presenter As ViewModel.ViewModel_MappenClass = TryCast(DataContext, ViewModel.ViewModel_MappenClass)
-        If presenter Is Nothing Then Return
-        For Each item As ViewModel.ViewModel_FeatureAndOperation In e.RemovedItems
-            presenter.SelectedFeatAndOPR.Remove(item)
-        Next
-        For Each item As ViewModel.ViewModel_FeatureAndOperation In e.AddedItems
-            presenter.SelectedFeatAndOPR.Add(item)
-        Next
+        If presenter IsNot Nothing Then presenter.SelectedFeatAndOPR.FollowSelection(e)
     End Sub
 
 End Class ' UcMappen

@@ -28,13 +28,7 @@ Partial Public Class UcESFMatchCAD
     ''' </summary>
     Private Sub DGV_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles DGV.SelectionChanged
         Dim presenter As ViewModel.ViewModel_ESFMatchCAD = TryCast(DataContext, ViewModel.ViewModel_ESFMatchCAD)
-        If presenter Is Nothing Then Return
-        For Each item As ViewModel.ViewModel_FeatureAndOperation In e.RemovedItems
-            presenter.SelectedFeatAndOPR.Remove(item)
-        Next
-        For Each item As ViewModel.ViewModel_FeatureAndOperation In e.AddedItems
-            presenter.SelectedFeatAndOPR.Add(item)
-        Next
+        If presenter IsNot Nothing Then presenter.SelectedFeatAndOPR.FollowSelection(e)
     End Sub
 
 End Class
