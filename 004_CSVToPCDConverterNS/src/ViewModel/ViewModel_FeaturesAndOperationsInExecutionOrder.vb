@@ -177,7 +177,7 @@ Namespace ViewModel
         Protected _IsLevel4FilterSelected As Boolean
         Protected _IsChangeFeaturesFilterSelected As Boolean
 
-        Protected _SelectedFeatAndOPR As ClsObserverableCollectionOfFeatureAndOpr
+        Protected _SelectedFeatAndOPR As New ClsObserverableCollectionOfFeatureAndOpr
 
         Protected _SelectedItems As ObservableCollection(Of ViewModel_FeatureAndOperation)
 
