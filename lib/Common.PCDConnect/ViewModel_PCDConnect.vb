@@ -175,8 +175,15 @@ Namespace Common.PCDConnect.ViewModel
         ''' <summary>Set when a connection was made; the caller resets it once it has adapted the views.</summary>
         Public Property IsPCDAvailabilityHasChangedTheFirstTime As Boolean
 
-        ''' <summary>True when connected and the host answers.</summary>
+        ''' <summary>True when a part program is open to work on: the host answers and has an active part program.</summary>
         Public ReadOnly Property IsPCDAccessible As Boolean
+            Get
+                Return ActivePartProgramm IsNot Nothing
+            End Get
+        End Property
+
+        ''' <summary>True when connected and the host answers.</summary>
+        Private ReadOnly Property IsHostAnswering As Boolean
             Get
                 If _PCD Is Nothing Then Return False
                 Try
@@ -214,7 +221,7 @@ Namespace Common.PCDConnect.ViewModel
 
         Public ReadOnly Property PartPrograms As PartPrograms
             Get
-                If Not IsPCDAccessible Then Return Nothing
+                If Not IsHostAnswering Then Return Nothing
                 Return _PCD.PartPrograms
             End Get
         End Property
@@ -222,7 +229,7 @@ Namespace Common.PCDConnect.ViewModel
         ''' <summary>The host's active part program; Nothing when there is none or no connection.</summary>
         Public ReadOnly Property ActivePartProgramm As PartProgram
             Get
-                If Not IsPCDAccessible Then Return Nothing
+                If Not IsHostAnswering Then Return Nothing
                 Try
                     Return _PCD.ActivePartProgram
                 Catch ex As Exception

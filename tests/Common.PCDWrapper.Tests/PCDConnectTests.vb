@@ -39,6 +39,17 @@ Public Class PCDConnectTests
         End Try
     End Sub
 
+    ''' <summary>What the callers of IsPCDAccessible take it to mean (they read ActivePartProgramm.Commands next): a program is open.</summary>
+    <Fact>
+    Public Sub IsPCDAccessible_OnlyWithAnActivePartProgram()
+        Dim vm As New ViewModel_PCDConnect(True, True)
+        Assert.NotNull(vm.PartPrograms)
+        Assert.False(vm.IsPCDAccessible)
+        vm.PCD.PartPrograms.Add("C:\Programs\Door.PRG")
+        Assert.True(vm.IsPCDAccessible)
+        Assert.NotNull(vm.ActivePartProgramm.Commands)
+    End Sub
+
     <Fact>
     Public Sub WithoutHostAllowed_TheSwitchMakesNoConnection()
         Dim vm As New ViewModel_PCDConnect(False, True)
