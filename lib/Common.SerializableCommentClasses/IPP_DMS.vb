@@ -17,21 +17,30 @@ Namespace Common.SerializableCommentClasses.IPP_DMS
         ''' <summary>ID of the command that marks the comment holding the IPE-to-command table.</summary>
         Public Const Const_IPEUIDTable_Comment As String = "IPE_UID_TABLE"
 
+        ''' <summary>
+        ''' The types the inspection-files comment writer stores (ClsAccessTheInspectionFilesCommentCommand: IPPDMS for
+        ''' I++ DMS plans, CSV_BMW, CSV_Renishaw or CSV_DEA by company, Unknown otherwise). The names after them are the
+        ''' readers' names for the same types and share their values; the stored XML keeps the first name of a value.
+        ''' </summary>
         Public Enum ENUM_INPECTIONFILES_TYPE As Integer
             Unknown
-            CSV
             CSV_DEA
             CSV_BMW
             CSV_Renishaw
-            CSV_From_IPPDMS
             IPPDMS
-            IPP_DMS
-            IppDmsCSVFeaturesOnly
-            BMW_IPP
-            BMWIppMeasuredFeatures
-            DMS
-            Embedded
-            ESF_VIEW
+            ' CSV files of no company (the mapping pane's import), which the writer stores as Unknown and reads back as CSV.
+            CSV = Unknown
+            ' BMW IPP CSV files: the BMW IPP export pane, the mapping import of CSV files and the BMW IPP export's gate.
+            BMW_IPP = CSV_BMW
+            CSV_From_IPPDMS = CSV_BMW
+            BMWIppMeasuredFeatures = CSV_BMW
+            ' The I++ DMS plan (IPEs, product structure; its CSV-features-only import stores it the same way): the IPP-DMS
+            ' export, the DMS calculation split, the embedded-import check and the DCA3+ export of the IPE map table.
+            IPP_DMS = IPPDMS
+            IppDmsCSVFeaturesOnly = IPPDMS
+            DMS = IPPDMS
+            Embedded = IPPDMS
+            ESF_VIEW = IPPDMS
         End Enum
 
         Public Property InspectionFilesType As ENUM_INPECTIONFILES_TYPE = ENUM_INPECTIONFILES_TYPE.Unknown

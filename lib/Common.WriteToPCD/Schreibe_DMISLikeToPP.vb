@@ -426,7 +426,8 @@ Namespace Common.WriteToPCD.WriteFeaturesToPP
             If _Cmd.Parent.Item(BMWIppExport.BMWIppHeaderLabel) IsNot Nothing Then Return _Cmd
             Dim sFile As String = _InspectionFiles?.InspectionFileList.FirstOrDefault()?.InspectionFileInfo?.FullFileName
             If String.IsNullOrEmpty(sFile) Then sFile = TryCast(_FirstFeature, ClsCSVFeature)?.CSVFullFileName
-            Dim sCategory As String = If(_InspectionFiles Is Nothing, String.Empty, _InspectionFiles.InspectionFilesType.ToString())
+            ' The type's first declared name, as the comment stores it; ToString may give any other name of the value.
+            Dim sCategory As String = If(_InspectionFiles Is Nothing, String.Empty, GetType(ClsInspectionFiles.ENUM_INPECTIONFILES_TYPE).GetFields().First(Function(f) f.IsLiteral AndAlso f.GetValue(Nothing).Equals(_InspectionFiles.InspectionFilesType)).Name)
             Dim cmd = Write_FlowControlCommands.Schreibe_LABEL_CMD(_Cmd, BMWIppExport.BMWIppHeaderLabel)
             cmd = Write_FlowControlCommands.Schreibe_ASSIGNMENT(cmd, BMWIppExport.BMWIppPartNumberVariable, $"'{IO.Path.GetFileNameWithoutExtension(If(sFile, String.Empty))}'")
             Return Write_FlowControlCommands.Schreibe_ASSIGNMENT(cmd, BMWIppExport.BMWIppInspectionCategoryVariable, $"'{sCategory}'")

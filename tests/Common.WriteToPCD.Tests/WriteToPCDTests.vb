@@ -162,7 +162,7 @@ Public Class WriteToPCDTests
         Dim cmds = cmd.Parent
         Dim csv = Path.Combine(Path.GetTempPath(), "Part4711.csv")
         File.WriteAllLines(csv, {"VER,IPP,1", "PT,P1,1,2,3,0,0,1", "PT,P2,5,5,5,0,0,1", "HEX,H1,0,0,0,0,0,1"})
-        Dim files As New ClsInspectionFiles(ClsInspectionFiles.ENUM_INPECTIONFILES_TYPE.BMW_IPP, New List(Of String) From {csv})
+        Dim files As New ClsInspectionFiles(ClsInspectionFiles.ENUM_INPECTIONFILES_TYPE.CSV_BMW, New List(Of String) From {csv})
 
         Schreibe_BMWIpp.Schreibe_BMWIppHeaderAssignments(cmds.LastCommand, Nothing, files)
         Schreibe_BMWIpp.Schreibe_BMWIppImportComments(cmds, Nothing, ENUM_ARMASSIGNMENT.MASTER, Nothing, files)
@@ -176,7 +176,7 @@ Public Class WriteToPCDTests
         Dim headerErrors As New List(Of BMWIppExport.ENUM_ERROR)
         export.Process_BMWIppHeader(cmds, headerErrors)
         Assert.Empty(headerErrors)
-        Assert.Equal({"Part4711", "BMW_IPP"}, {export.PartNumber, export.InspectionCategory})
+        Assert.Equal({"Part4711", "CSV_BMW"}, {export.PartNumber, export.InspectionCategory})
 
         export.Init(Path.Combine(Path.GetTempPath(), "out.csv"), cmds.Application, True)
         Dim result = export.ExportToBMWIppAsync(Nothing, CancellationToken.None).Result

@@ -415,9 +415,8 @@ Namespace ViewModel
         Public ReadOnly Property Command_ImportIppDMSProductStructure() As RelayCommand
             Get
                 If _Command_ImportIppDMSProductStructure Is Nothing Then
-                    ' Uses the same gate as Command_ToIppDMS, except that only the full IppDms
-                    ' type qualifies. A CSV-features-only inspection file keeps this command
-                    ' disabled.
+                    ' Uses the same gate as Command_ToIppDMS, naming only IppDms (IppDmsCSVFeaturesOnly
+                    ' is the same type: the CSV-features-only import stores the plan as IPPDMS too).
                     _Command_ImportIppDMSProductStructure = New RelayCommand(AddressOf OnExecute_ImportIppDMSProductStructure,
                         Function(obj)
                             If VM_PCD IsNot Nothing AndAlso Not VM_PCD.IsPPAccessible Then
