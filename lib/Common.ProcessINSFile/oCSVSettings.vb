@@ -85,7 +85,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
 #End Region
 
 #Region "Company and language"
-        Public Property Firma As ENUM_COMPANIES = ENUM_COMPANIES.NoCompanySelected
+        Public Property Firma As ENUM_COMPANIES = ENUM_COMPANIES.Generic
 
         ''' <summary>True for the TELRILIN companies.</summary>
         Public ReadOnly Property IsTELRILIN As Boolean

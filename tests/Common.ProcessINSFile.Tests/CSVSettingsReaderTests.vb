@@ -12,12 +12,12 @@ Public Class CSVSettingsReaderTests
             ' The reader is made as the program makes it, then pointed at a file of the test.
             Dim Reader As New XMLSettingsReader With {.FilePath = sFile}
             Dim Defaults As oCSVSettings = Reader.GetSettings()
-            Assert.Equal(ENUM_COMPANIES.NoCompanySelected, Defaults.Firma)
+            Assert.Equal(ENUM_COMPANIES.Generic, Defaults.Firma)
             Assert.True(Defaults.IsPCDVisible)
 
             ' The settings view creates the file empty before it saves anything.
             File.WriteAllText(sFile, "")
-            Assert.Equal(ENUM_COMPANIES.NoCompanySelected, Reader.GetSettings().Firma)
+            Assert.Equal(ENUM_COMPANIES.Generic, Reader.GetSettings().Firma)
 
             Dim Settings As New oCSVSettings With {
                 .Firma = ENUM_COMPANIES.LANROMEX, .InsertAtMode = oCSVSettings.ENUM_INSERTATMODE.AfterPPLabel, .InsertAtLabel = "START",
