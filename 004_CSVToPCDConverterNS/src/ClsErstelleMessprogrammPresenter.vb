@@ -32,6 +32,11 @@ Class ClsErstelleMessprogrammPresenter
         Try
 
             CSVFeaturesView = _CSVFeaturesView
+            ' ZeigeMessprogrammPane shows an existing view without ErstelleMessprogrammViewAsync, so it finds these here.
+            MainWindowPresenter = CSVFeaturesView.VM_MainWindow
+            StatusBarPresenter = MainWindowPresenter.VM_StatusBar
+            Localize = CSVFeaturesView.Localize
+            WorkspacePresenter = CSVFeaturesView.VM_AvalonWorkspace
 
         Catch ex As Exception
             CustomMessageBox.Show(ex.Message, Methodname, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
@@ -111,8 +116,8 @@ Class ClsErstelleMessprogrammPresenter
     End Function
 
     ''' <summary>
-    ''' Relies on StatusBarPresenter, Localize and WorkspacePresenter, which are set in
-    ''' ErstelleMessprogrammViewAsync.
+    ''' Relies on StatusBarPresenter, Localize and WorkspacePresenter, which the constructor sets
+    ''' (and ErstelleMessprogrammViewAsync again).
     ''' </summary>
     Public Async Function ZeigeMessprogrammPane() As Task(Of Boolean)
         Dim Methodname As String = String.Format("{0} - {1}", ConstClassName, "ZeigeMessprogrammPane")

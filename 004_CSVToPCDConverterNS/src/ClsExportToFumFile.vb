@@ -145,7 +145,7 @@ Public Class ClsExportToFumFile
                                 Dim _di_XML As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\" & System.Windows.Forms.Application.CompanyName & "\" & System.Windows.Forms.Application.ProductName)
                                 Dim defaultHeadersettingsFile As New FileInfo($"{_di_XML.FullName}\DefaultFUMHeaderInfo.xml")
                                 ' The header info is only persisted after the dialog was accepted.
-                                CSVFeaturesPresenter.VM_Funktionsmasse._HeaderInfo.XMLSerialize(defaultHeadersettingsFile.Name)
+                                CSVFeaturesPresenter.VM_Funktionsmasse._HeaderInfo.XMLSerialize(defaultHeadersettingsFile.FullName)
                             End If
                         End If
                     End Sub))
