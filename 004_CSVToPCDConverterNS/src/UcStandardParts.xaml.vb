@@ -68,6 +68,10 @@ Partial Public Class UcStandardParts
                 Exit Sub
             End If
 
+            ' Exchange and create-new-for-existing-ID read the selected parts from SelectedItems,
+            ' which the view model fills from the parts' IsSelected.
+            vm.SelectionChangedCommand.Execute(e)
+
             If vm.VM_BenötigteNormteile.SelectedItems.Count <> 1 Then
                 Exit Sub
             End If

@@ -1184,9 +1184,9 @@ Namespace ViewModel
         ''' <remarks></remarks>
         Public Function Update_ViewModel(VM_CSVFeatures As ViewModel_CSVFeatures) As Boolean
             Try
-                ' The backing fields are assigned directly, bypassing SetProperty. No
-                ' PropertyChanged is raised for VM_VorhandeneNormteile or VM_BenötigteNormteile
-                ' here.
+                ' The backing fields are assigned directly, bypassing SetProperty; PropertyChanged
+                ' for VM_VorhandeneNormteile and VM_BenötigteNormteile is raised once both lists
+                ' are built, so an open standard-parts pane shows the new lists.
                 Me.CSVFeaturesPresenter = VM_CSVFeatures
 
                 ' lädt die vorhandenen Normteile aus der Standardpart-Datei
@@ -1199,6 +1199,8 @@ Namespace ViewModel
                 Map_BenötigteStandartPartsList_With_VorhandeneStandartPartsList()
                 Me._VM_VorhandeneNormteile.Refresh_OrderedLists()
                 Me._VM_BenötigteNormteile.Refresh_OrderedLists()
+                OnPropertyChanged(NameOf(VM_VorhandeneNormteile))
+                OnPropertyChanged(NameOf(VM_BenötigteNormteile))
 
                 ' verifiziert, ob alle benötigten Normteile vorhanden sind
                 Verify_AllStandardParts() ' hier nach Init wichtig
