@@ -532,14 +532,21 @@ Namespace AvalonDock
             Return header
         End Function
 
-        ''' <summary>Runs the item's CloseCommand when it has one, else takes the document out of the layout.</summary>
+        ''' <summary>
+        ''' Runs the item's CloseCommand when it has one, else takes the document out of the layout and
+        ''' its item out of a DocumentsSource that is a list that can change.
+        ''' </summary>
         Private Sub CloseDocument(c As LayoutContent)
             If Not c.CanClose Then Return
             Dim command = c.Host?.CloseCommand
             If command IsNot Nothing Then
                 If command.CanExecute(Nothing) Then command.Execute(Nothing)
             Else
+                Dim item = c.Content
+                Dim fromSource = c.FromSource
                 RemoveContent(c)
+                Dim list = TryCast(DocumentsSource, IList)
+                If fromSource AndAlso list IsNot Nothing AndAlso Not list.IsReadOnly AndAlso Not list.IsFixedSize Then list.Remove(item)
             End If
         End Sub
 
