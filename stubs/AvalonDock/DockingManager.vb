@@ -534,7 +534,7 @@ Namespace AvalonDock
 
         ''' <summary>
         ''' Runs the item's CloseCommand when it has one, else takes the document out of the layout and
-        ''' its item out of a DocumentsSource that is a list that can change.
+        ''' its item out of a DocumentsSource that is a list that can change, or a read-only view over one.
         ''' </summary>
         Private Sub CloseDocument(c As LayoutContent)
             If Not c.CanClose Then Return
@@ -546,6 +546,8 @@ Namespace AvalonDock
                 Dim fromSource = c.FromSource
                 RemoveContent(c)
                 Dim list = TryCast(DocumentsSource, IList)
+                ' A read-only view over a list (ReadOnlyObservableCollection) is changed through the list it wraps.
+                If list IsNot Nothing AndAlso list.IsReadOnly Then list = TryCast(list.GetType().GetProperty("Items", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)?.GetValue(list), IList)
                 If fromSource AndAlso list IsNot Nothing AndAlso Not list.IsReadOnly AndAlso Not list.IsFixedSize Then list.Remove(item)
             End If
         End Sub
