@@ -125,12 +125,14 @@ Namespace Common.PCDWrapper
 
         ''' <summary>
         ''' The PO point of a feature: the feature command with this ID, or else the command
-        ''' ID + "_PO". The insertion point is put behind it.
+        ''' ID + "_PO", ID + "_PO_N" (a setting point) or "_" + ID, the names the vector point writer
+        ''' gives it. The insertion point is put behind it.
         ''' </summary>
         Public Shared Function FindCmdInstanceOfPOPunktByIDAndPositionCursorBehind(_Cmds As Commands, _ID As String) As Command
             If _Cmds Is Nothing OrElse String.IsNullOrEmpty(_ID) Then Return Nothing
             Dim cmd = _Cmds.Item(_ID)
             If cmd Is Nothing OrElse Not cmd.IsFeature Then cmd = _Cmds.Item(_ID & "_PO")
+            If cmd Is Nothing Then cmd = If(_Cmds.Item(_ID & "_PO_N"), _Cmds.Item("_" & _ID))
             If cmd IsNot Nothing Then _Cmds.InsertionPointAfter(cmd)
             Return cmd
         End Function

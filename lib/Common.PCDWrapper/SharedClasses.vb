@@ -268,14 +268,36 @@ Namespace Common.PCDWrapper.SharedClasses
         End Function
 
         ''' <summary>
-        ''' The vector point written for a feature: the feature command with the feature's ID, or else
-        ''' the vector point named ID_X&lt;n&gt;, ID_Y&lt;n&gt; or ID_Z&lt;n&gt; (an alignment vector point). The names are the same for every company.
+        ''' The ID of the vector point (PO point) of a feature: "_ID" for MBG, the IPP imports, Mercedes
+        ''' and BMWFupa (as the vector point writer names them), else "ID_PO"; a setting point
+        ''' (Einstellpunkt) gets "_N" behind it.
+        ''' </summary>
+        Public Shared Function PO_PointIDBasedOnCompanyName(_Firma As ENUM_COMPANIES, _ID As String, _IsEinstellpunkt As Boolean) As String
+            Dim sID As String
+            Select Case _Firma
+                Case ENUM_COMPANIES.MBG, ENUM_COMPANIES.BMWIpp, ENUM_COMPANIES.MBGIpp, ENUM_COMPANIES.MERCEDES, ENUM_COMPANIES.BMWFupa
+                    sID = "_" & _ID
+                Case Else
+                    sID = _ID & "_PO"
+            End Select
+            Return If(_IsEinstellpunkt, sID & "_N", sID)
+        End Function
+
+        ''' <summary>
+        ''' The vector point written for a feature: the PO point under the company's name for it
+        ''' (PO_PointIDBasedOnCompanyName, also as a setting point), else under "ID_PO" / "ID_PO_N",
+        ''' else the feature command with the feature's ID, else the vector point named ID_X&lt;n&gt;,
+        ''' ID_Y&lt;n&gt; or ID_Z&lt;n&gt; (an alignment vector point). The PO point comes before a feature
+        ''' of the same ID, so a replace that has just written the feature still finds the old point.
         ''' </summary>
         Public Shared Function VectorPointCommandFromPP(_ICmds As ICommands, _ID As String, Optional _Firma As ENUM_COMPANIES = ENUM_COMPANIES.UNBEKANNT) As ClsCommandWrapper
             Dim _Cmds = TryCast(_ICmds, Commands)
             If _Cmds Is Nothing OrElse String.IsNullOrEmpty(_ID) Then Return Nothing
-            Dim cmd = _Cmds.Item(_ID)
-            If cmd IsNot Nothing AndAlso cmd.IsFeature Then Return New ClsCommandWrapper(cmd, _Cmds)
+            Dim cmd As Command
+            For Each sName In {PO_PointIDBasedOnCompanyName(_Firma, _ID, False), PO_PointIDBasedOnCompanyName(_Firma, _ID, True), _ID & "_PO", _ID & "_PO_N", _ID}
+                cmd = _Cmds.Item(sName)
+                If cmd IsNot Nothing AndAlso cmd.IsFeature Then Return New ClsCommandWrapper(cmd, _Cmds)
+            Next
             Dim pattern As New Regex("^" & Regex.Escape(_ID) & "_[XYZ]\d+$", RegexOptions.IgnoreCase)
             For n As Integer = 1 To _Cmds.Count
                 cmd = _Cmds.Item(n)

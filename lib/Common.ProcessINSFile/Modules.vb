@@ -284,19 +284,9 @@ Namespace Common.ProcessINSFile.ProcessINSFile
     ''' <summary>Look-ups of names and commands.</summary>
     Public Module GiveMe
 
-        ''' <summary>
-        ''' The ID of the vector point (PO point) of a feature: "_ID" for MBG and IPP imports, else
-        ''' "ID_PO"; a setting point (Einstellpunkt) gets "_N" behind it.
-        ''' </summary>
+        ''' <summary>The ID of the vector point (PO point) of a feature for the company: the wrapper library's rule.</summary>
         Public Function PO_PointIDBasedOnCompanyName(_Firma As ENUM_COMPANIES, _ID As String, _IsEinstellpunkt As Boolean) As String
-            Dim sID As String
-            Select Case _Firma
-                Case ENUM_COMPANIES.MBG, ENUM_COMPANIES.BMWIpp, ENUM_COMPANIES.MBGIpp
-                    sID = "_" & _ID
-                Case Else
-                    sID = _ID & "_PO"
-            End Select
-            Return If(_IsEinstellpunkt, sID & "_N", sID)
+            Return Common.PCDWrapper.SharedClasses.ClsGiveMe.PO_PointIDBasedOnCompanyName(_Firma, _ID, _IsEinstellpunkt)
         End Function
 
         ''' <summary>
