@@ -198,20 +198,18 @@ Namespace Common.CommonEnumerations
         NONE
         Unknown
         Initial
-        Add2IsFictius
+        CNC_FEATURES_AND_ALIGNMENT
+        VerifyAll
         AdjustAxisAtRPS
         ALIGNMENT
-        Analyze
         AnalyzeToleranceComments
         BMWExportIPPInspectionFile
         Change
-        CNC_FEATURES_AND_ALIGNMENT
         CreateFeaturePPFromImportFile
         FeaturesNeedsCOPModus
         Find_Next_Operation
         GewindeTexte_FILE
         HAUPT_CSV_EINLESEN
-        HAUPT_FEATURE_REPLACE_BESTFIT
         Import_InspectionFiles
         IMPORT_IPP_DMS
         ImportBMWCvsWithMeasurementResults
@@ -228,27 +226,21 @@ Namespace Common.CommonEnumerations
         MEASUREMENT_ROUTINE
         MergeTwoIppFormattedFiles_WithGPN
         MLPSHBestFit
-        MoveTo
         PCDVersion
         PreCompleted
         printout_Best_Fit_Alignment
         ReadCSVAndComparePCDAuto
-        Ready
         REPLACE_FE_BY_PO_FOR_REPLACEFEATURE_IN_ALG
         REPLACE_FE_BY_PO_FOR_REPLACEFEATURE_IN_INS
         Replace_Popunkt_By_Feature_At_EINSTELLPUNKT
         SelectCSVDIALOGIPPFile
         SelectCSVDIALOGIPPFileONLYCALYPSO
         ShowDifferenceOfTwoIppFormattedFiles
-        SKB_FILE
         UPDATE_FROM_IPP_DMS
         UPDATE_FROM_LOADED_OPR_ORDER
-        Updating
         VEC
         VERIFY_ALIGNMENT_FROMCSVFILE
-        Verify_All
         VERIFY_NEWALIGNMENT_FROMCSVFILE
-        VerifyAll
         WRITE_ALIGNMEMT
         WRITE_TO_PCD
         WriteCSVFeaturesToPartProgram
@@ -275,6 +267,17 @@ Namespace Common.CommonEnumerations
         ImportToIppDMSwithSelectedTemplate = IMPORT_IPP_DMS
         ResumeIppDmsFromComment = UPDATE_FROM_IPP_DMS
         OPEN_FILE_IN_AKTIVE_PP = Import_InspectionFiles
+        ' The names the replace, write and verify-all callers use, with the value of the operation whose
+        ' branches in ClsReplacePOVectorPoints, ClsExaminePOVectorPoints, the workspace and ClsVerifyAll
+        ' (value 4) handle it.
+        MoveTo = MEASUREMENT_ROUTINE
+        Updating = CNC_FEATURES_AND_ALIGNMENT
+        HAUPT_FEATURE_REPLACE_BESTFIT = WRITE_ALIGNMEMT
+        Add2IsFictius = Replace_Popunkt_By_Feature_At_EINSTELLPUNKT
+        Analyze = Replace_Popunkt_By_Feature_At_EINSTELLPUNKT
+        SKB_FILE = WRITE_TO_PCD
+        Ready = NONE
+        Verify_All = VerifyAll
     End Enum
 
     Public Enum ENUM_SPECIAL_FOLDER

@@ -15,9 +15,10 @@ Namespace Global.CSVConverter.Common
         Neue_Ausrichtung_In_PP
         Neue_ALG_Ausrichtung_In_PP
         OnlyOnAlignmentFeatures
-        OnlyOnNonAlignmentFeatures
         UseCSV
         UseProgramFeature
+        ''' <summary>An ITERATION ALG command adds its setting points to the alignment already in the program.</summary>
+        OnlyOnNonAlignmentFeatures = An_Vorhandener_Ausrichtung_In_PP
     End Enum
 
     Public NotInheritable Class Enumerations
