@@ -339,7 +339,7 @@ Public Class ClsExportToXYZFiles
                                                     If IppDmsFeature.IsIPESymmetricPoint Then
 
                                                     Else
-                                                        Debugger.Break()
+                                                        If Debugger.IsAttached Then Debugger.Break()
                                                     End If
 
                                                     Continue For

@@ -970,7 +970,7 @@ Public Class ClsProcessCmd
         Try
             If (CSVFeaturesPresenter.VM_CSVSettings.IsLastImportIPPDms) Then
                 ' New ***************************
-                Stop
+                If Debugger.IsAttached Then Stop
                 Dim tmpResult = FeaturesAndOPRsPresenter.Find_VM_FeatOrOPR_ByID(wCmd.ID)
                 If (Not tmpResult Is Nothing) Then
                     Return True

@@ -454,7 +454,7 @@ Public Class ClsWritePCDCommands
             For Each ft In ftlst
                 If vmlist.IndexOf(ft) = -1 Then
                     ft.IsMarkedForWriteIt = False
-                    Stop
+                    If Debugger.IsAttached Then Stop
                 End If
             Next
 
