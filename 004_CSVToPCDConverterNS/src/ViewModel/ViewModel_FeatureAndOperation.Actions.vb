@@ -29,6 +29,21 @@ Namespace ViewModel
             End Get
         End Property
 
+        ''' <summary>
+        ''' The last row before this one in execution order whose feature is in the part program: the
+        ''' row's write button (Command_WriteCSVFeatureToPCD) writes the feature behind its command.
+        ''' </summary>
+        Public ReadOnly Property PrecedingRowInPP As ViewModel_FeatureAndOperation
+            Get
+                Dim rows = VM_FeaturesAndOperationsInExecutionOrder
+                If rows Is Nothing Then Return Nothing
+                For n As Integer = rows.IndexOf(Me) - 1 To 0 Step -1
+                    If rows(n).IsAlreadyPresentInPP Then Return rows(n)
+                Next
+                Return Nothing
+            End Get
+        End Property
+
         Private _IsSelectedPGFeature As Boolean
         ''' <summary>Whether the row is the one chosen for the property grid; such a row is listed with the marked ones.</summary>
         Public Property IsSelectedPGFeature As Boolean
