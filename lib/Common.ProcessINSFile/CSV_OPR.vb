@@ -99,10 +99,10 @@ Namespace Common.ProcessINSFile.ProcessINSFile
             End Get
         End Property
 
-        ''' <summary>An operation is measured.</summary>
+        ''' <summary>The feature row of the operation is a measured feature (see ClsCSVFeature.IsMeasuredFeature).</summary>
         Public ReadOnly Property IsMeasuredFeature As Boolean Implements ICSVFeature.IsMeasuredFeature
             Get
-                Return True
+                Return CSVFeature IsNot Nothing AndAlso CSVFeature.IsMeasuredFeature
             End Get
         End Property
 

@@ -238,10 +238,14 @@ Namespace Common.ProcessINSFile.ProcessINSFile
             End Get
         End Property
 
-        ''' <summary>A measured feature: every type but the plane and the section (auxiliary geometry).</summary>
+        ''' <summary>
+        ''' A feature read with measurement results (the import switches to the measured results when
+        ''' every feature of a BMW file is one, and the feature lists leave them out). The feature
+        ''' rows and IPP lines read here carry nominal values only, so no feature read is one.
+        ''' </summary>
         Public ReadOnly Property IsMeasuredFeature As Boolean Implements ICSVFeature.IsMeasuredFeature
             Get
-                Return Not IsHilfspunkt
+                Return False
             End Get
         End Property
 

@@ -158,7 +158,7 @@ Namespace Common.ProcessINSFile.ProcessINSFile
             Return Nothing
         End Function
 
-        ''' <summary>The measured items of the list (planes and sections left out); they also become AllMeasuredFeatures.</summary>
+        ''' <summary>The measured items of the list (see ClsCSVFeature.IsMeasuredFeature); they also become AllMeasuredFeatures.</summary>
         Public Function FilterTheMeasuredFeatures(Items As ICSVFeatures) As ICSVFeatures
             Dim Measured As New ICSVFeatures(Items.Where(Function(x) x.IsMeasuredFeature))
             AllMeasuredFeatures = New ICSVFeatures(Measured)

@@ -36,6 +36,15 @@ Namespace Common.ProcessINSFile.ProcessINSFile
     ''' StatusCSVImport and in the trace, and its record is left out. A feature name read twice is
     ''' also kept in DuplicateFeaturesDictionary; an operation left out for a missing feature or
     ''' feature row is kept in MissingReferenceFeaturesInOPRCommands or IncompleteOPRCommands.
+    '''
+    ''' An IPP-formatted file (a BMW IPP file) names its fields in its first line, separated by ";"
+    ''' or by "," (whichever the first line uses), among them IPE.Name, IPE.Type, IPE.Origin.X/Y/Z,
+    ''' IPE.MainAxis.X/Y/Z, IPE.AdditionalAxis.1/2/3, IPE.Characteristic.n, IPE.Comment.Text, the
+    ''' tolerances TolAxisPosX.LowerToleranceValue and so on, and QC.GeoObjectDetail. Each further line is a
+    ''' feature of ImportType BMWIPP whose ImportDictionary holds the line's values under those
+    ''' names; name, position (X, Y, Z), vector (I, J, K) and additional axis (I1, J1, K1) come from
+    ''' the IPE fields and are checked as those of a feature row, and the element type IPE.Type
+    ''' gives the feature type (see IppFeatureType). EinlesenBMWCSV keeps the names read twice.
     ''' </summary>
     Partial Public Class ClsCSVFeatures
 
@@ -269,6 +278,9 @@ Namespace Common.ProcessINSFile.ProcessINSFile
             Private ReadOnly Operations As New List(Of KeyValuePair(Of CSV_OPR, String()))
             Private CurrentSet As CSV_SET
             Private IsHeader As Boolean = True
+            ''' <summary>The field names of an IPP-formatted file, from its first line; Nothing for a file of records.</summary>
+            Private IppFieldNames As String()
+            Private IppSeparator As Char
             Friend ErrorCount As Integer
 
             Friend Sub New(_Target As ClsCSVFeatures, _FileName As String)
@@ -278,6 +290,16 @@ Namespace Common.ProcessINSFile.ProcessINSFile
 
             Friend Sub ReadLine(iLine As Integer, sLine As String)
                 If String.IsNullOrWhiteSpace(sLine) Then Return
+                If iLine = 1 AndAlso sLine.Contains("IPE.Name") Then
+                    IppSeparator = If(sLine.Contains(";"), ";"c, ","c)
+                    IppFieldNames = sLine.Split(IppSeparator).Select(Function(x) x.Trim()).ToArray()
+                    Target.EinlesenBMWCSV = If(Target.EinlesenBMWCSV, New ClsEinlesenBMWCSV)
+                    Return
+                End If
+                If IppFieldNames IsNot Nothing Then
+                    ReadIppFeature(iLine, sLine)
+                    Return
+                End If
                 Dim F As String() = sLine.Split(","c).Select(Function(x) x.Trim()).Reverse().SkipWhile(Function(x) x.Length = 0).Reverse().ToArray()
                 Dim sKey As String = Field(F, 0).ToUpperInvariant()
                 Dim IsFeatureRow As Boolean = FeatureTypes.Contains(sKey)
@@ -310,18 +332,19 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                 End Select
             End Sub
 
-            Private Sub ReadFeature(iLine As Integer, sLine As String, F As String(), sType As String)
+            ''' <summary>The feature of the row, added to the features read; Nothing when the row is reported.</summary>
+            Private Function ReadFeature(iLine As Integer, sLine As String, F As String(), sType As String) As ClsCSVFeature
                 Dim sName As String = Field(F, COL.Name)
                 If F.Length <= COL.K OrElse sName.Length = 0 Then
                     ReportError(iLine, sLine, sName, "A feature row needs type, name, X, Y, Z, I, J and K")
-                    Return
+                    Return Nothing
                 End If
                 For Each Column In NumberColumns
                     Dim d As Double
                     Dim sValue As String = Field(F, Column)
                     If (sValue.Length > 0 OrElse Column <= COL.K) AndAlso Not Double.TryParse(sValue, NumberStyles.Float, CultureInfo.CurrentCulture, d) Then
                         ReportError(iLine, sLine, sName, $"{Column} ""{sValue}"" is no number")
-                        Return
+                        Return Nothing
                     End If
                 Next
                 If Target.FeaturesDictionary.ContainsKey(sName) Then
@@ -329,7 +352,8 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                     If Not Target.DuplicateFeaturesDictionary.ContainsKey(sName) Then
                         Target.DuplicateFeaturesDictionary.Add(sName, New ClsCSVFeature With {.CSVFeatureName = sName, .CSVFullFileName = FileName, .LineNumberInCSVFile = iLine, .CSVInputLine = sLine})
                     End If
-                    Return
+                    Target.EinlesenBMWCSV?.DuplicateFeaturesList.Add(Target.DuplicateFeaturesDictionary(sName))
+                    Return Nothing
                 End If
                 Dim Feature As New ClsCSVFeature With {
                     .CSVFeatureType = sType, .CSVFeatureName = sName,
@@ -348,7 +372,39 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                 Target.FeaturesDictionary.Add(sName, Feature)
                 Target.AllCSVFeaturesAndOperations.Add(Feature)
                 FeatureRows.Add(New KeyValuePair(Of ClsCSVFeature, String())(Feature, F))
+                Return Feature
+            End Function
+
+            ''' <summary>A line of an IPP-formatted file: the feature row its IPE fields give, with the line's values under the field names.</summary>
+            Private Sub ReadIppFeature(iLine As Integer, sLine As String)
+                Dim Values As String() = sLine.Split(IppSeparator).Select(Function(x) x.Trim()).ToArray()
+                Dim Fields As New Dictionary(Of String, String)
+                For c As Integer = 0 To IppFieldNames.Length - 1
+                    Fields(IppFieldNames(c)) = Field(Values, c)
+                Next
+                Dim F As String() = {"IPE.Type", "IPE.Name", "IPE.Origin.X", "IPE.Origin.Y", "IPE.Origin.Z", "IPE.MainAxis.X", "IPE.MainAxis.Y", "IPE.MainAxis.Z",
+                                     "IPE.AdditionalAxis.1", "IPE.AdditionalAxis.2", "IPE.AdditionalAxis.3"}.Select(Function(k) If(Fields.ContainsKey(k), Fields(k), String.Empty)).ToArray()
+                F(COL.Type) = IppFeatureType(F(COL.Type))
+                Dim Feature As ClsCSVFeature = ReadFeature(iLine, sLine, F, F(COL.Type))
+                If Feature Is Nothing Then Return
+                Feature.ImportDictionary = Fields
+                Feature.ImportType = ENUM_IMPORT_FROM.BMWIPP
             End Sub
+
+            ''' <summary>
+            ''' The feature type of an IPP element type: the points BPT, FPT and KPT are PT, the circle
+            ''' KRE is CIR, the slots LLO and RLO are SLT and the distance ABS is DIST (its
+            ''' characteristics are the distance axes D, X, Y, Z, DA, DB); any other type stays as it is.
+            ''' </summary>
+            Private Shared Function IppFeatureType(sType As String) As String
+                Select Case sType.ToUpperInvariant()
+                    Case "BPT", "FPT", "KPT" : Return "PT"
+                    Case "KRE" : Return "CIR"
+                    Case "LLO", "RLO" : Return "SLT"
+                    Case "ABS" : Return "DIST"
+                    Case Else : Return sType
+                End Select
+            End Function
 
             Private Sub ReadOperation(iLine As Integer, sLine As String, F As String())
                 Dim iCount As Integer
