@@ -43,8 +43,8 @@ Namespace Common.ProcessINSFile.ProcessINSFile
     ''' tolerances TolAxisPosX.LowerToleranceValue and so on, and QC.GeoObjectDetail. Each further line is a
     ''' feature of ImportType BMWIPP whose ImportDictionary holds the line's values under those
     ''' names; name, position (X, Y, Z), vector (I, J, K) and additional axis (I1, J1, K1) come from
-    ''' the IPE fields and are checked as those of a feature row, and the element type IPE.Type
-    ''' gives the feature type (see IppFeatureType). EinlesenBMWCSV keeps the names read twice.
+    ''' the IPE fields and are checked as those of a feature row, and the feature type is the element
+    ''' type IPE.Type as the file gives it (KPT, KRE, ABS …). EinlesenBMWCSV keeps the names read twice.
     ''' </summary>
     Partial Public Class ClsCSVFeatures
 
@@ -384,27 +384,11 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                 Next
                 Dim F As String() = {"IPE.Type", "IPE.Name", "IPE.Origin.X", "IPE.Origin.Y", "IPE.Origin.Z", "IPE.MainAxis.X", "IPE.MainAxis.Y", "IPE.MainAxis.Z",
                                      "IPE.AdditionalAxis.1", "IPE.AdditionalAxis.2", "IPE.AdditionalAxis.3"}.Select(Function(k) If(Fields.ContainsKey(k), Fields(k), String.Empty)).ToArray()
-                F(COL.Type) = IppFeatureType(F(COL.Type))
                 Dim Feature As ClsCSVFeature = ReadFeature(iLine, sLine, F, F(COL.Type))
                 If Feature Is Nothing Then Return
                 Feature.ImportDictionary = Fields
                 Feature.ImportType = ENUM_IMPORT_FROM.BMWIPP
             End Sub
-
-            ''' <summary>
-            ''' The feature type of an IPP element type: the points BPT, FPT and KPT are PT, the circle
-            ''' KRE is CIR, the slots LLO and RLO are SLT and the distance ABS is DIST (its
-            ''' characteristics are the distance axes D, X, Y, Z, DA, DB); any other type stays as it is.
-            ''' </summary>
-            Private Shared Function IppFeatureType(sType As String) As String
-                Select Case sType.ToUpperInvariant()
-                    Case "BPT", "FPT", "KPT" : Return "PT"
-                    Case "KRE" : Return "CIR"
-                    Case "LLO", "RLO" : Return "SLT"
-                    Case "ABS" : Return "DIST"
-                    Case Else : Return sType
-                End Select
-            End Function
 
             Private Sub ReadOperation(iLine As Integer, sLine As String, F As String())
                 Dim iCount As Integer

@@ -21,7 +21,7 @@ Public Class IppFormattedFileTests
 
         Dim Features = All.AllCSVFeaturesAndOperations.Cast(Of ClsCSVFeature).ToList()
         Assert.Equal({"KPT_1001_L", "KRE_2002_L", "LLO_3003_R", "ABS_4004"}, Features.Select(Function(x) x.CSVFeatureName))
-        Assert.Equal({"PT", "CIR", "SLT", "DIST"}, Features.Select(Function(x) x.CSVFeatureType))
+        Assert.Equal({"KPT", "KRE", "LLO", "ABS"}, Features.Select(Function(x) x.CSVFeatureType))
         Assert.All(Features, Sub(x) Assert.Equal(ENUM_IMPORT_FROM.BMWIPP, x.ImportType))
         Dim Hole = Features(1)
         Assert.Equal(File.ReadLines(FileA).First().Split(";"c), Hole.ImportDictionary.Keys)
