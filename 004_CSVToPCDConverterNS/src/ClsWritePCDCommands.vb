@@ -2287,7 +2287,7 @@ ExitValidate_RMEASReferences:
                 Dim VM_FeaturesThatCouldNotBeWritten As New ClsFeaturesThatCouldNotBeWritten(WorkspacePresenter, lst)
                 Dim FeaturesThatCouldNotBeWrittenDialogMessage = New OpenDialogFeaturesCouldNotBeWrittenMessage(VM_FeaturesThatCouldNotBeWritten)
                 WeakReferenceMessenger.Default.Send(FeaturesThatCouldNotBeWrittenDialogMessage)
-                If VM_FeaturesThatCouldNotBeWritten.ExitFromDialog <> ClsFeaturesThatCouldNotBeWritten.EXIT_FROM_DIALOG.OK Then Stop
+                If VM_FeaturesThatCouldNotBeWritten.ExitFromDialog <> ClsFeaturesThatCouldNotBeWritten.EXIT_FROM_DIALOG.OK AndAlso Debugger.IsAttached Then Stop
             End Sub)
             End If
             '*********************************************************
