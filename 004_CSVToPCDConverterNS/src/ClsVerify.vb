@@ -132,21 +132,16 @@ Public Class ClsVerify
             ' STEP 1: ID PREPARATION
             swStep.Restart()
             Dim commandID As String = FeatureAndOprPresenter.ID
-            ' Default names are "<ID>_PO" and "<ID>_PO_N". For the Firma values of the two Case
-            ' groups below, the PO name becomes "_<ID>", so ID "A12" is searched as "_A12" instead
-            ' of "A12_PO".
-            Dim sPOVektorpunkt As String = FeatureAndOprPresenter.ID & "_PO"
+            ' The PO point is searched under the names its writers give it: first the company's
+            ' name for it ("_A12" for ID "A12" for MBG, BMWIpp, MBGIpp, Mercedes and BMWFupa, else
+            ' "A12_PO"), then "A12_PO", then the setting point "A12_PO_N" for every company.
+            Dim sPOVektorpunkt As String = Common.PCDWrapper.SharedClasses.ClsGiveMe.PO_PointIDBasedOnCompanyName(CSVFeaturesPresenter.VM_CSVSettings.Firma, FeatureAndOprPresenter.ID, False)
             Dim sPOVektorpunkt_N As String = FeatureAndOprPresenter.ID & "_PO_N"
             Dim IsPOVektorpunktAlreadyPresent As Boolean = False
             Dim WrappedCmd As ClsCommandWrapper
 
             Select Case CSVFeaturesPresenter.VM_CSVSettings.Firma
-                Case ENUM_COMPANIES.MBG
-                    sPOVektorpunkt = "_" & FeatureAndOprPresenter.ID
-
                 Case ENUM_COMPANIES.BMWIpp, ENUM_COMPANIES.MBGIpp
-                    sPOVektorpunkt = "_" & FeatureAndOprPresenter.ID
-
                     If FeatureAndOprPresenter.VM_CSV Is Nothing = False Then
                         ' Select Case on strings follows Option Compare Text, so "dist" matches
                         ' too.
@@ -229,6 +224,9 @@ Public Class ClsVerify
             Else
                 ' we might have directly a POVektorPunkt command in PP
                 WrappedCmd = ClsGiveMe.FeatureWCmdFromWrappedCommands(CSVFeaturesPresenter.WrappedPPs, sPOVektorpunkt)
+                If WrappedCmd Is Nothing AndAlso sPOVektorpunkt <> FeatureAndOprPresenter.ID & "_PO" Then
+                    WrappedCmd = ClsGiveMe.FeatureWCmdFromWrappedCommands(CSVFeaturesPresenter.WrappedPPs, FeatureAndOprPresenter.ID & "_PO")
+                End If
                 ' A PO vector point found here blocks step 4a, so FeatureCommandWrapped and the
                 ' file info are not set from it.
                 If WrappedCmd Is Nothing = False Then
@@ -245,35 +243,30 @@ Public Class ClsVerify
 
                     FeatureAndOprPresenter.POPunktWrapped = WrappedCmd
                 Else
-                    ' "_PO_N" is searched only for the Firma values of this Case, and only when
-                    ' neither the feature nor its PO point was found.
-                    Select Case CSVFeaturesPresenter.CSVSettings.Firma
-                        Case ENUM_COMPANIES.None, ENUM_COMPANIES.VW, ENUM_COMPANIES.Seat
-                            ' we might have directly a neben RPS POVektorPunktN command in PP
-                            WrappedCmd = ClsGiveMe.FeatureWCmdFromWrappedCommands(CSVFeaturesPresenter.WrappedPPs, sPOVektorpunkt_N)
-                            If WrappedCmd Is Nothing = False Then
-                                wrapperCount += 1
-                                IsPOVektorpunktAlreadyPresent = True
-                                FeatureAndOprPresenter.IsVectorPointAlreadyPresentInPP = True
-                                Dim uidPOVektorPunkt As ClsUID = WrappedCmd.Uid
-                                If uidPOVektorPunkt Is Nothing = False Then
-                                    FeatureAndOprPresenter.UidPOVektorPunkt = uidPOVektorPunkt
-                                    FeatureAndOprPresenter.IndexInPP = uidPOVektorPunkt.IndexInPP
-                                Else
-                                    Debugger.Break()
-                                End If
+                    ' "_PO_N" is searched only when neither the feature nor its PO point was found.
+                    ' we might have directly a neben RPS POVektorPunktN command in PP
+                    WrappedCmd = ClsGiveMe.FeatureWCmdFromWrappedCommands(CSVFeaturesPresenter.WrappedPPs, sPOVektorpunkt_N)
+                    If WrappedCmd Is Nothing = False Then
+                        wrapperCount += 1
+                        IsPOVektorpunktAlreadyPresent = True
+                        FeatureAndOprPresenter.IsVectorPointAlreadyPresentInPP = True
+                        Dim uidPOVektorPunkt As ClsUID = WrappedCmd.Uid
+                        If uidPOVektorPunkt Is Nothing = False Then
+                            FeatureAndOprPresenter.UidPOVektorPunkt = uidPOVektorPunkt
+                            FeatureAndOprPresenter.IndexInPP = uidPOVektorPunkt.IndexInPP
+                        Else
+                            Debugger.Break()
+                        End If
 
-                                ' A "_PO_N" hit marks the item as neben RPS and records whether
-                                ' its command lies in the "WKS" alignment loop.
-                                FeatureAndOprPresenter.IsNebenRPS = True
+                        ' A "_PO_N" hit marks the item as neben RPS and records whether
+                        ' its command lies in the "WKS" alignment loop.
+                        FeatureAndOprPresenter.IsNebenRPS = True
 
-                                ' does the Nachbar RPS command belong to the WKS Alignment loop in PCD
-                                FeatureAndOprPresenter.IsNebenRPSInWKSAlignmentLoop = ProcessINSFile.VerifyIf.IsFeatureInAlignmentLoop(WrappedCmd.Command, "WKS")
+                        ' does the Nachbar RPS command belong to the WKS Alignment loop in PCD
+                        FeatureAndOprPresenter.IsNebenRPSInWKSAlignmentLoop = ProcessINSFile.VerifyIf.IsFeatureInAlignmentLoop(WrappedCmd.Command, "WKS")
 
-                                FeatureAndOprPresenter.POPunktWrapped = WrappedCmd
-                            End If
-
-                    End Select
+                        FeatureAndOprPresenter.POPunktWrapped = WrappedCmd
+                    End If
                 End If
             End If
             swStep.Stop()
