@@ -44,7 +44,9 @@ Namespace Common.ProcessINSFile.ProcessINSFile
     ''' feature of ImportType BMWIPP whose ImportDictionary holds the line's values under those
     ''' names; name, position (X, Y, Z), vector (I, J, K) and additional axis (I1, J1, K1) come from
     ''' the IPE fields and are checked as those of a feature row, and the feature type is the element
-    ''' type IPE.Type as the file gives it (KPT, KRE, ABS …). EinlesenBMWCSV keeps the names read twice.
+    ''' type IPE.Type as the file gives it (KPT, KRE, ABS …). The diameter D (Var1) of a hole KRE or slot
+    ''' LLO/RLO is IPE.Characteristic.1, the length L (Var2) of a slot IPE.Characteristic.2.
+    ''' EinlesenBMWCSV keeps the names read twice.
     ''' </summary>
     Partial Public Class ClsCSVFeatures
 
@@ -388,6 +390,8 @@ Namespace Common.ProcessINSFile.ProcessINSFile
                 If Feature Is Nothing Then Return
                 Feature.ImportDictionary = Fields
                 Feature.ImportType = ENUM_IMPORT_FROM.BMWIPP
+                If {"KRE", "LLO", "RLO"}.Contains(Feature.CSVFeatureType) Then Feature.Var1 = Feature.Get_ValueFromDictionaryIfKeyExist("IPE.Characteristic.1")
+                If {"LLO", "RLO"}.Contains(Feature.CSVFeatureType) Then Feature.Var2 = Feature.Get_ValueFromDictionaryIfKeyExist("IPE.Characteristic.2")
             End Sub
 
             Private Sub ReadOperation(iLine As Integer, sLine As String, F As String())

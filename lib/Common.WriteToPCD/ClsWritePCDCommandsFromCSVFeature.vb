@@ -66,11 +66,13 @@ Namespace Common.WriteToPCD.NS_WritePCDCommandsFromCSVFeature
 
 #Region "Feature, probe, moves"
 
-        ''' <summary>The auto feature command of a CSV feature type.</summary>
+        ''' <summary>The auto feature command of a CSV feature type or BMW IPP element type (KRE a hole, LLO/RLO an oblong/rectangular hole; the points are vector points).</summary>
         Public Shared Function AutoFeatureType(_CSVFeature As ClsCSVFeature) As OBTYPE
             Select Case If(_CSVFeature.CSVFeatureType, String.Empty).ToUpperInvariant()
-                Case "CIR" : Return OBTYPE.eFeatAutoCircle
+                Case "CIR", "KRE" : Return OBTYPE.eFeatAutoCircle
                 Case "SLT" : Return If(String.Equals(_CSVFeature.Attr1, "FLAT", StringComparison.OrdinalIgnoreCase), OBTYPE.SQSLOT, OBTYPE.RDSLOT)
+                Case "LLO" : Return OBTYPE.RDSLOT
+                Case "RLO" : Return OBTYPE.SQSLOT
                 Case "PLN" : Return OBTYPE.PLANE
                 Case "SPH" : Return OBTYPE.SPHERE
                 Case "CYL" : Return OBTYPE.CYLINDER

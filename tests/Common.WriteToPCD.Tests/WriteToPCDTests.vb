@@ -1,5 +1,6 @@
 Imports System.Threading
 Imports Common.BMWExportIpp
+Imports Common.CommonEnumerations
 Imports Common.PCDWrapper
 Imports Common.ProcessINSFile.ProcessINSFile
 Imports Common.SerializableCommentClasses.IPP_DMS
@@ -63,6 +64,26 @@ Public Class WriteToPCDTests
         Assert.Equal({8.0, 0.2, -0.1}, {writer.CM_DimensionCommand.DIMENSION_D_LOCATION.NOMINAL, writer.CM_DimensionCommand.D_UpTol, writer.CM_DimensionCommand.D_LoTol})
         Assert.Same(anchor.Parent, cmds)
         Assert.Equal(10, cmds.IndexOf(anchor))
+    End Sub
+
+    <Fact>
+    Public Sub BMWIppHoleAndSlot_AreWrittenAsCircleAndSlotWithDiameterAndLength()
+        Dim csv = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllLines(csv, {"IPE.Name;IPE.Type;IPE.Origin.X;IPE.Origin.Y;IPE.Origin.Z;IPE.MainAxis.X;IPE.MainAxis.Y;IPE.MainAxis.Z;IPE.Characteristic.1;IPE.Characteristic.2",
+                                 "KRE_2002_L;KRE;1830;-655;310;0;0;1;12;", "LLO_3003_R;LLO;2400;640;1420;0;0;-1;8;20"})
+        Dim all As New ClsCSVFeatures(New oCSVSettings)
+        Assert.True(all.Einlesen_CSVDatei(csv, all, all.CSVSettings, ENUM_OPERATION.SelectCSVDIALOGIPPFile))
+        Dim cmd = NewProgram()
+        For Each f In all.FeaturesDictionary.Values
+            Call New ClsWritePCDCommandsFromCSVFeature(f, Nothing).Schreibe_AutoFeature(cmd)
+        Next
+
+        Dim hole = cmd.Parent.Item("KRE_2002_L"), slot = cmd.Parent.Item("LLO_3003_R")
+        Dim d As New PointData, l As New PointData
+        hole.FeatureCommand.GetData(d, FDATA_TYPES.FD_DIA, FDATA_DATASET.FDATA_THEO)
+        slot.FeatureCommand.GetData(l, FDATA_TYPES.FDATA_LENGTH, FDATA_DATASET.FDATA_THEO)
+        Assert.Equal({OBTYPE.eFeatAutoCircle, OBTYPE.RDSLOT}, {hole.Type, slot.Type})
+        Assert.Equal({12.0, 20.0}, {d.X, l.X})
     End Sub
 
     <Fact>
