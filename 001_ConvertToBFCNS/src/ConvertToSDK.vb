@@ -290,8 +290,8 @@ Public Class ConvertToSDK
                         If OPR IsNot Nothing Then
                             Dim P1SectionCutMMF As New MMF_SurfacePoint
                             P1SectionCutMMF = MMF_ExtendedSurfacePoint.GetInputData(MSurfacePointTypeId.VWMM_SPTIdVWGeneric_SCP_C)
-                            If P1SectionCutMMF IsNot Nothing Then
-                                CSVFeature.Orient = P1SectionCutMMF.GetName()
+                            If P1SectionCutMMF IsNot Nothing AndAlso OPR.CSVFeature IsNot Nothing Then
+                                OPR.CSVFeature.Orient = P1SectionCutMMF.GetName()
                             End If
                             ' The plane check runs only when the contour's main point carries a
                             ' section-cut plane. It receives the import log writer.
@@ -529,11 +529,10 @@ Public Class ConvertToSDK
             ' empty or names no converted plane.
             Assign_SectionCutPlane(OPR.CSVFeature.Orient, TopLevelFeature)
             For Each OPRCSVFeature As ClsCSVFeature In OPR.FeatureInExecutionOrder
-                ' A point converted earlier in the input is reused by name. The match is by
-                ' substring and the first hit in list order wins, so a contour point named P1
-                ' would also match an earlier feature named P10. A point not found is built afresh
+                ' A point converted earlier in the input is reused by name. The name must match
+                ' exactly and the first hit in list order wins. A point not found is built afresh
                 ' by AA below and is not added to the list.
-                curMMF_SurfacePoint = TryCast(_IMMFeatureList.Find(Function(x As IMMFeature) x.GetName.Contains(OPRCSVFeature.CSVFeatureName)), MMF_SurfacePoint)
+                curMMF_SurfacePoint = TryCast(_IMMFeatureList.Find(Function(x As IMMFeature) String.Equals(x.GetName(), OPRCSVFeature.CSVFeatureName)), MMF_SurfacePoint)
                 If curMMF_SurfacePoint Is Nothing Then
                     curMMF_SurfacePoint = AA(OPRCSVFeature)
                 End If
@@ -1075,14 +1074,15 @@ Public Class ConvertToSDK
                 Next
             End If
 
-            ' Read in the order X, Y, Z, D, W, L, which is the order the found tolerances take in
-            ' TG.
+            ' Read in the order X, Y, Z, D, W, L, then the angle, which is the order the found
+            ' tolerances take in TG.
             Fill_TolerancesOfCSVFeatureFromMMFeature(CSVFeature, MM_Feature, MSettingKey.VWMM_SKeyVWGeneric_TolItem1)
             Fill_TolerancesOfCSVFeatureFromMMFeature(CSVFeature, MM_Feature, MSettingKey.VWMM_SKeyVWGeneric_TolItem2)
             Fill_TolerancesOfCSVFeatureFromMMFeature(CSVFeature, MM_Feature, MSettingKey.VWMM_SKeyVWGeneric_TolItem3)
             Fill_TolerancesOfCSVFeatureFromMMFeature(CSVFeature, MM_Feature, MSettingKey.VWMM_SKeyVWGeneric_TolItem9)
             Fill_TolerancesOfCSVFeatureFromMMFeature(CSVFeature, MM_Feature, MSettingKey.VWMM_SKeyVWGeneric_TolItem5)
             Fill_TolerancesOfCSVFeatureFromMMFeature(CSVFeature, MM_Feature, MSettingKey.VWMM_SKeyVWGeneric_TolItem10)
+            Fill_TolerancesOfCSVFeatureFromMMFeature(CSVFeature, MM_Feature, MSettingKey.VWMM_SKeyVWGeneric_TolItem4)
 
             Return True
         Catch ex As Exception
@@ -1154,7 +1154,7 @@ Public Class ConvertToSDK
                 ' The axis letter comes from the setting key alone. Diameter (TolItem9) and width
                 ' (TolItem5) both set the fourth output flag, and length (TolItem10) sets the
                 ' fifth.
-                Select Case curMSettingKey              ' guess on which Axis is the tolerance X, Y, Z, D, W, L
+                Select Case curMSettingKey              ' guess on which Axis is the tolerance X, Y, Z, D, W, L, A
                     Case MSettingKey.VWMM_SKeyVWGeneric_TolItem1
                         CSVTol.AxisLetter = "X"
                         If bTolOutputFlag Then
@@ -1185,6 +1185,8 @@ Public Class ConvertToSDK
                         If bTolOutputFlag Then
                             CSVFeature.OutputFlags.Is_TolItem_5_ERuleDimension = True
                         End If
+                    Case MSettingKey.VWMM_SKeyVWGeneric_TolItem4
+                        CSVTol.AxisLetter = "A"
                 End Select
                 CSVFeature.TG.TolItems.Add(CSVTol)
             Catch ex As Exception
@@ -1209,6 +1211,7 @@ Public Class ConvertToSDK
             Dim curMMF_RoundSlot As MMF_RoundSlot = TryCast(MM_Feature, MMF_RoundSlot)
             Dim curMMF_SquareSlot As MMF_SquareSlot = TryCast(MM_Feature, MMF_SquareSlot)
             Dim curMMF_SurfacePoint As MMF_SurfacePoint = TryCast(MM_Feature, MMF_SurfacePoint)
+            Dim curMMF_Cone As MMF_Cone = TryCast(MM_Feature, MMF_Cone)
             Dim CenterPointXYZ As MGPointT(Of Double)
             Dim NominalVectorIJK As MGVectorT(Of Double)
             Dim NominalPlaneIJK As MGVectorT(Of Double)
@@ -1235,6 +1238,11 @@ Public Class ConvertToSDK
                 CenterPointXYZ = DirectCast(curMMF_Cylinder.getNominal(), IMGFeature).GetCenter()
                 NominalVectorIJK = DirectCast(curMMF_Cylinder.getNominal(), IMGFeature).GetNormalDir().Value
                 NominalPlaneIJK = DirectCast(curMMF_Cylinder.getNominal(), IMGFeature).GetXDir().Value
+            End If
+            If curMMF_Cone IsNot Nothing Then
+                CenterPointXYZ = DirectCast(curMMF_Cone.getNominal(), IMGFeature).GetCenter()
+                NominalVectorIJK = DirectCast(curMMF_Cone.getNominal(), IMGFeature).GetNormalDir().Value
+                NominalPlaneIJK = DirectCast(curMMF_Cone.getNominal(), IMGFeature).GetXDir().Value
             End If
             If curMMF_RoundSlot IsNot Nothing Then
                 CenterPointXYZ = DirectCast(curMMF_RoundSlot.getNominal(), IMGFeature).GetCenter()
