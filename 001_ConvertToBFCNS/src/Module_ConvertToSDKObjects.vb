@@ -91,11 +91,9 @@ Public Module Module_ConvertToSDKObjects
             i_VM_MainWindow.SupportedFeaturesList.Sort()
 
         Catch ex As Exception
-            ' Exceptions are shown here and not rethrown, so RunWorkerCompleted sees e.Error as
-            ' Nothing and takes the success branch.
-            MessageBox.Show(ex.Message, "Module_ExportToCoreView - BackgroundWorker_ConvertCSVToSDK_DoWork()",
-                        MessageBoxButton.OK,
-                        MessageBoxImage.Exclamation)
+            ' Exceptions are rethrown, so RunWorkerCompleted shows them from e.Error and skips
+            ' the success branch.
+            Throw
         End Try
     End Sub
     Private Sub BackgroundWorker_ConvertCSVToSDK_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
