@@ -95,6 +95,9 @@ Module Module_ExportToCoreView
     Public Sub BackgroundWorker_ExportToCoreView_DoWork(ByVal sender As Object,
                                           ByVal e As System.ComponentModel.DoWorkEventArgs)
 
+        Dim fs As FileStream = Nothing
+        Dim sw As StreamWriter = Nothing
+
         Try
 
             Dim CSVFeatureList As ICSVFeatures = TryCast(e.Argument, ICSVFeatures)
@@ -103,8 +106,8 @@ Module Module_ExportToCoreView
 
             Dim BW As BackgroundWorker = CType(sender, BackgroundWorker)
             ' FileMode.Create replaces an existing output file.
-            Dim fs As New FileStream(i_VM_MainWindow.FI_OutFile.FullName, FileMode.Create, FileAccess.Write)
-            Dim sw As New StreamWriter(fs)
+            fs = New FileStream(i_VM_MainWindow.FI_OutFile.FullName, FileMode.Create, FileAccess.Write)
+            sw = New StreamWriter(fs)
             Dim locStatusBarInfo As New ClsStatusBarInfo
 
             Dim StatusBarText As String = "Exporting to CoreView File     "
@@ -201,6 +204,13 @@ weiter:
 
         Catch ex As Exception
             i_VM_MainWindow.ExceptionsList.Add(ex.Message)
+
+        Finally
+            If sw IsNot Nothing Then
+                sw.Close()
+            ElseIf fs IsNot Nothing Then
+                fs.Close()
+            End If
 
 
         End Try
