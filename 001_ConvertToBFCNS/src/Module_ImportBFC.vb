@@ -92,6 +92,7 @@ Friend Module Module_ImportBFC
             MessageBox.Show(ex.Message, "bwAsync_DoWork_ImportCSVFiles",
                             MessageBoxButton.OK,
                             MessageBoxImage.Exclamation)
+            e.Cancel = True
         Finally
             If Not i_SDKLicense Is Nothing Then
                 i_SDKLicense.ReleaseLicense()
