@@ -120,8 +120,8 @@ Module Module_ImportCSV
     End Function
 
     ''' <summary>
-    ''' Runs on the worker thread. Exceptions are shown here and not rethrown, so e.Error stays
-    ''' Nothing and the completed handler takes its normal path.
+    ''' Runs on the worker thread. Exceptions are rethrown, so e.Error is set and the completed
+    ''' handler shows the error instead of exporting.
     ''' </summary>
     Private Sub bwAsync_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs)
         Try
@@ -163,8 +163,7 @@ Module Module_ImportCSV
             Exit Sub
 
         Catch ex As Exception
-            MessageBox.Show(ex.Message, "Module_ImportCSV - bwAsync_DoWork_ImportCSVFiles()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-            Exit Sub
+            Throw
         End Try
 
     End Sub
