@@ -113,6 +113,7 @@ Class Window_ConvertToBFC
                 If ((bCompany = False) OrElse (bInputFiles = False) OrElse (bOutputFile = False)) Then
                     Trace.WriteLine("CommandLineArgs exception")
                     Me.Close()
+                    Return
                 End If
 
                 Dim sCompany As String = straryCommandLineArgs(2)
@@ -134,6 +135,7 @@ Class Window_ConvertToBFC
                     Else
                         Trace.WriteLine("File does not exist exception: " & FI_CVSFile.FullName)
                         Me.Close()
+                        Return
                     End If
                     lsFIs.Add(sCVSFile)
                 Next
@@ -161,8 +163,12 @@ Class Window_ConvertToBFC
             ' Every failure above ends here: the message is shown, the log stream and listener are
             ' closed, and the window closes.
             MessageBox.Show(ex.Message, "ConvertToBFC - Sub New()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-            Module_ImportCSV.m_FS.Close()
-            Module_ImportCSV.m_TL.Close()
+            If Module_ImportCSV.m_FS IsNot Nothing Then
+                Module_ImportCSV.m_FS.Close()
+            End If
+            If Module_ImportCSV.m_TL IsNot Nothing Then
+                Module_ImportCSV.m_TL.Close()
+            End If
             Me.Close()
         End Try
 
