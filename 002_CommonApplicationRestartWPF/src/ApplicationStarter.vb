@@ -43,13 +43,14 @@ Module ApplicationStarter
             WindowWaitForLaunch.ShowInTaskbar = True
             WindowWaitForLaunch.Show()
 
-            ' Waits about SleepInterval milliseconds. With the default of 3000 that is about 3000
-            ' passes of Sleep(1), and the real time is often longer. DoEvents keeps the window
-            ' painted. Zero or a negative value skips the wait.
-            For i As Integer = 1 To ApplicationStarterPresenter.SleepInterval
+            ' Waits about SleepInterval milliseconds, measured by elapsed time rather than by
+            ' counting passes of Sleep(1). DoEvents keeps the window painted. Zero or a negative
+            ' value skips the wait.
+            Dim swWait = Stopwatch.StartNew()
+            Do While swWait.ElapsedMilliseconds < ApplicationStarterPresenter.SleepInterval
                 System.Threading.Thread.Sleep(1)
                 DoEvents()
-            Next
+            Loop
 
             sMessage = $"{sMethodName}  Sleepinterval : {ApplicationStarterPresenter.SleepInterval}"
             Trace.WriteLine(sMessage)
