@@ -110,10 +110,13 @@ Public Class AvalonWorkspace
 
       If New System.IO.FileInfo(Dateiname).Exists() Then
         Reader = New System.IO.StreamReader(Dateiname)
-        ' TryCast gives Nothing if the root element is not an AvalonWorkspace; a fresh default
-        ' then replaces it below.
-        AWorkspace = TryCast(mySerializer.Deserialize(Reader), AvalonWorkspace)
-        Reader.Close()
+        Try
+          ' TryCast gives Nothing if the root element is not an AvalonWorkspace; a fresh default
+          ' then replaces it below.
+          AWorkspace = TryCast(mySerializer.Deserialize(Reader), AvalonWorkspace)
+        Finally
+          Reader.Close()
+        End Try
 
         If Not AWorkspace Is Nothing Then
           Return AWorkspace
