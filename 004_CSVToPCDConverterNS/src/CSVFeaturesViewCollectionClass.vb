@@ -88,10 +88,10 @@ Done:
 
 			Dim X11 As IOrderedEnumerable(Of ViewModel_CSVFeature) = From CSVFeatureItemView As ViewModel_CSVFeature In X Order By CSVFeatureItemView.CSVFeature.NorralorAttributes.AbstandZumStartPunkt
 
-			' Opposite direction: a difference of exactly 2, e.g. (1,0,0) and (-1,0,0). No
-			' tolerance is applied.
+			' Opposite direction: a difference of 2, e.g. (1,0,0) and (-1,0,0). A
+			' tolerance of 0.001 is applied.
 			Dim Y As List(Of ViewModel_CSVFeature) = (From Y1 As ViewModel_CSVFeature In Me
-							   Where (Y1.CSVFeature.Vector.Normalize() - CSVFeatureView.CSVFeature.Vector.Normalize()).Lenght = 2
+							   Where Math.Abs((Y1.CSVFeature.Vector.Normalize() - CSVFeatureView.CSVFeature.Vector.Normalize()).Lenght - 2) < 0.001
 							   Select Y1).ToList
 
 			Dim Y11 As IOrderedEnumerable(Of ViewModel_CSVFeature) = From CSVFeatureItemView As ViewModel_CSVFeature In Y Order By CSVFeatureItemView.CSVFeature.NorralorAttributes.AbstandZumStartPunkt Descending
