@@ -150,14 +150,14 @@ Friend Class ClsAddWorkplaneCommands
         Me.i_AsyncWorker.ReportProgress(IdxFeatureInFeatAndOprOfTypeCSVFeatureViewList, StatusBarInfo)
         Dim vwCSVFeature As ViewModel_CSVFeature = Fao.VM_CSVFeature
         If Fao.VWFeature Is Nothing Then
-          Stop
+          Continue For
         End If
         If Fao.VWFeature IsNot Nothing AndAlso
            Fao.VWFeature.WCommandsFeature Is Nothing Then
           Dim X As ClsCompare = New ClsCompare(vwCSVFeature, vwCSVFeature.VWFeature)
         End If
         If Fao.VWFeature.WCommandsFeature Is Nothing Then
-          Stop
+          Continue For
         End If
         Dim WFeatureCommands As List(Of ClsCommandWrapper) = Fao.VWFeature.WCommandsFeature
         ' The plane is the command whose ID is Label_S and the cylinder the one whose ID is
