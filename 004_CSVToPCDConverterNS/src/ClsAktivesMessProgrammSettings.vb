@@ -61,8 +61,8 @@ Public Class ClsAktivesMessprogrammSettings
         Catch ex As Exception
             Try
                 ' The reader must be closed first, or the open file cannot be deleted.
-                Reader.Close()
-                AktivesMessprogrammSettingsFileInfo.Delete()
+                If Reader IsNot Nothing Then Reader.Close()
+                If AktivesMessprogrammSettingsFileInfo IsNot Nothing Then AktivesMessprogrammSettingsFileInfo.Delete()
                 ' Deserialize threw before the assignment, so this writes the defaults.
                 AktivesMessprogrammSettings.XMLSerialize(Dateiname)
             Catch ex1 As Exception
