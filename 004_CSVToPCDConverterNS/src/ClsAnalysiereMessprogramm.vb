@@ -142,13 +142,13 @@ Public Class ClsAnalysiereMessprogramm
         RunFromEngine As Boolean) As Boolean
 
         Dim engine As New ClsAnalysiereMessprogrammEngine(_CSVFeaturesPresenter, _worker, EINLESEMODUS, Me)
-        ' A background task checks e.Cancel every 100 ms and turns it into a token
-        ' cancellation, because engine.Run only watches the token. The source is disposed as
-        ' soon as Run returns.
+        ' A background task checks the worker's cancel request and e.Cancel every 100 ms and
+        ' turns them into a token cancellation, because engine.Run only watches the token. The
+        ' source is disposed as soon as Run returns.
         Using cts As New CancellationTokenSource()
             Task.Run(Sub()
                          While Not cts.Token.IsCancellationRequested
-                             If e IsNot Nothing AndAlso e.Cancel Then
+                             If (_worker IsNot Nothing AndAlso _worker.CancellationPending) OrElse (e IsNot Nothing AndAlso e.Cancel) Then
                                  cts.Cancel()
                                  Exit While
                              End If
@@ -626,6 +626,7 @@ Public Class ClsAnalysiereMessprogramm
                 cancellationToken = _cancellationTokenSource.Token
             Else
                 _cancellationTokenSource = CancellationTokenSource.CreateLinkedTokenSource(cancellationToken)
+                cancellationToken = _cancellationTokenSource.Token
             End If
 
             TimeItTakes = New ClsTimeItTakes With {
