@@ -603,7 +603,7 @@ Public Class ClsAnalysiereMessprogrammEngine
 
                     ' Cached wrapped commands are used when present; otherwise the program is
                     ' wrapped fresh. If that also yields Nothing, the Count below throws. The
-                    ' outer Catch then shows the error, and the remaining programs are
+                    ' Catch of RunAsync then shows the error, and the remaining programs are
                     ' skipped.
                     FeaturesInPP.WrappedCommands = If(wrappedPP?.WrappedCommands,
                                                       (Await Common.PCDWrapper.ClsPPWrapper.CreateAsync(Nothing, True, loc_lrnPP, Nothing, cancellationToken))?.WrappedCommands)
@@ -633,7 +633,7 @@ Public Class ClsAnalysiereMessprogrammEngine
                         ' of 250 is 14.8, which CInt rounds to 15. A total of zero gives 0
                         ' instead of dividing by zero.
                         Dim overallPercent = If(totalNumberOfAllCommands > 0, CInt((processedCommandsCount / totalNumberOfAllCommands) * 100), 0)
-                        clsInfo.Message = String.Format("{0}... {1} {2} {3} [{4}/{5}]", sActivity_Analyzing_Commands, indexInPP, sActivity_Of, totalNumberOfCommandsInPP, VMAttachPP.Name, processedCommandsCount, totalNumberOfAllCommands)
+                        clsInfo.Message = String.Format("{0}... {1} {2} {3} {4} [{5}/{6}]", sActivity_Analyzing_Commands, indexInPP, sActivity_Of, totalNumberOfCommandsInPP, VMAttachPP.Name, processedCommandsCount, totalNumberOfAllCommands)
 
 
                         ' Throttling: Nur alle X% oder alle Y Commands einen Report senden
@@ -687,8 +687,6 @@ Public Class ClsAnalysiereMessprogrammEngine
         Catch ex As OperationCanceledException
             Trace.WriteLine($"{ConstClassName}.ProcessPartPrograms: Abgebrochen durch Benutzer")
             Throw
-        Catch ex As Exception
-            CustomMessageBox.Show(ex.Message, $"{ConstClassName} - {NameOf(ProcessPartProgramsAsync)}", MessageBoxButton.OK, MessageBoxImage.Warning)
         End Try
     End Function
 #End Region ' Async API
