@@ -185,14 +185,19 @@ Public Class ClsAnalyzeContext
 
     Public Sub New(_CSVFeaturesPresenter As ViewModel_CSVFeatures)
         Dim msg = String.Format("{0}.Sub New()", ConstClassName)
+        Dim isInitialized As Boolean = False
 
         Try
             ' Must come before Initialize, which reads the backing field and fails on Nothing.
             Me.CSVFeaturesPresenter = _CSVFeaturesPresenter
-            Me.Initialize()
+            isInitialized = Me.Initialize()
         Catch ex As Exception
             PresenterServices.DialogService.ShowError(ex.Message, msg)
         End Try
+
+        If Not isInitialized Then
+            Throw New InvalidOperationException(msg)
+        End If
 
     End Sub
 
@@ -245,6 +250,7 @@ Public Class ClsAnalyzeContext
             ' Replaces the lists made at declaration, so both thickness lists start empty.
             Me.LocCM_ThicknessAlgnCmd = New List(Of ProcessINSFile.ChangeManager_ThicknessAlignmentCommand)
             Me.LocCM_ThicknessTransOffset = New List(Of ProcessINSFile.ChangeManager_ThicknessAlignmentCommand)
+            returnValue = True
         Catch ex As Exception
             PresenterServices.DialogService.ShowError(ex.Message, msg)
         End Try
