@@ -207,6 +207,7 @@ Weiter:
                                 ' only the last comment that contributed a line.
                                 ListOfVWFeatureCommands.TellerixComment = _wCmd
                             Else
+                                bOK = True
                                 GoTo Weiter
                             End If
                         Next
@@ -370,7 +371,7 @@ Weiter:
                                 For Each TraceFieldCmd As PCDLRN.Command In PCDTraceFields
                                     Dim strCmd As String = String.Empty
                                     If VerifyIf.IsLanromexTracefieldCmd(TraceFieldCmd, strCmd) Then
-                                        Dim KFieldsPerFeature = New ClsKFieldsPerFeature(_wCmd.Cmd)
+                                        Dim KFieldsPerFeature = New ClsKFieldsPerFeature(TraceFieldCmd)
                                         ChangeManagerDimension.Add(KFieldsPerFeature)
                                     End If
                                     If ChangeManager_DimCmd.TraceFields Is Nothing Then
@@ -450,6 +451,8 @@ Weiter:
                 Case PCDLRN.OBTYPE.WPL_NEW
                 Case PCDLRN.OBTYPE.WPL_SHIFTZ
             End Select
+
+            bOK = True
 
         Catch ex As Exception
             Dim strCaption As String = ConstClassName & " - " & NameOf(CollectReportComments)
@@ -715,6 +718,9 @@ Weiter:
                     LocCM_DimCmd.T2 = CMD_Comment.GetLine(2)
                     LocCM_DimCmd.T3 = CMD_Comment.GetLine(3)
                     If LocCM_DimCmd IsNot Nothing Then
+                        If CSVFeaturesPresenter.VM_CSVSettings.Firma <> Common.CommonEnumerations.ENUM_COMPANIES.BMWVagIpp Then
+                            refcmd.Next()
+                        End If
                         LocCM_DimCmd.CommentParentCommand = refcmd
                         LocCM_DimCmd.Comment = CMD_Comment
                     End If

@@ -761,6 +761,9 @@ Public Class ClsAnalyzeWrappedCommandNew
 
                 ctx.LocCM_DimCmd.T3 = SharedMethods.StringRemove.leftNumber(oCmtLocating.GetLine(3))
                 If ctx.LocCM_DimCmd IsNot Nothing Then
+                    If CSVFeaturesPresenter.VM_CSVSettings.Firma <> ENUM_COMPANIES.BMW_GROUP Then
+                        cmd2Search.Next()
+                    End If
                     ctx.LocCM_DimCmd.CommentParentCommand = cmd2Search
                     ctx.LocCM_DimCmd.Comment = oCmtLocating
                 End If
