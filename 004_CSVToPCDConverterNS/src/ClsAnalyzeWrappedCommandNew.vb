@@ -402,7 +402,7 @@ Public Class ClsAnalyzeWrappedCommandNew
                                 For Each Cmd In ctx.PCDTraceFields
                                     Dim kfeld As String = String.Empty
                                     If VerifyIf.IsLanromexTracefieldCmd(Cmd, kfeld) Then
-                                        Dim oKfieldPerFeature As New ClsKFieldsPerFeature(ctx.WCmd.Cmd)
+                                        Dim oKfieldPerFeature As New ClsKFieldsPerFeature(Cmd)
                                         CmdTraceFields.Add(oKfieldPerFeature)
                                     End If
 
@@ -934,8 +934,9 @@ Public Class ClsAnalyzeWrappedCommandNew
                                     VWFeatureInPP.PCDCommandsWithReferences.Add(New oRefID(ctx.Cmd, oFeature.ID, oFeature.FieldType, oFeature.Index))
                                 End If
                             Next
+                        Else
+                            ctx.Cmd.Prev() 'loc4O
                         End If
-                        ctx.Cmd.Prev() 'loc4O
                     End If
 
                     ctx.LocAlignment = ctx.Cmd.AlignmentCommand
@@ -1000,10 +1001,9 @@ Public Class ClsAnalyzeWrappedCommandNew
 
                     If ctx.IsWKSAlignmentInProcess Then
                         ctx.LocCM_AlgnCmd.END_ALIGN = ctx.Cmd.AlignmentCommand
-                        If ctx.LocCM_AlgnCmd_DMISFeature IsNot Nothing Then
-                            ctx.LocCM_AlgnCmd_DMISFeature.END_ALIGN = ctx.Cmd.AlignmentCommand
-                        End If
                         ctx.IsWKSAlignmentInProcess = False
+                    ElseIf ctx.IsDmisFeature AndAlso ctx.LocCM_AlgnCmd_DMISFeature IsNot Nothing Then
+                        ctx.LocCM_AlgnCmd_DMISFeature.END_ALIGN = ctx.Cmd.AlignmentCommand
                     End If
 
                     ' ListOfTransOffsetAlignmentCmd is not cleared at an alignment end, only
@@ -1194,9 +1194,10 @@ Public Class ClsAnalyzeWrappedCommandNew
                         LocChangeManager_TransOffset_AlignCmd = New ChangeManager_TransOffset_AlignCmd(_PCDAlignment, _LastProcessedVWFeature.CM_VWFeatureInPCD)
                         _LastProcessedVWFeature.CM_VWFeatureInPCD.CM_TransOffset_AlignCmds_Kontourpoint.Add(LocChangeManager_TransOffset_AlignCmd)
                     End If
+                    LocChangeManager_TransOffset_AlignCmd = Nothing
                 End If
             Next
-            ' Runs once more after the loop with the offset object created last, if any.
+            ' Runs after the loop with an offset object the loop has not stored, if any.
             If LocChangeManager_TransOffset_AlignCmd IsNot Nothing AndAlso _LastProcessedVWFeature.CM_VWFeatureInPCD IsNot Nothing Then
                 If _LastProcessedVWFeature.CM_VWFeatureInPCD.CM_TransOffset_AlignCmds_Kontourpoint Is Nothing Then
                     _LastProcessedVWFeature.CM_VWFeatureInPCD.CM_TransOffset_AlignCmds_Kontourpoint = New ChangeManager_TransOffset_AlignCmds(_PCDAlignment, _LastProcessedVWFeature.CM_VWFeatureInPCD, oDictionaryChangeManagerTransOffsetCmds)
