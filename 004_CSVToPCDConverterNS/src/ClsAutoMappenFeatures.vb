@@ -44,6 +44,7 @@ Public Class ClsAutoMappenFeatures
 
     Dim Methode As String = String.Format("{0} - {1}", Me.GetType().Name, System.Reflection.MethodInfo.GetCurrentMethod.Name)
     Dim err As Boolean = False
+    Dim i_PCDHidden As Boolean = False
 
     Try
 
@@ -61,8 +62,11 @@ Public Class ClsAutoMappenFeatures
       If i_VM_PCD.PCD.ActivePartProgram Is Nothing Then Return False
 
       ' PCD stays hidden during mapping when the setting asks for it.
-      ' BwAsync_RunWorkerCompleted_FeaturesMappen makes it visible again in its Finally.
-      If i_VM_CSVFeatures.VM_CSVSettings.IsPCDVisible = False Then i_VM_PCD.PCD.Visible = False
+      ' The Finally below makes it visible again.
+      If i_VM_CSVFeatures.VM_CSVSettings.IsPCDVisible = False Then
+        i_VM_PCD.PCD.Visible = False
+        i_PCDHidden = True
+      End If
 
       ' Referenzieren der für die Mappen benötigten CVS
       Me.VM_FeaturesInPP = CType(i_VM_CSVFeatures.VM_Mappen.CollectionView_FeaturesOnlyInPP, ListCollectionView)                    ' gibt nur die verfügbaren Features aus dem PP zurück
@@ -159,6 +163,8 @@ Public Class ClsAutoMappenFeatures
       err = True
     Catch ex As Exception
       CustomMessageBox.Show(ex.Message, Methode, MessageBoxButton.OK, MessageBoxImage.Warning)
+    Finally
+      If i_PCDHidden AndAlso i_VM_PCD IsNot Nothing AndAlso i_VM_PCD.PCD IsNot Nothing Then i_VM_PCD.PCD.Visible = True
     End Try
 
     Return err
