@@ -141,8 +141,8 @@ Friend Class ClsBrowsePPForPOPoints
 	End Function
 
 	''' <summary>
-	''' Runs on the worker thread. Exceptions are caught here, so RunWorkerCompleted sees e.Error
-	''' only for ones that escape this handler.
+	''' Runs on the worker thread. Exceptions are passed on, so RunWorkerCompleted sees them in
+	''' e.Error.
 	''' </summary>
 	Private Sub BwAsync_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs)
 		Dim MethodName As String = String.Format("{0} - {1}", ConstClassName, "BwAsync_DoWork")
@@ -162,6 +162,8 @@ Friend Class ClsBrowsePPForPOPoints
 			For i As Integer = 1 To i_Cmds.Count
 
 				i_Cmd = i_Cmds.Item((i))
+
+				CType(sender, BackgroundWorker).ReportProgress(CInt(i * 100 \ i_Cmds.Count))
 
 				Select Case i_Cmd.Type
 
@@ -242,7 +244,7 @@ Friend Class ClsBrowsePPForPOPoints
 			Next
 
 		Catch ex As Exception
-			CustomMessageBox.Show(ex.Message, MethodName, MessageBoxButton.OK, MessageBoxImage.Warning)
+			Throw
 		End Try
 
 	End Sub
@@ -254,6 +256,7 @@ Friend Class ClsBrowsePPForPOPoints
 
 		Try
 			If e.Error IsNot Nothing Then
+				i_VM_MarkedFeaturesAndOperations.Clear()
 				CustomMessageBox.Show(e.Error.Message)
 			Else
 				If Not e.Cancelled Then
