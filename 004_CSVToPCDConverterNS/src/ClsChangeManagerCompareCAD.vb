@@ -108,6 +108,7 @@ Public Class ClsChangeManagerCompareCAD
                 '' ------------------------------Specific to this method: normally this localization is done when the VM_FeatAndOper.ListOPRsForAFeature.set is executed
                 i_VM_FO.Localize = i_VM_FeatAndOPRs.Localize
 
+                statusInfo = New ClsStatusBarInfo With {.PGBMaximum = newList.Count}
                 statusInfo.Message = $"{CSVFeaturesPresenter.Localize.Activity.Activity_ComparingCSVListWithPPFor} {i_VM_FO.ID} ..."
                 ' The value is a 1-based position, so the last feature reports Value = PGBMaximum
                 ' and fills the bar.
