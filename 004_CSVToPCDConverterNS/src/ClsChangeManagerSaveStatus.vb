@@ -54,6 +54,9 @@ Public Class ClsChangeManagerSaveStatus
                 currentProgress += 1
 
                 ' Formatierte Message bauen
+                statusInfo = New Common.BasisKlassen.ClsStatusBarInfo() With {
+                    .PGBMaximum = countHidden
+                }
                 statusInfo.Message = $"Saving status {currentProgress} / {countHidden} ..."
                 statusInfo.Value = currentProgress
                 progress.Report(statusInfo)
