@@ -260,6 +260,7 @@ Public Class ClsChangeManagerUpdate
                 End If
             End If
 
+            Try
             ' i counts every item, including those not marked, so the progress bar reaches the
             ' same total that InitializeProgressBar set.
             Dim LocStatusInfo As New ClsStatusBarInfo With {
@@ -303,7 +304,7 @@ Public Class ClsChangeManagerUpdate
                         CSVFeatures.AllCSVFeaturesAndOperationsInExecutionOrder.Remove(CSVFeature0)
                     End If
 
-                    If VM_FeatOrOPR.IsChangeFeature = True AndAlso VM_FeatOrOPR.IsMarkedToReplaceWithATKFeature = False Then
+                    If VM_FeatOrOPR.IsChangeFeature = True OrElse VM_FeatOrOPR.IsMarkedToReplaceWithATKFeature = True Then
                         i_UdateCounter += 1
 
 
@@ -315,11 +316,11 @@ Public Class ClsChangeManagerUpdate
                             LocWrappedCmd = VM_FeatOrOPR.WrappedCmd
                         Else
                             LocWrappedCmd = ClsGiveMe.FeatureCmdFromAnyAttachedPP(VM_FeatOrOPR, VM_FeatOrOPR.ID, LocPCD)
-                            LocWrappedCmd = New ClsCommandWrapper(LocWrappedCmd, Nothing)
+                            If LocWrappedCmd IsNot Nothing Then LocWrappedCmd = New ClsCommandWrapper(LocWrappedCmd, Nothing)
                         End If
                         ' Read/write access is granted through the command's grandparent before
                         ' any branch edits the command.
-                        LocWrappedCmd.ToggleArmEnvironmentToGrantReadWriteAccess(LocWrappedCmd.Parent.Parent)
+                        If LocWrappedCmd IsNot Nothing Then LocWrappedCmd.ToggleArmEnvironmentToGrantReadWriteAccess(LocWrappedCmd.Parent.Parent)
 
                         If VM_FeatOrOPR.IsVA = True Then
                             Select Case CType(VM_FeatOrOPR.VM, ViewModel_CSV_OPR).VM_CSVFeature.CSVFeature.ImportType
@@ -493,6 +494,7 @@ Public Class ClsChangeManagerUpdate
 
             Next
 
+            Finally
             ' Restores the values parked before the loop, including the tolerance of 5 set for the
             ' update.
             If LocALignCmd IsNot Nothing Then
@@ -501,6 +503,7 @@ Public Class ClsChangeManagerUpdate
                 LocALignCmd.MeasAllFeat = MeasAllFeat
                 LocALignCmd.PointTolerance = PointTolerance
             End If
+            End Try
 
         Catch ex As System.Exception
             PresenterServices.DialogService.ShowError(ex.Message, ErrMsg)
