@@ -25,11 +25,14 @@ Public Class ClsChanges
     Public Shared Function XmlDeserialize(ByVal Dateiname As String) As ClsChanges
         Dim ser As New XmlSerializer(GetType(CSVToPCDConverter_NS.ClsChanges))
         Dim sr As New StreamReader(Dateiname)
-        ' The file must contain the root element XMLSerialize writes for this type; otherwise
-        ' Deserialize throws.
-        Dim CL As CSVToPCDConverter_NS.ClsChanges = CType(ser.Deserialize(sr), CSVToPCDConverter_NS.ClsChanges)
-        sr.Close()
-        Return CL
+        Try
+            ' The file must contain the root element XMLSerialize writes for this type; otherwise
+            ' Deserialize throws.
+            Dim CL As CSVToPCDConverter_NS.ClsChanges = CType(ser.Deserialize(sr), CSVToPCDConverter_NS.ClsChanges)
+            Return CL
+        Finally
+            sr.Close()
+        End Try
     End Function
 
 End Class
