@@ -252,6 +252,7 @@ Public Class ClsCommandWasAdded
                Dim message As String = String.Format(CSVFeaturesPresenter.Localize.Message.Messagbox_FeatureWithPOPointIsAlreadyPresentInMR, Environment.NewLine, sMerkmal, sPP)
                CustomMessageBox.Show(message, "CommandWasAdded", MessageBoxButton.OK, MessageBoxImage.Error)
                i_Cmd.Remove()
+               Exit Sub
             End If
             BrowseForAllRmeasFeatures()
          End If
@@ -408,6 +409,7 @@ Public Class ClsCommandWasAdded
          CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.CollectionView_POPointFeatures.Refresh()
          CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.ListCollectionView_HasFeatureOrVectorPointCommandsInPP.Refresh() '22.09.2023
       Catch ex As Exception
+         IsRMeasFeatureAddedFromAutomation = False
          CustomMessageBox.Show(ex.Message, Schtrings, MessageBoxButton.OK, MessageBoxImage.Error)
       End Try
    End Sub
@@ -427,7 +429,7 @@ Public Class ClsCommandWasAdded
          ' order list until the last one still present is reached. An empty list makes Last
          ' throw; the catch then returns Nothing.
          While WCmds.ItemInPP(LastPoPoint.POPunktWrapped.ID) Is Nothing
-            CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.Remove(SortedPoPointList.Last)
+            CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.Remove(LastPoPoint)
             nNumberOfPoPoints -= 1
             LastPoPoint = SortedPoPointList(nNumberOfPoPoints - 1)
          End While
@@ -532,8 +534,7 @@ Public Class ClsCommandWasAdded
                   ' the farthest reference and ends with the nearest.
                   i_VM_RMEASFeatOrOPRList.Insert(0, RMEASFeat)
                   RMEASFeat.IsVectorPointAlreadyPresentInPP = True
-                  i_Cmd.Prev()
-                  i_Cmds.InsertionPointAfter(i_Cmd)
+                  i_Cmds.InsertionPointAfter(i_Cmd.GetPrev())
                Else
                   i_Cmd.SetExpression(cmd.ID, 524, 0)
                   i_Cmd.SetExpression(cmd.ID, 525, 0)
@@ -559,7 +560,7 @@ Public Class ClsCommandWasAdded
          i_IsRMEASDone = True
          Dim RMEASCmdXYZ As PCDLRN.Command = i_Cmds.FindByUniqueID(i_UID_CommandXYZLabel.Hi, i_UID_CommandXYZLabel.Lo)
          Dim wCmd = New ClsCommandWrapper(RMEASCmdXYZ)
-         If wCmd IsNot Nothing Then
+         If RMEASCmdXYZ IsNot Nothing Then
             i_Cmds.InsertionPointAfter(RMEASCmdXYZ)
          Else
             i_Cmds.InsertionPointAfter(i_Cmd)
