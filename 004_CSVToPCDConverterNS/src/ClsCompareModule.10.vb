@@ -36,16 +36,16 @@ Partial Public Class ClsCompareModule
     Dim swGesamt As Stopwatch = Stopwatch.StartNew()
     ' Messe Compare-Operationen detailliert mit gruppiertem Exception-Handling
     Dim sw As New Stopwatch
+    Dim pointDataWrapper_CAD_ESFeature_1_Unflipped As New ClsPCDPointDataWrapper
+    Dim pointDataWrapper_CAD_ESFeature_1_Flipped As New ClsPCDPointDataWrapper
+    Dim pointDataWrapper_CAD_ESFeature_2_Unflipped As New ClsPCDPointDataWrapper
+    Dim pointDataWrapper_CAD_ESFeature_2_Flipped As New ClsPCDPointDataWrapper
+    Dim pointDataWrapper_PCDFeature_Flipped As New ClsPCDPointDataWrapper
 
     Try
       _CSVFeaturePresenter.SuppressNotifications = True
 
       sw.Restart()
-      Dim pointDataWrapper_CAD_ESFeature_1_Unflipped As New ClsPCDPointDataWrapper
-      Dim pointDataWrapper_CAD_ESFeature_1_Flipped As New ClsPCDPointDataWrapper
-      Dim pointDataWrapper_CAD_ESFeature_2_Unflipped As New ClsPCDPointDataWrapper
-      Dim pointDataWrapper_CAD_ESFeature_2_Flipped As New ClsPCDPointDataWrapper
-      Dim pointDataWrapper_PCDFeature_Flipped As New ClsPCDPointDataWrapper
       i_Localize = _CSVFeaturePresenter.Localize
       If _CSVFeaturePresenter.VM_BMWIppProperties IsNot Nothing Then
         ' A new change view is created on every comparison, replacing the previous one.
@@ -64,7 +64,7 @@ Partial Public Class ClsCompareModule
       End If
       updatedFeature = _CSVFeaturePresenter.VWFeature
       ' VWMP-Merkmal wurde gefunden: Vergleich der Daten durchführen. Unterscheidungen machen nach IppDMS Measurement Routines und WorkingPlan
-      If Not String.Equals(updatedFeature.ID, _CSVFeaturePresenter.ID) Then Stop
+      If Not String.Equals(updatedFeature.ID, _CSVFeaturePresenter.ID) AndAlso Debugger.IsAttached Then Stop
       Dim fao As ViewModel.ViewModel_FeatureAndOperation = _CSVFeaturePresenter.VM_FeatOrOPR
       Dim mstName As String = _CSVFeaturePresenter.CSVFeature.GetMessStrategyName()
       sw.Stop()
@@ -416,13 +416,7 @@ Partial Public Class ClsCompareModule
       CSVFeaturesPresenter.ChangeManagerCompare.MeasurePreformance.AddTiming($"{ConstMethodeName}.UpdateChangeStatus", sw.ElapsedMilliseconds)
 
       sw.Restart()
-      ' The point data COM objects are released here. Only the full comparison path reaches this
-      ' step.
-      pointDataWrapper_CAD_ESFeature_1_Unflipped.FinalReleasePointDataComObject()
-      pointDataWrapper_CAD_ESFeature_1_Flipped.FinalReleasePointDataComObject()
-      pointDataWrapper_CAD_ESFeature_2_Unflipped.FinalReleasePointDataComObject()
-      pointDataWrapper_CAD_ESFeature_2_Flipped.FinalReleasePointDataComObject()
-      pointDataWrapper_PCDFeature_Flipped.FinalReleasePointDataComObject()
+      ' The point data COM objects are released in the Finally block on every path.
       sw.Stop()
       CSVFeaturesPresenter.ChangeManagerCompare.MeasurePreformance.AddTiming($"{ConstMethodeName}.Cleanup", sw.ElapsedMilliseconds)
 
@@ -441,7 +435,13 @@ Partial Public Class ClsCompareModule
       End If
       ViewModel.Services.PresenterServices.DialogService.ShowError(s, ConstMethodeName)
     Finally
-      ' This runs on every return and on errors, so notifications are switched on again.
+      ' This runs on every return and on errors, so the point data COM objects are released
+      ' and notifications are switched on again.
+      pointDataWrapper_CAD_ESFeature_1_Unflipped.FinalReleasePointDataComObject()
+      pointDataWrapper_CAD_ESFeature_1_Flipped.FinalReleasePointDataComObject()
+      pointDataWrapper_CAD_ESFeature_2_Unflipped.FinalReleasePointDataComObject()
+      pointDataWrapper_CAD_ESFeature_2_Flipped.FinalReleasePointDataComObject()
+      pointDataWrapper_PCDFeature_Flipped.FinalReleasePointDataComObject()
       _CSVFeaturePresenter.SuppressNotifications = False
     End Try
     Return Nothing
