@@ -243,8 +243,9 @@ Partial Public Class ClsCompareModule
                     Case PCDLRN.OBTYPE.OBTYPE_BOUNDARY
 
                         ' For boundary commands the compared point is the computed BK edge point
-                        ' instead of the CSV coordinates.
-                        ChangeManager_PointObject = CSVFeatureViewItem.CSVFeature.Compute_EdgePointForBK_THEO()
+                        ' instead of the CSV coordinates, when it can be computed.
+                        Dim BKEdgePoint_THEO As Common.Math.WAI.Point = CSVFeatureViewItem.CSVFeature.Compute_EdgePointForBK_THEO()
+                        If BKEdgePoint_THEO IsNot Nothing Then ChangeManager_PointObject = BKEdgePoint_THEO
 
                     Case Else
 
