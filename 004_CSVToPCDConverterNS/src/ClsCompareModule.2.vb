@@ -52,7 +52,7 @@ Partial Public Class ClsCompareModule
             ' an empty list gives "", while the flags keep their incoming value.
             If CM_DistanceDimensionCommand Is Nothing Then
                 Dim sTargetDimension As String = $"{sDimensionIsMissing} ({CSVFeatureViewItem.ID}{sAxisLetter})"
-                If String.Equals(TolItem.OutputFlag, "1") Then
+                If String.Equals(TolItem?.OutputFlag, "1") Then
                     If (Is_TolItem_ERuleDimension) Then
                         IsChangeOn_UpTolItem = True
                         IsChangeOn_UpTolItem_Reason_list.Add(sTargetDimension)
@@ -349,7 +349,7 @@ Partial Public Class ClsCompareModule
 
             End If
 
-            If TolItem IsNot Nothing Then
+            If String.Equals(TolItem?.OutputFlag, "1") Then
                 If (Is_TolItem_ERuleDimension) Then
 
                     ' IsChangeOnUpTol
