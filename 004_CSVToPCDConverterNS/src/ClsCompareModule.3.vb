@@ -110,7 +110,7 @@ Partial Public Class ClsCompareModule
                 ' command nominal of 25.3 counts as equal. Rounding to 4 places before the >=
                 ' test keeps float noise below the threshold. For example, 25.3 against 25.25
                 ' gives 0.05, which is flagged when Threshold_XYZ is 0.05.
-                If Math.Round(Math.Abs(Math.Abs(ViewModel_Chacteristic.dNennwert) - CMDist.Nominal), 4) >= CDbl(SettingsPresenter.Threshold_XYZ) Then
+                If ViewModel_Chacteristic IsNot Nothing AndAlso Math.Round(Math.Abs(Math.Abs(ViewModel_Chacteristic.dNennwert) - CMDist.Nominal), 4) >= CDbl(SettingsPresenter.Threshold_XYZ) Then
                     Dim VW_Dimension As String = $"{sDimension}{String.Format(Me.FORMAT_COORD, CMDist.Nominal)} ({CMDist.ID})".PadRight(15)
                     HasChange = True
                     ' sReason is set only on a nominal change and stays empty otherwise.
@@ -234,6 +234,7 @@ Partial Public Class ClsCompareModule
             Me.Compare_IsChangeOnBMWIppDistanceDimensionAxisNew(CSVFeatureViewItem, VWFeature, "Y")
             Me.Compare_IsChangeOnBMWIppDistanceDimensionAxisNew(CSVFeatureViewItem, VWFeature, "Z")
             Me.Compare_IsChangeOnBMWIppDistanceDimensionAxisNew(CSVFeatureViewItem, VWFeature, "DA")
+            Me.Compare_IsChangeOnBMWIppDistanceDimensionAxisNew(CSVFeatureViewItem, VWFeature, "DB")
 
             Return True
         Catch ex As Exception
