@@ -114,6 +114,7 @@ Partial Public Class ClsCompareModule
                 End If
             End If
 
+            Dim bKFieldReasonSet As Boolean = False
             For Each DimCmd In CM_VWFeatureInPCD.CM_DimCmds
                 ' This is built from the command itself and is used only for the feature ID held
                 ' in its trace field.
@@ -394,14 +395,17 @@ Partial Public Class ClsCompareModule
                    CSVFeatureViewItem.IsChangeOn_K2434_TolItem_5 Then
                     ' The test also sees flags set by earlier commands and by
                     ' Set_IsChangeOnAllKFields. Once any flag is set, every later command in the
-                    ' loop comes here too and rewrites the reason.
+                    ' loop comes here too, but only the first one sets the reason.
                     CSVFeatureViewItem.IsChangeOn_KField = True
-                    CSVFeatureViewItem.IsChangeOn_KField_Reason = ""
+                    If Not bKFieldReasonSet Then
+                        CSVFeatureViewItem.IsChangeOn_KField_Reason = ""
 
-                    ' This replaces the reason cleared just above, so the last command to reach
-                    ' this point wins. With trace value "ABC" and ID "DIM1" the reason is "ABC
-                    ' (DIM1)", with two spaces because sDimID starts with one.
-                    CSVFeatureViewItem.IsChangeOn_KField_Reason = $"{DimCmd.TraceFieldValue} {sDimID}"
+                        ' This replaces the reason cleared just above, so the first command to reach
+                        ' this point wins. With trace value "ABC" and ID "DIM1" the reason is "ABC
+                        ' (DIM1)", with two spaces because sDimID starts with one.
+                        CSVFeatureViewItem.IsChangeOn_KField_Reason = $"{DimCmd.TraceFieldValue} {sDimID}"
+                        bKFieldReasonSet = True
+                    End If
                 End If
             Next
 
