@@ -175,7 +175,7 @@ If IsToolkitCommand Then
                                 ' A program feature without this text line is flagged only when
                                 ' the CSV supplies text.
                                 CSVFeatureViewItem.IsChangeOn_T1 = True
-                                CSVFeatureViewItem.IsChangeOn_T1_Reason = VWFeature.T1
+                                CSVFeatureViewItem.IsChangeOn_T1_Reason = CSVFeatureViewItem.Localize.ToolTip.ChangeManager_CommentIsMissing
                             End If
                         Else
                             ' Here any difference after trimming is flagged, including a CSV text
@@ -189,7 +189,7 @@ If IsToolkitCommand Then
                         If VWFeature.T2 Is Nothing Then
                             If Not String.IsNullOrEmpty(T2) Then
                                 CSVFeatureViewItem.IsChangeOn_T2 = True
-                                CSVFeatureViewItem.IsChangeOn_T2_Reason = VWFeature.T2
+                                CSVFeatureViewItem.IsChangeOn_T2_Reason = CSVFeatureViewItem.Localize.ToolTip.ChangeManager_CommentIsMissing
                             End If
                         Else
                             If Not String.Equals(VWFeature.T2.Trim, T2) Then
@@ -201,7 +201,7 @@ If IsToolkitCommand Then
                         If VWFeature.T3 Is Nothing Then
                             If Not String.IsNullOrEmpty(T3) Then
                                 CSVFeatureViewItem.IsChangeOn_T3 = True
-                                CSVFeatureViewItem.IsChangeOn_T3_Reason = VWFeature.T3
+                                CSVFeatureViewItem.IsChangeOn_T3_Reason = CSVFeatureViewItem.Localize.ToolTip.ChangeManager_CommentIsMissing
                             End If
                         Else
                             If Not String.Equals(VWFeature.T3.Trim, T3) Then
