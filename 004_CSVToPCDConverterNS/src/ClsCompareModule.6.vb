@@ -142,13 +142,13 @@ Partial Public Class ClsCompareModule
                         Return False
 
                     Case oRMEAS.RMEAS_TYPE.RMEAS_MULTI
-                        Dim IsChange_idx = Not String.Equals(VW_Feature.RMeas.IDX, expected_IDREF)
-                        Dim IsChange_idy = Not String.Equals(VW_Feature.RMeas.IDY, expected_IDREF)
-                        Dim IsChange_idz = Not String.Equals(VW_Feature.RMeas.IDZ, expected_IDREF)
+                        Dim IsChange_idx = Not String.Equals(VW_Feature.RMeas.IDX, csv_IDREF1)
+                        Dim IsChange_idy = Not String.Equals(VW_Feature.RMeas.IDY, csv_IDREF1)
+                        Dim IsChange_idz = Not String.Equals(VW_Feature.RMeas.IDZ, csv_IDREF1)
                         If IsChange_idx Then isChange = True
                         If IsChange_idy Then isChange = True
                         If IsChange_idz Then isChange = True
-                        If isChange Then
+                        If isChange AndAlso RMEAS_Param_Pair IsNot Nothing Then
                             RMEAS_Param_Pair.IsChangeOn_ParamValue_Reason = $"Toolkit - RMEAS_MULTI <{VW_Feature.RMeas.IDX}, {VW_Feature.RMeas.IDY}, {VW_Feature.RMeas.IDZ}>"
                             RMEAS_Param_Pair.IsChangeOn_ParamValue = True
                         End If
@@ -366,19 +366,18 @@ Partial Public Class ClsCompareModule
                             End If
 
                             ' Builds the reason from the collected alignment feature IDs. For
-                            ' example, A, B, C gives "<" & A, then ",B,", then "C>", which
+                            ' example, A, B, C gives "<" & A, then ",B", then ",C", then ">", which
                             ' makes "<A,B,C>".
                             For i As Integer = 0 To Offset_idRefs.Count - 1
                                 Select Case i
                                     Case 0
                                         RMEAS_Param_Pair.IsChangeOn_ParamValue_Reason = "<" & Offset_idRefs(i)
 
-                                    Case Offset_idRefs.Count - 1
-                                        RMEAS_Param_Pair.IsChangeOn_ParamValue_Reason &= Offset_idRefs(i) & ">"
                                     Case Else
-                                        RMEAS_Param_Pair.IsChangeOn_ParamValue_Reason &= "," & Offset_idRefs(i) & ","
+                                        RMEAS_Param_Pair.IsChangeOn_ParamValue_Reason &= "," & Offset_idRefs(i)
                                 End Select
                             Next
+                            RMEAS_Param_Pair.IsChangeOn_ParamValue_Reason &= ">"
                             RMEAS_Param_Pair.IsChangeOn_ParamValue = True
                             Return True
                     End Select
