@@ -467,7 +467,7 @@ Partial Public Class ClsCompareModule
                     ' Commands whose start location ID begins with "ESP_" are excluded from every
                     ' tolerance comparison, and from the missing-axis checks in the default
                     ' branch.
-                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                         If Not myChangeManagerLocationDimensionCommand.DIMENSION_X_LOCATION Is Nothing Then
                             ' Rounding to 4 places before the >= test absorbs binary noise. A
                             ' difference like 0.09999999999 becomes 0.1, so it is flagged when
@@ -492,7 +492,7 @@ Partial Public Class ClsCompareModule
                     End If
                 End If
                 For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                         If Not myChangeManagerLocationDimensionCommand.DIMENSION_Y_LOCATION Is Nothing Then
                             If Math.Round(Math.Abs(myChangeManagerLocationDimensionCommand.DIMENSION_Y_LOCATION.Plus - CDbl(CSVFeatureViewItem.TolItem_2.Upper)), 4) >= SettingsPresenter.Threshold_TOL Then
                                 CSVFeatureViewItem.IsChangeOn_UpTolItem_2 = True
@@ -514,7 +514,7 @@ Partial Public Class ClsCompareModule
                     End If
                 End If
                 For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                         If Not myChangeManagerLocationDimensionCommand.DIMENSION_Z_LOCATION Is Nothing Then
                             If Math.Round(Math.Abs(myChangeManagerLocationDimensionCommand.DIMENSION_Z_LOCATION.Plus - CDbl(CSVFeatureViewItem.TolItem_3.Upper)), 4) >= SettingsPresenter.Threshold_TOL Then
                                 CSVFeatureViewItem.IsChangeOn_UpTolItem_3 = True
@@ -547,7 +547,7 @@ Partial Public Class ClsCompareModule
                             End If
                         End If
                         For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                            If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                            If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                                 If Not myChangeManagerLocationDimensionCommand.DIMENSION_D_LOCATION Is Nothing Then
                                     If Math.Round(Math.Abs(myChangeManagerLocationDimensionCommand.DIMENSION_D_LOCATION.Plus - CDbl(CSVFeatureViewItem.TolItem_4.Upper)), 4) >= SettingsPresenter.Threshold_TOL Then
                                         CSVFeatureViewItem.IsChangeOn_UpTolItem_4 = True
@@ -568,7 +568,7 @@ Partial Public Class ClsCompareModule
                             End If
                         End If
                         For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                            If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                            If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                                 If Not myChangeManagerLocationDimensionCommand.DIMENSION_RT_LOCATION Is Nothing Then
                                     If Math.Round(Math.Abs(myChangeManagerLocationDimensionCommand.DIMENSION_RT_LOCATION.Plus - CDbl(CSVFeatureViewItem.TolItem_4.Upper)), 4) >= SettingsPresenter.Threshold_TOL Then
                                         CSVFeatureViewItem.IsChangeOn_UpTolItem_4 = True
@@ -639,7 +639,7 @@ Partial Public Class ClsCompareModule
                     End If
                 End If
                 For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                         If Not myChangeManagerLocationDimensionCommand.DIMENSION_L_LOCATION Is Nothing Then
                             If Math.Round(Math.Abs(myChangeManagerLocationDimensionCommand.DIMENSION_L_LOCATION.Plus - CDbl(CSVFeatureViewItem.TolItem_5.Upper)), 4) >= SettingsPresenter.Threshold_TOL Then
                                 CSVFeatureViewItem.IsChangeOn_UpTolItem_5 = True
@@ -665,7 +665,7 @@ Partial Public Class ClsCompareModule
                     End If
                 End If
                 For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                         If Not myChangeManagerLocationDimensionCommand.DIMENSION_X_LOCATION Is Nothing Then
                             ' Lower limits compare by sum because the command keeps Minus with the
                             ' opposite sign to the list's Lower value. For example, Minus 0.5 and
@@ -696,7 +696,7 @@ Partial Public Class ClsCompareModule
                 End If
 
                 For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                         If Not myChangeManagerLocationDimensionCommand.DIMENSION_Y_LOCATION Is Nothing Then
                             If Math.Round(Math.Abs(myChangeManagerLocationDimensionCommand.DIMENSION_Y_LOCATION.Minus + CDbl(CSVFeatureViewItem.TolItem_2.Lower)), 4) >= SettingsPresenter.Threshold_TOL Then
                                 CSVFeatureViewItem.IsChangeOn_LoTolItem_2 = True
@@ -719,7 +719,7 @@ Partial Public Class ClsCompareModule
                 End If
 
                 For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                         If Not myChangeManagerLocationDimensionCommand.DIMENSION_Z_LOCATION Is Nothing Then
                             If Math.Round(Math.Abs(myChangeManagerLocationDimensionCommand.DIMENSION_Z_LOCATION.Minus + CDbl(CSVFeatureViewItem.TolItem_3.Lower)), 4) >= SettingsPresenter.Threshold_TOL Then
                                 CSVFeatureViewItem.IsChangeOn_LoTolItem_3 = True
@@ -750,7 +750,7 @@ Partial Public Class ClsCompareModule
                             End If
                         End If
                         For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                            If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                            If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                                 If Not myChangeManagerLocationDimensionCommand.DIMENSION_D_LOCATION Is Nothing Then
                                     If Math.Round(Math.Abs(myChangeManagerLocationDimensionCommand.DIMENSION_D_LOCATION.Minus + CDbl(CSVFeatureViewItem.TolItem_4.Lower)), 4) >= SettingsPresenter.Threshold_TOL Then
                                         CSVFeatureViewItem.IsChangeOn_LoTolItem_4 = True
@@ -771,7 +771,7 @@ Partial Public Class ClsCompareModule
                             End If
                         End If
                         For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                            If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                            If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                                 If Not myChangeManagerLocationDimensionCommand.DIMENSION_RT_LOCATION Is Nothing Then
                                     ' RT lower limit uses the same sum rule. Minus 0.2 and Lower
                                     ' "-0.2" give 0 and are not flagged.
@@ -831,7 +831,7 @@ Partial Public Class ClsCompareModule
 
 
                 For Each myChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
-                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
+                    If Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION Is Nothing AndAlso Not myChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION.ID.StartsWith("ESP_") Then
                         If Not myChangeManagerLocationDimensionCommand.DIMENSION_L_LOCATION Is Nothing Then
                             If Math.Round(Math.Abs(myChangeManagerLocationDimensionCommand.DIMENSION_L_LOCATION.Minus + CDbl(CSVFeatureViewItem.TolItem_5.Lower)), 4) >= SettingsPresenter.Threshold_TOL Then
                                 CSVFeatureViewItem.IsChangeOn_LoTolItem_5 = True
@@ -878,8 +878,8 @@ Partial Public Class ClsCompareModule
                 If CSVFeatureViewItem.IsChangeOn_LoTolItem_5 AndAlso Not myMemberVariable_IsChangeFeature Is Nothing Then
                     myMemberVariable_IsChangeFeature.IsChangeOn_2_LoTol = True
                     myMemberVariable_IsChangeFeature.IsChangeOn_2_LoTol_Reason = CSVFeatureViewItem.IsChangeOn_LoTolItem_5_Reason
-                    CSVFeatureViewItem.StatusView.Tol1LowerView.IsChangeOnProperty = True
-                    CSVFeatureViewItem.StatusView.Tol1LowerView.IsChangeOnPropertyReason = CSVFeatureViewItem.IsChangeOn_LoTolItem_5_Reason
+                    CSVFeatureViewItem.StatusView.Tol2LowerView.IsChangeOnProperty = True
+                    CSVFeatureViewItem.StatusView.Tol2LowerView.IsChangeOnPropertyReason = CSVFeatureViewItem.IsChangeOn_LoTolItem_5_Reason
                 End If
                 If CSVFeatureViewItem.IsChangeOn_UpTolItem_1 AndAlso Not myMemberVariable_IsChangeFeature Is Nothing Then
                     myMemberVariable_IsChangeFeature.IsChangeOn_X_UpTol = True
@@ -908,8 +908,8 @@ Partial Public Class ClsCompareModule
                 If CSVFeatureViewItem.IsChangeOn_UpTolItem_5 AndAlso Not myMemberVariable_IsChangeFeature Is Nothing Then
                     myMemberVariable_IsChangeFeature.IsChangeOn_2_UpTol = True
                     myMemberVariable_IsChangeFeature.IsChangeOn_2_UpTol_Reason = CSVFeatureViewItem.IsChangeOn_UpTolItem_5_Reason
-                    CSVFeatureViewItem.StatusView.Tol1UpperView.IsChangeOnProperty = True
-                    CSVFeatureViewItem.StatusView.Tol1UpperView.IsChangeOnPropertyReason = CSVFeatureViewItem.IsChangeOn_UpTolItem_5_Reason
+                    CSVFeatureViewItem.StatusView.Tol2UpperView.IsChangeOnProperty = True
+                    CSVFeatureViewItem.StatusView.Tol2UpperView.IsChangeOnPropertyReason = CSVFeatureViewItem.IsChangeOn_UpTolItem_5_Reason
                 End If
             End If
             ' The result is True when any of the ten flags is set after all checks, including
