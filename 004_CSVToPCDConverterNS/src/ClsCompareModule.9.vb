@@ -188,9 +188,9 @@ Partial Public Class ClsCompareModule
                         Case Else
                             ' Hole den sweat-Partner
                             Dim sweat As ClsVWFeature = CSVFeatureViewItem.VM_FeatOrOPR _
-                                                        .VM_Operation _
-                                                        .Find_VM_CSVFeature_ByRoleName("TELRILIN_PRE_PROBING_PT2") _
-                                                        .VWFeature
+                                                        ?.VM_Operation _
+                                                        ?.Find_VM_CSVFeature_ByRoleName("TELRILIN_PRE_PROBING_PT2") _
+                                                        ?.VWFeature
                             If sweat IsNot Nothing Then Compare_IsChangeOnTransOffsetAlignment_Konturpunkte(CSVFeatureViewItem, sweat)
                             Compare_IsChangeOnTransOffsetAlignment_Konturpunkte(CSVFeatureViewItem, VW_Feature)
                     End Select
