@@ -61,11 +61,12 @@ Friend Class ClsCreateCSVFeature
                             VM_CSVFeature.IsChangeOn_FidesLines_Reason = itm
                         Next
                     Else
-                        For Each FidesLine In FidesLines
+                        For LineIndex As Integer = 0 To FidesLines.Count - 1
+                            Dim FidesLine As String = FidesLines.Item(LineIndex)
 
-                            ' IndexOf returns the first equal entry. A repeated Fides line is
-                            ' therefore compared against the CSV line at its first position.
-                            Dim CSVInputLine As String = CSV_InputLines.Item(FidesLines.IndexOf(FidesLine))
+                            ' Each Fides line, including a repeated one, is compared against the
+                            ' CSV line at the same position.
+                            Dim CSVInputLine As String = CSV_InputLines.Item(LineIndex)
 
                             ' Lines are collected only up to the first mismatch. The mismatching
                             ' line is added before the check, so it is included.
@@ -84,7 +85,7 @@ Friend Class ClsCreateCSVFeature
 
                     If VM_CSVFeature.VM_FeatOrOPR.VM_CSV IsNot Nothing Then
                         If FidesLines IsNot Nothing AndAlso FidesLines.Count > 0 Then
-                            Dim FirstLine As String = VM_CSVFeature.VM_FeatOrOPR.VM_CSV.CSVInputLines.Last
+                            Dim FirstLine As String = VM_CSVFeature.VM_FeatOrOPR.VM_CSV.CSVInputLines.LastOrDefault
                             ' Only the last Fides line is parsed into the feature. The feature is
                             ' marked as a Fides feature only when that line is non-empty.
                             CSVFeature.CSVInputLine = FidesLines.Last
