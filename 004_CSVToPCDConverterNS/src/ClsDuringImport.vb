@@ -111,6 +111,7 @@ Friend Class ClsDuringImport
 				End If
 
 			Next
+			_Result = True
 		Catch ex As Exception
 			CustomMessageBox.Show(ex.Message, MethodName, MessageBoxButton.OK, MessageBoxImage.Warning)
 		End Try
