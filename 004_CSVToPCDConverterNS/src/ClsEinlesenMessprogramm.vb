@@ -119,6 +119,7 @@ Public Class ClsEinlesenMessprogramm
                 cancellationToken = _cancellationTokenSource.Token
             Else
                 _cancellationTokenSource = CancellationTokenSource.CreateLinkedTokenSource(cancellationToken)
+                cancellationToken = _cancellationTokenSource.Token
             End If
 
             i_Date1 = Date.Now
