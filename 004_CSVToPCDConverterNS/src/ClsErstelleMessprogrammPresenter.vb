@@ -110,6 +110,11 @@ Class ClsErstelleMessprogrammPresenter
 
         Catch ex As Exception
 
+            If MainWindowPresenter IsNot Nothing Then MainWindowPresenter.Cursor = System.Windows.Input.Cursors.Arrow
+            If StatusBarPresenter IsNot Nothing Then
+                StatusBarPresenter.Progress.Visibility = System.Windows.Visibility.Hidden
+                StatusBarPresenter.ProgressBar.Visibility = System.Windows.Visibility.Hidden
+            End If
             CustomMessageBox.Show(ex.Message, Methodname, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
 
         End Try
