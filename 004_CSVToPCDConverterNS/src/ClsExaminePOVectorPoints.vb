@@ -93,6 +93,7 @@ Friend Class ClsExaminePOVectorPoints
             ' cancelled, and the caller then returns an empty list.
             cancellationToken.ThrowIfCancellationRequested()
             i += 1
+            info = New ClsStatusBarInfo With {.PGBMaximum = info.PGBMaximum}
             info.Message = String.Concat(CSVFeaturesPresenter.Localize.Activity.Activity_ExamineVectorPointFor, " ", FeatureToExamine.ID, "... ")
             info.ForProgressbar = ClsStatusBarInfo.ENUM_PROGRESSBAR.DefaultWert
             info.Value = i
