@@ -306,11 +306,12 @@ Public Class ClsExportToBMWIpp
       Dim progress As New Progress(Of ClsStatusBarInfo)(AddressOf UpdateStatusBar)
       ' This local source hides the field _cts, so its token is the one the export receives, and
       ' Dispose, which cancels the field, does not reach it.
-      Dim _cts = New System.Threading.CancellationTokenSource
+      Using _cts = New System.Threading.CancellationTokenSource
 
-      ' The Progress above was built on the UI thread, so UpdateStatusBar runs there even though
-      ' the export itself runs on a pool thread.
-      i_ResultOfExportToIPP = Await Task.Run(Async Function() Await i_ExportToBMWIpp.ExportToBMWIppAsync(progress, _cts.Token, CSVFeaturesPresenter.WrappedPPs))
+        ' The Progress above was built on the UI thread, so UpdateStatusBar runs there even though
+        ' the export itself runs on a pool thread.
+        i_ResultOfExportToIPP = Await Task.Run(Async Function() Await i_ExportToBMWIpp.ExportToBMWIppAsync(progress, _cts.Token, CSVFeaturesPresenter.WrappedPPs))
+      End Using
 
       i_VM_StatusBar.Hauptaktivität.Text = Me.CSVFeaturesPresenter.Localize.Activity.Ready
       i_VM_StatusBar.Progress.Text = String.Empty
