@@ -134,9 +134,7 @@ Public Class ClsExportToCoreView
 
             i_FI_CoreView = New FileInfo(SaveDialog.FileName)
 
-            ' The old file is deleted before validation, so it is gone even when the export later
-            ' returns early.
-            If i_FI_CoreView.Exists Then i_FI_CoreView.Delete()
+            ' An existing file is only replaced when a new file is actually written.
             CSVFeaturesPresenter.VM_CSVSettings.LastFileFormatForCoreViewExport = i_FI_CoreView.Extension.ToLower
             If i_FI_CoreView.Extension.ToLower.Equals(".bfc") Then
                Dim BFC_Features As New List(Of RshKernel.Feature.IMMFeature)
@@ -159,6 +157,7 @@ Public Class ClsExportToCoreView
                ' appears.
                If CSVFeaturesPresenter.IsWriteRMEASFeatures Then
                   BFC_Features = New ConvertToBFC_NS.ConvertToSDK().ConvertICSVFeatureList(CSVFeatures, Nothing)
+                  If i_FI_CoreView.Exists Then i_FI_CoreView.Delete()
 
                   If ConvertToBFC_NS.ConvertToSDK.WriteBFCFile(i_FI_CoreView.FullName, BFC_Features) Then
                      CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.VM_FileInfo_ExportBFC = New ViewModel_FileInfo(i_FI_CoreView, CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder, Nothing)
@@ -249,6 +248,7 @@ Public Class ClsExportToCoreView
             End If
 
             OperationIndex += 1
+            locStatusBarInfo = New ClsStatusBarInfo
             locStatusBarInfo.Message = $"{StatusMessage} {FeatureOrOperation.ID} ... {OperationIndex} of {OperationsCount}"
             Worker.ReportProgress(CInt((OperationIndex / OperationsCount) * 100), locStatusBarInfo)
 
@@ -258,12 +258,14 @@ Public Class ClsExportToCoreView
          CoreViewStreamWriter.WriteLine()
          CoreViewStreamWriter.WriteLine("ENDFIL")
 
-         ' Close flushes the writer and closes the underlying FileStream. Exceptions are caught
-         ' inside DoWork, so RunWorkerCompleted sees e.Error as Nothing.
+         ' Close flushes the writer and closes the underlying FileStream. Exceptions are rethrown
+         ' from DoWork, so RunWorkerCompleted sees them in e.Error.
          CoreViewStreamWriter.Close()
 
       Catch ex As Exception
-         CustomMessageBox.Show(ex.Message, Method, MessageBoxButton.OK, MessageBoxImage.Warning)
+         Throw
+      Finally
+         TryCast(e.Argument, StreamWriter)?.Close()
       End Try
 
    End Sub
