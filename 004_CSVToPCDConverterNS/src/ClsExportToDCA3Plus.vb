@@ -178,7 +178,8 @@ Public Class ClsExportToDCA3Plus
 
 
         Catch ex As Exception
-            s_dialogService.ShowError(ex.Message, st_Kennung)
+            ' Passed on to e.Error; BwAsync_RunWorkerCompleted shows it on the UI thread.
+            Throw
         End Try
 
     End Sub
