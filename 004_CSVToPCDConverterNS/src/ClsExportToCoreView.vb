@@ -216,10 +216,6 @@ Public Class ClsExportToCoreView
 
          For Each FeatureOrOperation As ViewModel_FeatureAndOperation In CSVFeaturesPresenter.VM_ItemsToExport
 
-            ' The index is the item's position in the full execution order, not among the exported
-            ' items. Example: execution index 4 with 10 items to export reports "5 of 10" and 50%.
-            OperationIndex = CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.IndexOf(FeatureOrOperation)
-
             Dim Geom_Operation As Object = FeatureOrOperation.FeatureOrOperation
             Dim CSVOperation As CSV_OPR = TryCast(Geom_Operation, CSV_OPR)
 

@@ -213,11 +213,8 @@ Public Class ClsExportToIP
                     oStreamWriter.WriteLine("UNITS/MM;")
 
                     For Each vmItem As ViewModel_FeatureAndOperation In CSVFeaturesPresenter.VM_ItemsToExport
-                        ' The counter starts from the item's index in the full execution-order
-                        ' list, not from a running count over VM_ItemsToExport. IndexOf returns -1
-                        ' for an item that is not in that list, which becomes 0 after the
+                        ' The counter is a running count over VM_ItemsToExport, advanced by the
                         ' increment below.
-                        iPercentLevels = Me.CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.IndexOf(item:=vmItem)
                         oMeasuringFeature = vmItem.FeatureOrOperation
                         Dim iD As String = oMeasuringFeature.ID
                         ' Dispatch is on the exact runtime type name. A subclass, or a type moved
@@ -275,9 +272,9 @@ Public Class ClsExportToIP
                         End Select
                         iPercentLevels += 1
                         locStatusBarInfo.Message = strExporting & " " & vmItem.ID & " ... " & iPercentLevels & " of " & iFeaturesTotal
-                        ' The percentage is the execution-order position plus one, divided by the
-                        ' number of items to export. CInt rounds halves to even. Example: an item
-                        ' at index 2 with 8 items to export reports "3 of 8", and 37.5 becomes 38.
+                        ' The percentage is the running count divided by the number of items to
+                        ' export. CInt rounds halves to even. Example: the third of 8 items to
+                        ' export reports "3 of 8", and 37.5 becomes 38.
                         ' With no items to export, the loop body never runs, so this division is
                         ' never reached.
                         bgWorker.ReportProgress(CInt((iPercentLevels / iFeaturesTotal) * 100.0),
@@ -312,9 +309,9 @@ Public Class ClsExportToIP
             End Select
 
         Catch ex As Exception
-            ' The exception is shown here and not rethrown. RunWorkerCompleted therefore sees
-            ' e.Error as Nothing for it and takes its normal path.
-            CustomMessageBox.Show(ex.Message, strMethodeName)
+            ' The exception is rethrown, so RunWorkerCompleted shows it from e.Error on the UI
+            ' thread and does not take its normal path.
+            Throw
         Finally
             ' Closes the writer on every path. This includes the LANROMEX and IPLAN branch, which does
             ' not write through it, and the unsupported-company exception. Closing it again after
@@ -434,7 +431,6 @@ Public Class ClsExportToIP
 
 
             For Each vmItem As ViewModel_FeatureAndOperation In CSVFeaturesPresenter.VM_ItemsToExport
-                iPercentLevels = Me.CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.IndexOf(item:=vmItem)
 
                 Dim oMeasuringFeature As Object = vmItem.FeatureOrOperation
                 ' As in DoWork, only the exact type names below are handled. Anything else just
@@ -735,14 +731,15 @@ Public Class ClsExportToIP
 
                 iPercentLevels += 1
                 locStatusBarInfo.Message = strExporting & " " & vmItem.ID & " ... " & iPercentLevels & " of " & iFeaturesTotal
-                ' Uses the same percentage rule as the other company formats: position plus one
-                ' over the number of items to export.
+                ' Uses the same percentage rule as the other company formats: running count over
+                ' the number of items to export.
                 Me.i_AsyncWorker.ReportProgress(CInt((iPercentLevels / iFeaturesTotal) * 100.0),
                                                 locStatusBarInfo)
             Next
 
         Catch ex As Exception
-            CustomMessageBox.Show(ex.Message, strMethodeName, MessageBoxButton.OK, MessageBoxImage.Warning)
+            ' Passed on to DoWork and from there to e.Error.
+            Throw
         End Try
 
     End Sub
