@@ -103,8 +103,8 @@ Public Class ClsGiveMe
           x.UpdateRelatedLists()
         ElseIf ((_Normteil IsNot Nothing) And (x.VM_StandardPart Is Nothing)) Then
           ' Here x gets a new view model built from the found part, not the shared entry itself.
-          _Normteil.FuerCSVFeature = Normteil
           x.VM_StandardPart = New ViewModel_StandardPart(_Normteil.Normteil, _Normteil.VM_StandardParts, Features)
+          x.VM_StandardPart.FuerCSVFeature = VM_FeatureAndOPR.ID
         End If
 
         ' Keeps the TELRILIN_STANDARDPART parameter in the CSV view equal to the name found. This
