@@ -282,7 +282,7 @@ Public Class ClsGroupCommands
                                                         ENUM_COMPANIES.AUDI
                                                            If match.Index = 0 Then
 
-                                                               If Not PCDMISgroup321Alignment Is Nothing Then
+                                                               If Not PCDMISgroup321Alignment Is Nothing AndAlso String.Equals(matchCollection(0).Value, "WKS_ALIGNMENT_E") Then
                                                                    If String.Equals(matchCollection(0).Value, "WKS_ALIGNMENT_E") Then
 
                                                                        'hier den Uid eintragen
