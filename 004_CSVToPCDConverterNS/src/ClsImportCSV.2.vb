@@ -236,9 +236,9 @@ Partial Public Class ClsImportCSV
                             Dim VM_FeaturesAndOperationsInExecutionOrder = WorkspaceSpacePresenter._files _
                                                                           .OfType(Of ViewModel_FeaturesAndOperationsInExecutionOrder) _
                                                                           .FirstOrDefault
-                            ' The feature pane is kept at index 0. When none exists it is inserted
-                            ' and stored as FeaturesAndOperationsPane. Otherwise the old instance
-                            ' is removed and the new one is put first.
+                            ' The feature pane is kept at index 0 and stored as
+                            ' FeaturesAndOperationsPane. When none exists it is inserted.
+                            ' Otherwise the old instance is removed and the new one is put first.
                             If VM_FeaturesAndOperationsInExecutionOrder Is Nothing Then
                                 WorkspaceSpacePresenter._files.Insert(0, CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder)
                                 CSVFeaturesPresenter.FeaturesAndOperationsPane = CType(WorkspaceSpacePresenter._files(0), AvalonDock.Presentation.ViewModel.IAvalonPane)
@@ -246,6 +246,7 @@ Partial Public Class ClsImportCSV
                             Else
                                 WorkspaceSpacePresenter._files.Remove(VM_FeaturesAndOperationsInExecutionOrder)
                                 WorkspaceSpacePresenter._files.Insert(0, CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder)
+                                CSVFeaturesPresenter.FeaturesAndOperationsPane = CType(WorkspaceSpacePresenter._files(0), AvalonDock.Presentation.ViewModel.IAvalonPane)
                             End If
 
                             ' Add VM_StandardParts_LayoutDocument
@@ -253,6 +254,7 @@ Partial Public Class ClsImportCSV
                             If CSVFeaturesPresenter.VM_StandardParts_LayoutDocument.VM_BenötigteNormteile.Count > 0 Then
                                 ' The standard-parts pane goes to index 1, directly after the
                                 ' feature pane.
+                                WorkspaceSpacePresenter._files.Remove(CSVFeaturesPresenter.VM_StandardParts_LayoutDocument)
                                 WorkspaceSpacePresenter._files.Insert(1, CSVFeaturesPresenter.VM_StandardParts_LayoutDocument)
                             End If
 
@@ -264,7 +266,7 @@ Partial Public Class ClsImportCSV
                             WorkspaceSpacePresenter._files.Add(CSVFeaturesPresenter.VM_Funktionsmasse)
                         End If
 
-                        If CSVFeaturesPresenter.VM_Funktionsmasse.Count > 0 Then
+                        If CSVFeaturesPresenter.VM_Funktionsmasse.Count > 0 AndAlso WorkspaceSpacePresenter._files.IndexOf(CSVFeaturesPresenter.VM_Funktionsmasse) = -1 Then
                             WorkspaceSpacePresenter._files.Add(CSVFeaturesPresenter.VM_Funktionsmasse)
                         End If
 
@@ -274,7 +276,7 @@ Partial Public Class ClsImportCSV
                             WorkspaceSpacePresenter._files.Add(CSVFeaturesPresenter.VM_FunktionsmasseMTA)
                         End If
 
-                        If CSVFeaturesPresenter.VM_FunktionsmasseMTA.Count > 0 Then
+                        If CSVFeaturesPresenter.VM_FunktionsmasseMTA.Count > 0 AndAlso WorkspaceSpacePresenter._files.IndexOf(CSVFeaturesPresenter.VM_FunktionsmasseMTA) = -1 Then
                             WorkspaceSpacePresenter._files.Add(CSVFeaturesPresenter.VM_FunktionsmasseMTA)
                         End If
 
