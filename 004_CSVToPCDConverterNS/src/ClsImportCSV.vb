@@ -93,8 +93,8 @@ Public Class ClsImportCSV
     Private i_SelectedLanguage As String
 
     ''' <summary>
-    ''' Set to True at the start of ExecuteReadAndProcessCore and overwritten by each read that
-    ''' assigns it, so after several files it holds the last result. CreatePresentersAsync uses it
+    ''' Set to True at the start of ExecuteReadAndProcessCore. The file loops keep it False once
+    ''' any file fails, and an unexpected read error sets it to False. CreatePresentersAsync uses it
     ''' to choose between the error pane and the feature panes, and FinalizeImportCommonAsync can
     ''' force it to False.
     ''' </summary>
@@ -147,13 +147,15 @@ Public Class ClsImportCSV
             Try
                 ' Check for two-line mode first
                 If info.Two_IsActive Then
-                    ' Two-line mode: update both progress bars
-                    If StatusBarPresenter.ProgressBarTwo.Visibility <> Visibility.Visible Then
-                        StatusBarPresenter.ProgressBarTwo.Visibility = Visibility.Visible
+                    ' Two-line mode: update the optional second progress bar and the main message
+                    If StatusBarPresenter.ProgressBarTwo IsNot Nothing Then
+                        If StatusBarPresenter.ProgressBarTwo.Visibility <> Visibility.Visible Then
+                            StatusBarPresenter.ProgressBarTwo.Visibility = Visibility.Visible
+                        End If
+                        StatusBarPresenter.ProgressBarTwo.Maximum = info.Two_Maximum
+                        StatusBarPresenter.ProgressBarTwo.Value = info.Two_Value
+                        StatusBarPresenter.ProgressBarTwo.Text = info.Two_Text
                     End If
-                    StatusBarPresenter.ProgressBarTwo.Maximum = info.Two_Maximum
-                    StatusBarPresenter.ProgressBarTwo.Value = info.Two_Value
-                    StatusBarPresenter.ProgressBarTwo.Text = info.Two_Text
                     StatusBarPresenter.Hauptaktivität.Text = info.Message
                 Else
                     ' Regular single-line progress mode
@@ -395,7 +397,7 @@ Public Class ClsImportCSV
                                          progress As IProgress(Of ClsStatusBarInfo))
 
         ' Cancellation is rethrown so the caller can reset the UI. Any other exception is shown
-        ' here and swallowed, so the caller still treats the read as successful and runs
+        ' here, IsCSVEinlesenOhneFehler is set to False, and the caller still runs
         ' FinalizeImportCommonAsync.
         Dim MethodName As String = $"{ConstClassName} - {NameOf(ExecuteReadAndProcessCore)}"
 
@@ -442,9 +444,9 @@ Public Class ClsImportCSV
                                 })
                             End If
 
-                            ' Each inspection file overwrites IsCSVEinlesenOhneFehler, so after
-                            ' the loop it reflects the last file only.
-                            IsCSVEinlesenOhneFehler = CSVFeaturesPresenter.CSVFeatures.Einlesen_VonStringList(_CSV_File_Info_Fullname, InspectionFile.Content, CSVFeaturesPresenter.CSVFeatures, ENUM_OPERATION.SelectCSVDIALOGIPPFileONLYCALYPSO, progress, cancellationToken)
+                            ' A failed inspection file keeps IsCSVEinlesenOhneFehler False for
+                            ' the files after it.
+                            IsCSVEinlesenOhneFehler = CSVFeaturesPresenter.CSVFeatures.Einlesen_VonStringList(_CSV_File_Info_Fullname, InspectionFile.Content, CSVFeaturesPresenter.CSVFeatures, ENUM_OPERATION.SelectCSVDIALOGIPPFileONLYCALYPSO, progress, cancellationToken) AndAlso IsCSVEinlesenOhneFehler
                         Next
 
                 End Select
@@ -484,7 +486,7 @@ Public Class ClsImportCSV
                                             ' SelectCSVDIALOGIPPFile is passed for all three
                                             ' operations of this case, so the reader parses them
                                             ' the same way.
-                                            IsCSVEinlesenOhneFehler = CSVFeaturesPresenter.CSVFeatures.Einlesen_CSVDatei(_CSV_File_Info_Fullname.FullName, CSVFeaturesPresenter.CSVFeatures, CSVFeaturesPresenter.VM_CSVSettings._Settings, ENUM_OPERATION.SelectCSVDIALOGIPPFile, progress, cancellationToken)
+                                            IsCSVEinlesenOhneFehler = CSVFeaturesPresenter.CSVFeatures.Einlesen_CSVDatei(_CSV_File_Info_Fullname.FullName, CSVFeaturesPresenter.CSVFeatures, CSVFeaturesPresenter.VM_CSVSettings._Settings, ENUM_OPERATION.SelectCSVDIALOGIPPFile, progress, cancellationToken) AndAlso IsCSVEinlesenOhneFehler
                                             cancellationToken.ThrowIfCancellationRequested()
                                     End Select
 
@@ -668,6 +670,7 @@ Public Class ClsImportCSV
             ' Let cancellation propagate up to the caller (ImportTheCSVFilesAsync will catch it)
             Throw
         Catch ex As Exception
+            IsCSVEinlesenOhneFehler = False
             CustomMessageBox.Show(ex.Message, MethodName, MessageBoxButton.OK, MessageBoxImage.Warning)
         End Try
 
