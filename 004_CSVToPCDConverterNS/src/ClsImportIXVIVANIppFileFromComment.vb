@@ -82,6 +82,9 @@ Public Class ClsImportIXVIVANIppFileFromComment
             End While
 
         Catch ex As Exception
+            If _DispatcherTimer IsNot Nothing AndAlso (i_AsyncWorker Is Nothing OrElse Not i_AsyncWorker.IsBusy) Then
+                _DispatcherTimer.IsEnabled = False
+            End If
             Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, "Sub_ImportIXVIVANIppFileFromComment()", MessageBoxButton.OK, MessageBoxImage.Warning)
         End Try
 
@@ -91,12 +94,12 @@ Public Class ClsImportIXVIVANIppFileFromComment
     Private Sub bwAsync_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
         Try
             ' Runs on the worker thread and takes the active part program at that moment.
-            ' Exceptions are caught here, so RunWorkerCompleted sees no error and takes its
-            ' success branch.
+            ' Exceptions are passed on, so RunWorkerCompleted receives them in e.Error and
+            ' reports them on the UI thread.
             i_VM_Workspace.IXVIVANImportCVSFileFromComment = New ClsImportIXVIVANIppCSVFileFromComment(i_VM_Workspace.VM_PCD.PCD.ActivePartProgram, ClsImportIXVIVANIppCSVFileFromComment.ENUM_READ_WHAT.Both, i_AsyncWorker)
 
         Catch ex As Exception
-            Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, "bwAsync_DoWork_ImportFUM", MessageBoxButton.OK, MessageBoxImage.Warning)
+            Throw
         End Try
     End Sub
 
