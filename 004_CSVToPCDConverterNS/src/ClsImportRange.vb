@@ -179,8 +179,8 @@ Friend Class ClsImportRange
                         For i As Integer = 0 To iColElse.Count - 1
 
                             If iColElse(i) = 0 Then Exit For
-                            Dim DistRange As Excel.Range = ActWorksheet.Range(.Cells(row, 11),
-                                                                          .Cells(row + CType(CurCell, Excel.Range).MergeArea.Rows.Count - 1, 11))
+                            Dim DistRange As Excel.Range = ActWorksheet.Range(.Cells(row, iColElse(i)),
+                                                                          .Cells(row + CType(CurCell, Excel.Range).MergeArea.Rows.Count - 1, iColElse(i)))
                             strDistPoints = Get_ValuesFromRange(DistRange)
 
                             Dim IsOk As Boolean = True
@@ -425,8 +425,8 @@ Friend Class ClsImportRange
 
                 If CurMergedString.Contains(vbLf) Then
                     CurString = CurMergedString.Trim.Split(vbLf, StringSplitOptions.None)
-                    For Each JunkStr As String In CurString
-                        JunkStr = JunkStr.Trim
+                    For j As Integer = 0 To CurString.Length - 1
+                        CurString(j) = CurString(j).Trim
                     Next
                     strTolgrenze = CurString
                 Else
@@ -444,6 +444,9 @@ Friend Class ClsImportRange
 
                         If Values_Cell.Contains(vbLf) Then
                             CurString = Values_Cell.Trim.Split(vbLf, StringSplitOptions.None)
+                            For j As Integer = 0 To CurString.Length - 1
+                                CurString(j) = CurString(j).Trim
+                            Next
                             strTolgrenze = CurString
                             Return strTolgrenze
                         Else
@@ -1036,7 +1039,7 @@ Friend Class ClsImportRange
 
                 ' Spaces are removed before matching, so "Toleranz- grenze" still equals
                 ' "Toleranz-grenze".
-                Dim Value As String = Get_ValueFromMergedCells(CType(i_Range.Cells(1, i), Excel.Range))(0).Replace(" ", "")
+                Dim Value As String = If(Get_ValueFromMergedCells(CType(i_Range.Cells(1, i), Excel.Range))(0), "").Replace(" ", "")
                 If String.IsNullOrEmpty(Value) Then
 
                     If (iColToleranzausrichtung > -1) AndAlso (iColBenennung = -1) AndAlso (intColElse < iColElse.Count - 1) Then
