@@ -253,9 +253,9 @@ Public Class ClsMatchESFWithCAD
             Next
 
         Catch ex As Exception
-            ' The exception is caught here, so the loop stops and e.Error stays Nothing. The
-            ' remaining features keep their reset flags, and completion runs as if successful.
-            CustomMessageBox.Show(ex.Message, ProcName, MessageBoxButton.OK, MessageBoxImage.Warning)
+            ' The exception is rethrown, so the loop stops and e.Error is set. The completion
+            ' handler shows the message on the UI thread and does not report Ready.
+            Throw
         End Try
 
 
