@@ -178,10 +178,8 @@ Public Class ClsMessageListener
                                                                        AddHandler xmlSerializer.LayoutSerializationCallback, Sub(a0, a1) UpdateLayout(a0, a1)
 
                                                                        Try
-                                                                           Dim Serializer As XmlLayoutSerializer = New XmlLayoutSerializer(DockingManager)
-
                                                                            Trace.WriteLine($"[#2500] {methodName} - Deserialize layout")
-                                                                           Serializer.Deserialize(Reader)
+                                                                           xmlSerializer.Deserialize(Reader)
                                                                            Trace.WriteLine($"[#2500] {methodName} - Deserialize OK")
 
                                                                        Catch ex As Exception
