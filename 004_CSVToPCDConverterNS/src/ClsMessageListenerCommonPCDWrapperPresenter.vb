@@ -42,8 +42,6 @@ Public Class ClsMessageListenerCommonPCDWrapperPresenter
 				Dim workspaceViewModel = TryCast(mainWindow.DataContext, ViewModel_Workspace)
 				If workspaceViewModel IsNot Nothing Then workspaceViewModel._files.Add(m.PCDApplicationWrapperPresenter)
 
-				Stop
-
 			Catch ex As Exception
 				Call CustomMessageBox.Show(ex.Message, title, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
 			End Try
