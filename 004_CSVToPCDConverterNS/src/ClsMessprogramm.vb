@@ -224,6 +224,9 @@ Public Class ClsMessprogramm
                     ActiveMessprogammView.HasChange = False
                 End If
             End If
+            ' Lets progress reports already posted to the UI thread run first, so none of them
+            ' overwrites the ready text.
+            Await Task.Yield()
             StatusbarView.Hauptaktivität.Text = CSVFeaturesPresenter.Localize.Activity.Ready
 
 
