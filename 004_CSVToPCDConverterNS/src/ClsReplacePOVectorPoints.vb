@@ -198,11 +198,12 @@ Public Class ClsReplacePOVectorPoints
             ' 2) Because of Pre run nechanisem will be set IsWriteTip = false
             '    The following line of code with IsWriteTip = false is necessary for reciving the message box "Sorry, adding new commands to part program is not allowed..." in DoPreRunByMeasureVectorPointsFromRuningProgram event
             InfoProgressbar = New ClsStatusBarInfo
-            ' The setting is saved here and restored after all items are processed, so the
-            ' temporary False does not outlive this run.
+            ' The setting is saved here and restored at the end of the run, also when it is
+            ' cancelled or fails, so the temporary False does not outlive this run.
             Dim IsWriteTip As Boolean = CSVFeatures.CSVSettings.IsWriteTip
             CSVFeatures.CSVSettings.IsWriteTip = False          ' In KLPP will be set IsWriteTip = true
 
+            Try
             ' Try to connect to PCDMIS
             If WritePCDCommands.InitializePCD(i_PCD, i_Pp, i_Cmds, CSVFeaturesPresenter) = False Then
                 Throw New Exception("Can't access PC-DMIS")
@@ -217,6 +218,7 @@ Public Class ClsReplacePOVectorPoints
             Dim ListOfOprThatAreMeasuredAsFeatInAliLoop As New List(Of ViewModel_FeatureAndOperation)
             ' Progress of all alignmentfeatures
             Dim AlignmentFeaturesAllowedToMeasureWriteorAdjustList As New List(Of o321AlignmentFeature)
+            Try
             For Each item As ViewModel_FeatureAndOperation In MarkedFeatAndOprList
                 ' Cancellation is checked only at the start of each item. An item already being
                 ' written is finished before the cancellation takes effect.
@@ -229,6 +231,7 @@ Public Class ClsReplacePOVectorPoints
                 ' of five items shows 3 of 5. IndexOf returns the first match, so a duplicate
                 ' entry reports the earlier position.
                 Dim n As Integer = MarkedFeatAndOprList.IndexOf(item) + 1
+                InfoProgressbar = New ClsStatusBarInfo(MarkedFeatAndOprList.Count)
                 InfoProgressbar.Value = n
                 ' These flags are set before the operation filter below, so items skipped by
                 ' Continue For keep these values.
@@ -425,9 +428,11 @@ Public Class ClsReplacePOVectorPoints
                 item.IsMarkedForWriteIt = False
                 progress.Report(InfoProgressbar)
             Next
-            ' Removes the alignment that was saved temporarily before the loop, once every item
-            ' has been written.
+            Finally
+            ' Removes the alignment that was saved temporarily before the loop, also when the
+            ' run is cancelled or fails.
             If tmpCmd_0_0_0_2 IsNot Nothing Then tmpCmd_0_0_0_2.Remove()
+            End Try
             ' ****
             Dim AllImportantAlignmentFeatures As New List(Of String)
             If Cls321AL IsNot Nothing Then
@@ -494,6 +499,7 @@ Public Class ClsReplacePOVectorPoints
                 InfoProgressbar.PGBMaximum = AlignmentFeaturesList.Count
                 For Each item As String In AlignmentFeaturesList
                     Dim n As Integer = AlignmentFeaturesList.IndexOf(item) + 1
+                    InfoProgressbar = New ClsStatusBarInfo(AlignmentFeaturesList.Count)
                     InfoProgressbar.Value = n
                     InfoProgressbar.ProgressMessage = String.Format("{0} {1} {2}", n, s_localizationService.GetString("Activity_Of"), AlignmentFeaturesList.Count)
                     InfoProgressbar.Message = String.Format("{0} {1} ...", s_localizationService.GetString("Activity_SchreibeMerkmalFür"), item)
@@ -501,6 +507,7 @@ Public Class ClsReplacePOVectorPoints
                     SchreibeMerkmalRPSFeatureNachLabelDone(item)
                 Next
             End If
+            Finally
             ' The group is collapsed again only if it was collapsed before it was expanded.
             If CurrentGroup IsNot Nothing Then
                 ' Collapse Group, and if was collapsed before
@@ -508,6 +515,7 @@ Public Class ClsReplacePOVectorPoints
             End If
 
             CSVFeatures.CSVSettings.IsWriteTip = IsWriteTip
+            End Try
         End If
 
     End Sub

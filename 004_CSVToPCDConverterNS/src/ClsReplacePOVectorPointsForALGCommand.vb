@@ -99,15 +99,17 @@ Public Class ClsReplacePOVectorPointsForALGCommand
             .PGBMaximum = orderedAlignmentFeatAndOprList.Count
         }
 
-        ' The tip setting is switched off for the run and restored after the loop.
+        ' The tip setting is switched off for the run and restored when the run ends.
         Dim isWriteTip As Boolean = CSVFeaturesPresenter.CSVFeatures.CSVSettings.IsWriteTip
         CSVFeaturesPresenter.CSVFeatures.CSVSettings.IsWriteTip = False
 
+        Try
         ' initialise PCDLRN Programm
         If WritePCDCommands.InitializePCD(i_PCD, i_Pp, i_Cmds, CSVFeaturesPresenter) = False Then Throw New System.Exception("Can't access PC-DMIS")
 
         i_Cmd = i_Cmds.CurrentCommand
 
+        Try
         For Each VM_Feature As ViewModel_FeatureAndOperation In orderedAlignmentFeatAndOprList
             token.ThrowIfCancellationRequested()
             cnt = orderedAlignmentFeatAndOprList.IndexOf(VM_Feature) + 1
@@ -247,9 +249,9 @@ Public Class ClsReplacePOVectorPointsForALGCommand
                     VerifyIf.IsFeatureNebenRPSOrEinstellpunkt(cFeatureOriginal, i_Cmds)
                     cFeatureOriginal.AssignWrappedPOPointCommand(i_Cmd)
 
-                    ' A False result ends the run at this feature. Later features, the WKS
-                    ' removal, the group collapse and the IsWriteTip restore after the loop are
-                    ' all skipped.
+                    ' A False result ends the run at this feature. Later features and the label
+                    ' block after the loop are skipped; the WKS removal, the group collapse and
+                    ' the IsWriteTip restore still run.
                     If Not SchreibeCSVFeature.Schreibe_CSVFeature(VM_Feature, cFeatureOriginal, i_Cmd, True, statusInfo, progress) Then Exit Sub
 
                     i_Cmd.Application.Visible = False
@@ -302,11 +304,17 @@ Public Class ClsReplacePOVectorPointsForALGCommand
             ' 5".
             Dim index As Integer = orderedAlignmentFeatAndOprList.IndexOf(VM_Feature) + 1
             statusInfo.Value = index
-            progress.Report(statusInfo)
+            progress.Report(New Common.BasisKlassen.ClsStatusBarInfo With {
+                .Message = statusInfo.Message,
+                .Value = statusInfo.Value,
+                .PGBMaximum = statusInfo.PGBMaximum
+            })
         Next
 
+        Finally
         'remove WKS Alignment
         If vwks IsNot Nothing Then vwks.Remove()
+        End Try
 
         Dim ALG_Label_List As New List(Of String)
 
@@ -454,10 +462,12 @@ Public Class ClsReplacePOVectorPointsForALGCommand
             End If
         End If
 
+        Finally
         ' The group's collapsed state is restored only if this run expanded it.
         If pmgRPSHelper IsNot Nothing AndAlso pmgRPSHelper.WasGroupCollapsed Then pmgRPSHelper.CollapseGroup()
 
         CSVFeaturesPresenter.CSVFeatures.CSVSettings.IsWriteTip = isWriteTip
+        End Try
 
 
     End Sub
