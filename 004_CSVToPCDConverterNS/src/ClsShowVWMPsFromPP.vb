@@ -163,6 +163,7 @@ Public Class ClsShowVWMPsFromPP
             ' A cancel also lands here, shown with the localized message thrown by
             ' DoWorkAsync.
             CustomMessageBox.Show(ex.Message, ThisMethod, MessageBoxButton.OK, MessageBoxImage.Warning)
+            Return False
 
         Finally
             ' 9) Hier landen wir wieder im UI-Thread
@@ -316,7 +317,7 @@ Public Class ClsShowVWMPsFromPP
             Throw New OperationCanceledException(ViewModel.Services.MiscViewModelLocalization.GetString("Activity_OperationWasCancelled"))
         Catch ex As Exception
             CustomMessageBox.Show(ex.Message, ThisMethod, MessageBoxButton.OK, MessageBoxImage.Warning)
-            Return True
+            Return False
         End Try
     End Function
 
