@@ -150,7 +150,10 @@ Public Class ClsSingleWritePOVectorPointFromCommand
             CSVFeaturesPresenter.ViewOperations.MarkAllReferencedFeatureAndOperationViews()
 
             'Kontrolliert, ob eine RMEAS_PO Feature im Programm geschrieben ist.
-            If WritePCDCommands.Verify_ThatAllRMEASFeaturesAreAvailable(CSVFeaturesPresenter, CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder, i_Cmds, False, ClsWritePCDCommands.ENUM_RMEAS_WRITECASE.CSV_FILE) = False Then Exit Sub
+            If WritePCDCommands.Verify_ThatAllRMEASFeaturesAreAvailable(CSVFeaturesPresenter, CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder, i_Cmds, False, ClsWritePCDCommands.ENUM_RMEAS_WRITECASE.CSV_FILE) = False Then
+                If IsTurnOnVisibilityWhenFinished Then i_PCD.Visible = True
+                Exit Sub
+            End If
 
             StatusBarPresenter.ProgressBar.Maximum = 100
             StatusBarPresenter.ProgressBar.Value = 0
@@ -165,6 +168,8 @@ Public Class ClsSingleWritePOVectorPointFromCommand
 
                     Dim msg As New Common.BasisKlassen.Messages.SentMessagboxMessage(SReturn, Str_ProzedureName, MessageBoxButton.OK, MessageBoxImage.Error)
                     WeakReferenceMessenger.Default.Send(msg)
+                    StatusBarPresenter.ProgressBar.Visibility = Visibility.Hidden
+                    If IsTurnOnVisibilityWhenFinished Then i_PCD.Visible = True
                     Exit Sub
                 End If
             End If
@@ -298,6 +303,7 @@ Public Class ClsSingleWritePOVectorPointFromCommand
 
                     Anzahl += 1
                     ' The status text reads like "<activity> P1 ... 3 of 8".
+                    LocClsStatusBarInfo = New ClsStatusBarInfo
                     LocClsStatusBarInfo.Message = i_ActivityString & " " & ViewModel4Write.ID & " ... " & Anzahl & " of " & listViewModel_MerkmalToWrite.Count
                     LocClsStatusBarInfo.AnyKindOfObject = ViewModel4Write
 
@@ -434,6 +440,7 @@ Public Class ClsSingleWritePOVectorPointFromCommand
                                     ' The mid point uses the operation's own nominal point and
                                     ' vector and refers to the line and surface IDs found above.
                                     ' It is written after both references exist.
+                                    LocCSVFeature = CSVOPR.CSVFeature
                                     MittePoint_ID = Common.ProcessINSFile.ProcessINSFile.GiveMe.PO_PointIDBasedOnCompanyName(
                                         CSVFeaturesPresenter.VM_CSVSettings.Firma, CSVOPR.CSVFeature.CSVFeatureName, False)
                                     WriteFeaturesToPP.ClsSharedSchreibeFeature.CONST_MID_POINT(i_Cmd, MidPunktPoint, MidPunktVector, RefLine_ID, RefSurface_ID, MittePoint_ID, CSVOPR.ArmAssignment)
@@ -482,7 +489,7 @@ Public Class ClsSingleWritePOVectorPointFromCommand
                         End Select
 
                         WorkspacePresenter.IsWriteFromXYZCADLabelEnabled = True
-                        i_AsyncWorker.ReportProgress(0, ViewModel4Write)
+                        i_AsyncWorker.ReportProgress(CInt(Anzahl / listViewModel_MerkmalToWrite.Count * 100), ViewModel4Write)
 
                         ' Percent done is the running count over the list size. For example, 3 of
                         ' 8 gives 37.5, which CInt rounds to 38. The list cannot be empty here,
@@ -754,6 +761,7 @@ Public Class ClsSingleWritePOVectorPointFromCommand
                 If String.Equals(ActTipCmd.TipID, ActiveTipID) Then
                     'Just Add TipShankVektor. Remove the command
                     Cmd.Remove()
+                    Cmd = i_NextCmd
                 End If
 
                 i_Commands.InsertionPointAfter(Cmd)
@@ -976,6 +984,8 @@ Public Class ClsSingleWritePOVectorPointFromCommand
     Private Sub Write_ConstOffsetPoint(LocCSVFeature As ProcessINSFile.ClsCSVFeature, ByRef Cmd As Command, iIndex As Integer)
         Dim i_Commands As Commands
         Dim TipPpPo As ENUM_ARMASSIGNMENT
+        Dim NewPOVektorPointData As ClsPCDPointDataWrapper = New ClsPCDPointDataWrapper
+        Dim NewPOShankVektorData As ClsPCDPointDataWrapper = New ClsPCDPointDataWrapper
         Try
             i_Commands = Cmd.Parent
 
@@ -995,8 +1005,6 @@ Public Class ClsSingleWritePOVectorPointFromCommand
             End If
 
             'ActiveTipShankVector
-            Dim NewPOVektorPointData As ClsPCDPointDataWrapper = New ClsPCDPointDataWrapper
-            Dim NewPOShankVektorData As ClsPCDPointDataWrapper = New ClsPCDPointDataWrapper
 
             NewPOVektorPointData.XYZ(LocCSVFeature.X, LocCSVFeature.Y, LocCSVFeature.Z)
             NewPOShankVektorData.IJK(LocCSVFeature.I, LocCSVFeature.J, LocCSVFeature.K)
@@ -1082,11 +1090,11 @@ Public Class ClsSingleWritePOVectorPointFromCommand
                 ViewModel_Merkmal.ID_InVectorBestFit = Cmd.ID
             End If
 
-            NewPOVektorPointData.FinalReleasePointDataComObject()
-            NewPOShankVektorData.FinalReleasePointDataComObject()
-
         Catch ex As Exception
             CustomMessageBox.Show(ex.Message, "Module_WritePOVectorPoints - Write_ConstOffsetPoint()", MessageBoxButton.OK, MessageBoxImage.Warning)
+        Finally
+            NewPOVektorPointData.FinalReleasePointDataComObject()
+            NewPOShankVektorData.FinalReleasePointDataComObject()
         End Try
     End Sub
 #End Region
