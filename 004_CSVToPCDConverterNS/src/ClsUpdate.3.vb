@@ -153,6 +153,7 @@ Partial Public Class ClsUpdate
         Catch ex As Exception
             ' Errors are shown to the user and not rethrown, so the caller only sees the return
             ' value.
+            Add_DimensionAxis = False
             PresenterServices.DialogService.ShowError(ex.Message, strConstName)
         End Try
     End Function
