@@ -67,6 +67,7 @@ Partial Public Class ClsUpdate
                         End If
                     End If
                     If String.IsNullOrEmpty(VM_CSVFeature.T1) Then
+                        If PCDComment_Feature Is Nothing Then Continue For
                         PCDComment_Feature.SetLine(1, " ")
                     Else
                         If DimCmd.Comments.Count > 0 Then
@@ -402,7 +403,7 @@ Partial Public Class ClsUpdate
                 ' A corner point also refreshes the translation offset of the TELRILIN_PRE_PROBING_PT2
                 ' feature in the same operation, before its own.
                 If VM_CSVFeature.RoleName = "TELRILIN_CORNER_PT" Then
-                    Dim VMPreProbingPt2 As ClsVWFeature = VM_CSVFeature.VM_FeatOrOPR.VM_Operation.Find_VM_CSVFeature_ByRoleName("TELRILIN_PRE_PROBING_PT2").VWFeature
+                    Dim VMPreProbingPt2 As ClsVWFeature = VM_CSVFeature.VM_FeatOrOPR.VM_Operation.Find_VM_CSVFeature_ByRoleName("TELRILIN_PRE_PROBING_PT2")?.VWFeature
                     If VMPreProbingPt2 IsNot Nothing Then
                         Update_TransOffsetAlignment(VM_CSVFeature, VMPreProbingPt2)
                     End If
