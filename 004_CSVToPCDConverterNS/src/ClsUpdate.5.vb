@@ -146,7 +146,7 @@ Partial Public Class ClsUpdate
 
             Case 1
 
-              .PCDAutoFeatCmd.Thickness = VM_CSVFeature.Thick
+              If .PCDAutoFeatCmd IsNot Nothing Then .PCDAutoFeatCmd.Thickness = VM_CSVFeature.Thick
 
               .PCDFeatCmd.Parent.ReDraw()
 
@@ -512,6 +512,8 @@ Partial Public Class ClsUpdate
                       ' An empty trace value deletes the trace field command from the part
                       ' program.
                       ChangeManagerDimCmd.TraceFields.Item(0).Remove()
+
+                      ChangeManagerDimCmd.TraceFields = New Common.ProcessThePPCommands.ProcessThePPCommands.PCDCommandClass
 
                     Else
 
