@@ -28,6 +28,7 @@ Partial Public Class ClsUpdate
     Private Function Update_VAR1(ByRef VM_CSVFeature As ViewModel.ViewModel_CSVFeature, cmdFeature As PCDLRN.Command) As Boolean
         Dim UpdateOperationDone As Boolean = False
         Dim strMethodName As String = $"{ConstClassName} - {NameOf(Update_VAR1)}"
+        Dim wPCDPointData As Common.PCDWrapper.ClsPCDPointDataWrapper = Nothing
         Try
             Dim myVWFeature As Common.ProcessINSFile.ProcessINSFile.ClsVWFeature = VM_CSVFeature.VWFeature
             Dim myCM_VWFeatureInPCD As Common.ProcessINSFile.ProcessINSFile.ChangeManager_VWFeatureInPCD = myVWFeature.CM_VWFeatureInPCD
@@ -37,7 +38,7 @@ Partial Public Class ClsUpdate
 
             'Change the value VAR1 for PCD
             If VM_CSVFeature.IsChangeOn_VAR1 AndAlso Not String.IsNullOrWhiteSpace(VM_CSVFeature.Var1) AndAlso Not Nothing Is VM_CSVFeature.Var1 Then
-                Dim wPCDPointData As New Common.PCDWrapper.ClsPCDPointDataWrapper
+                wPCDPointData = New Common.PCDWrapper.ClsPCDPointDataWrapper
 
                 ' CDbl parses with the current culture. A non-numeric Var1 throws, so the
                 ' error dialog shows and the method returns False with IsChangeOn_VAR1 still
@@ -66,8 +67,12 @@ Partial Public Class ClsUpdate
                 With myVWFeature.WPCDFeatCmd
                     ' Leaving here returns False and leaves IsChangeOn_VAR1 set, so the change
                     ' stays pending for a later call.
-                    If .IsNothing Then Exit Function
+                    If .IsNothing Then
+                        wPCDPointData.FinalReleasePointDataComObject()
+                        Exit Function
+                    End If
                     If Not .PutData(wPCDPointData, PCDLRN.FDATA_TYPES.FDATA_DISTANCE, PCDLRN.FDATA_DATASET.FD_NOMINAL) Then
+                        Throw New InvalidOperationException($"{strMethodName}: the nominal size could not be written.")
                     End If
                 End With
 
@@ -75,6 +80,7 @@ Partial Public Class ClsUpdate
                 ' treats only DCC features this way.
                 If (myVWFeature.PCDCmd.IsDCCFeature OrElse ProcessINSFile.VerifyIf.IsLaserFeature(myVWFeature.PCDCmd)) Then
                     If Not myVWFeature.PCDFeatCmd.PutData(wPCDPointData, PCDLRN.FDATA_TYPES.FDATA_DISTANCE) Then
+                        Throw New InvalidOperationException($"{strMethodName}: the size could not be written.")
                     End If
                 ElseIf myVWFeature.PCDCmd.IsConstructedFeature Then
                     If myVWFeature.PCDCmd.Type = PCDLRN.OBTYPE.obCIRCLE Then
@@ -134,6 +140,7 @@ Partial Public Class ClsUpdate
         Catch ex As Exception
             ' Errors are shown to the user and not rethrown; the caller sees only the False
             ' result.
+            If wPCDPointData IsNot Nothing Then wPCDPointData.FinalReleasePointDataComObject()
             PresenterServices.DialogService.ShowError(ex.Message, strMethodName)
         End Try
         Return UpdateOperationDone
@@ -149,6 +156,7 @@ Partial Public Class ClsUpdate
 
         Dim strMethodName As String = $"{ConstClassName} - {NameOf(Update_VAR2)}"
         Dim bRetValue As Boolean = False
+        Dim wPCDPointData As Common.PCDWrapper.ClsPCDPointDataWrapper = Nothing
         Try
             Dim myVWFeature As Common.ProcessINSFile.ProcessINSFile.ClsVWFeature = VM_CSVFeature.VWFeature
             Dim myCM_VWFeatureInPCD As Common.ProcessINSFile.ProcessINSFile.ChangeManager_VWFeatureInPCD = myVWFeature.CM_VWFeatureInPCD
@@ -159,7 +167,7 @@ Partial Public Class ClsUpdate
 
             'Change the value VAR2 for PCD
             If VM_CSVFeature.IsChangeOn_VAR2 AndAlso Not String.IsNullOrWhiteSpace(VM_CSVFeature.Var2) AndAlso Not Nothing Is VM_CSVFeature.Var2 Then
-                Dim wPCDPointData As New Common.PCDWrapper.ClsPCDPointDataWrapper
+                wPCDPointData = New Common.PCDWrapper.ClsPCDPointDataWrapper
                 ' Var2 is parsed three times with the current culture. A non-numeric value
                 ' throws before anything is written to PCD.
                 wPCDPointData.XYZ(CDbl(VM_CSVFeature.Var2), CDbl(VM_CSVFeature.Var2), CDbl(VM_CSVFeature.Var2))
@@ -168,8 +176,12 @@ Partial Public Class ClsUpdate
                 With myVWFeature.WPCDFeatCmd
                     ' Returns False and keeps IsChangeOn_VAR2 set, so the change stays
                     ' pending.
-                    If .IsNothing Then Exit Function
+                    If .IsNothing Then
+                        wPCDPointData.FinalReleasePointDataComObject()
+                        Exit Function
+                    End If
                     If Not .PutData(wPCDPointData, PCDLRN.FDATA_TYPES.FDATA_LENGTH, PCDLRN.FDATA_DATASET.FD_NOMINAL) Then
+                        Throw New InvalidOperationException($"{strMethodName}: the nominal length could not be written.")
                     End If
                 End With
 
@@ -233,6 +245,7 @@ Partial Public Class ClsUpdate
                 bRetValue = True
             End If
         Catch ex As Exception
+            If wPCDPointData IsNot Nothing Then wPCDPointData.FinalReleasePointDataComObject()
             PresenterServices.DialogService.ShowError(ex.Message, strMethodName)
         End Try
         Return bRetValue
