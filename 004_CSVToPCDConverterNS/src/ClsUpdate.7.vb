@@ -204,9 +204,9 @@ Partial Public Class ClsUpdate
                 ' tolerances, and the old command is removed last.
                 For Each Change_LocationDimension In VM_CSVFeature.VWFeature.ChangeManagerLocationDimensionCommands
 
-                    If VM_CSVFeature.VWFeature.ChangeManagerLocationDimensionCommand IsNot Nothing AndAlso
-                    VM_CSVFeature.VWFeature.ChangeManagerLocationDimensionCommand.DIMENSION_T_LOCATION IsNot Nothing AndAlso
-                    VM_CSVFeature.VWFeature.ChangeManagerLocationDimensionCommand.DIMENSION_RT_LOCATION Is Nothing AndAlso
+                    If Change_LocationDimension IsNot Nothing AndAlso
+                    Change_LocationDimension.DIMENSION_T_LOCATION IsNot Nothing AndAlso
+                    Change_LocationDimension.DIMENSION_RT_LOCATION Is Nothing AndAlso
                     Not Change_LocationDimension.DIMENSION_START_LOCATION.ID.StartsWith("ESP") Then
 
                         If ClsVerify.IsPCDCommandInActivePP(Change_LocationDimension.DIMENSION_START_LOCATION, i_VM_CSVFeatures.VM_PCD.PCD.ActivePartProgram) Then
