@@ -106,6 +106,7 @@ Partial Public Class ClsUpdate
             Call Schreibe_RMEASAusrichtung(Aligncmd.START_ALIGN, RMEASCSVFeature, VM_CSVFeature.CSVFeature, Aligncmd)
 
             CType(Aligncmd(0), Command).ReDraw()
+            OK = True
 
         Catch ex As Exception
             ShowError(ex.Message, func)
@@ -140,7 +141,7 @@ Partial Public Class ClsUpdate
             Dim Idx As Integer = ChangeManager_PPCmds.IndexOf(END_ALIGN_CMD)
             Dim NextCMD As Command = ChangeManager_PPCmds.Item(Idx + 1)
 
-            If ChangeManager_RotateOffsetAlignCmds IsNot Nothing Then
+            If ChangeManager_RotateOffsetAlignCmds IsNot Nothing AndAlso ChangeManager_RotateOffsetAlignCmds.Count > 0 Then
                 Dim FirstAlignCmd As ChangeManager_RotateOffset_AlignCmd = ChangeManager_RotateOffsetAlignCmds.Item(0)
 
                 Dim LastAlignCmd As ChangeManager_RotateOffset_AlignCmd = ChangeManager_RotateOffsetAlignCmds.Item(ChangeManager_RotateOffsetAlignCmds.Count - 1)
@@ -319,11 +320,14 @@ Partial Public Class ClsUpdate
             i_Update_Offset.Y = 0
             i_Update_Offset.Z = 0
 
-            ' Only PLUSZ and PLUSX set a direction here. The other axis types keep the vector
-            ' as constructed.
+            ' Each axis type sets its direction here.
             Select Case CSVLevelAxisType
                 Case ENUM_AXIS_TYPE.PLUSZ : Moving_Level_IJK_Vektor.IJK(0, 0, 1)
                 Case ENUM_AXIS_TYPE.PLUSX : Moving_Level_IJK_Vektor.IJK(1, 0, 0)
+                Case ENUM_AXIS_TYPE.PLUSY : Moving_Level_IJK_Vektor.IJK(0, 1, 0)
+                Case ENUM_AXIS_TYPE.MINUSZ : Moving_Level_IJK_Vektor.IJK(0, 0, -1)
+                Case ENUM_AXIS_TYPE.MINUSX : Moving_Level_IJK_Vektor.IJK(-1, 0, 0)
+                Case ENUM_AXIS_TYPE.MINUSY : Moving_Level_IJK_Vektor.IJK(0, -1, 0)
             End Select
 
             ' A flip points the offset against the level axis, scaled by Thick, e.g. PLUSX
@@ -331,6 +335,7 @@ Partial Public Class ClsUpdate
             If VM_CSVFeature.CSVFeature.IsMarkedForFlipVector Then
                 i_Update_Offset = (-Moving_Level_IJK_Vektor * VM_CSVFeature.Thick).ToPCDPointData
             End If
+            cmd.FeatureCommand.PutData(i_Update_Offset, ENUM_FDATA_TYPES.X_COORDINATE, ENUM_FDATA_DATASETS.DATASETCONSTRUCT, ENUM_FDATA_COORDSYS.WORKPART)
 
             ' The pierce point, when present, is recomputed with the same direction flag
             ' before cmd is evaluated.
