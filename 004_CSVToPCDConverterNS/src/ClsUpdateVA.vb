@@ -174,7 +174,6 @@ Public Class ClsUpdateVA
                                 ExistingDimensionCommand =
                                     PositionCursor_AboveExistingDistanceDimensionCommand(ExistingDimCmdExceptXY)
                             End If
-                            Schreibe_KommentarzeilenFürCSVFeature(ExistingDimensionCommand, VM_CSVFeat.CSVFeature, Nothing)
                             Schreibe_ActiveWorkplane(ExistingDimensionCommand, PCDLRN.ENUM_AXIS_TYPE.ACTIVE_X_AXIS,
                                                      VM_CSVFeat.CSVFeature.ArmAssignment)
                             Schreibe_KommentarzeilenFürCSVFeature(ExistingDimensionCommand, VM_CSVFeat.CSVFeature, Nothing)
@@ -687,18 +686,18 @@ Public Class ClsUpdateVA
                             ClsWriteFeaturesToPP.Schreibe_AbstandIXVIVAN(ExistingDimensionCommand, "DA_", ExistingDimensionCommand.ID,
                                                                      FeatID2, VM_CSVFeat.CSVFeature,
                                                                      "3D", "NONE")
+
+
+                            Dim VWCommand As New ChangeManager_DistanceDimensionCommand(ExistingDimensionCommand,
+                                                                                        PPCommands,
+                                                                                        ENUM_WORKPLANE.
+                                                                                            YZ_WORKPLANE)
+                            VWFeature.ChangeManagerDistanceDimensions.DistanceDA = VWCommand
                         End If
-
-
-                        Dim VWCommand As New ChangeManager_DistanceDimensionCommand(ExistingDimensionCommand,
-                                                                                    PPCommands,
-                                                                                    ENUM_WORKPLANE.
-                                                                                        YZ_WORKPLANE)
-                        VWFeature.ChangeManagerDistanceDimensions.DistanceDA = VWCommand
                     End If
-                ElseIf (.Distance3D IsNot Nothing) Then
+                ElseIf (.DistanceDA IsNot Nothing) Then
                     ExistingDimensionCommand =
-                        PPCommands.FindByUniqueID(.Distance3D.Uid.Hi, .Distance3D.Uid.Lo)
+                        PPCommands.FindByUniqueID(.DistanceDA.Uid.Hi, .DistanceDA.Uid.Lo)
                     PPCommands.InsertionPointAfter(ExistingDimensionCommand)
                 End If
 
@@ -710,6 +709,7 @@ Public Class ClsUpdateVA
                 FeatureAndOperation.Update_MissingFeatureCommentsForIXVIVAN(VM_CSVFeat)
                 ' ==============================================================================================
 
+                ChangeManagerCompare = VM_FeatOrOPR.VM_CSVFeatures.ChangeManagerCompare
                 ChangeManagerCompare.Compare_VA_Feature(VM_FeatOrOPR, LocVWFeatures)
 
                 ' A feature that the compare reports as unchanged is taken off the write list.
