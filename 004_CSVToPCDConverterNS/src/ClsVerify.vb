@@ -138,6 +138,7 @@ Public Class ClsVerify
             Dim sPOVektorpunkt As String = Common.PCDWrapper.SharedClasses.ClsGiveMe.PO_PointIDBasedOnCompanyName(CSVFeaturesPresenter.VM_CSVSettings.Firma, FeatureAndOprPresenter.ID, False)
             Dim sPOVektorpunkt_N As String = FeatureAndOprPresenter.ID & "_PO_N"
             Dim IsPOVektorpunktAlreadyPresent As Boolean = False
+            Dim IsPresentWithoutWrapper As Boolean = False
             Dim WrappedCmd As ClsCommandWrapper
 
             Select Case CSVFeaturesPresenter.VM_CSVSettings.Firma
@@ -171,6 +172,7 @@ Public Class ClsVerify
                                         End If
                                     End If
                                 End If
+                                IsPresentWithoutWrapper = FeatureAndOprPresenter.IsAlreadyPresentInPP
 
                         End Select
                     End If
@@ -296,6 +298,7 @@ Public Class ClsVerify
             If WrappedCmd Is Nothing AndAlso FeatureAndOprPresenter.UidPCDCmd Is Nothing = False Then
                 If Cmds.FindByUniqueID(FeatureAndOprPresenter.UidPCDCmd.Hi, FeatureAndOprPresenter.UidPCDCmd.Lo) Is Nothing = False Then
                     FeatureAndOprPresenter.IsAlreadyPresentInPP = True
+                    IsPresentWithoutWrapper = True
                 End If
             End If
 
@@ -455,7 +458,9 @@ Public Class ClsVerify
             LastOperationTiming.Step6b_FindIsFlippedLabel = swInner.ElapsedMilliseconds
 
             If WrappedCmd Is Nothing Then
-                FeatureAndOprPresenter.IsAlreadyPresentInPP = False
+                If IsPresentWithoutWrapper = False Then
+                    FeatureAndOprPresenter.IsAlreadyPresentInPP = False
+                End If
                 FeatureAndOprPresenter.IsVectorPointAlreadyPresentInPP = False
             End If
 
@@ -1267,10 +1272,10 @@ Public Class ClsVerify
 
                         Dim strFound As String
 
-                        ' SingleOrDefault throws when the ID occurs more than once in the
-                        ' referenced-features list. The outer Catch then shows a message and ends
-                        ' the whole analysis. String.Equals here is ordinal and case-sensitive.
-                        strFound = (From value In AlignmentFeaturesFromMR.FeaturesReferencedInSymmetryPointsInMainAlignmentLoopList Where String.Equals(value, cmdPunktCmd.ID)).SingleOrDefault
+                        ' FirstOrDefault takes the first match when the ID occurs more than once
+                        ' in the referenced-features list. String.Equals here is ordinal and
+                        ' case-sensitive.
+                        strFound = (From value In AlignmentFeaturesFromMR.FeaturesReferencedInSymmetryPointsInMainAlignmentLoopList Where String.Equals(value, cmdPunktCmd.ID)).FirstOrDefault
                         If strFound Is Nothing = False Then
                             ESPUId.IsPunktZurBerechnungDerSymmetrie = True
                         End If
@@ -1301,7 +1306,9 @@ Public Class ClsVerify
                                             If intValue < 50 OrElse (intValue > 100 AndAlso intValue < 150) Then
                                                 ESPUId.IsPunktZurBerechnungDerSymmetrie = True
                                             Else
-                                                Debugger.Break()
+                                                If Debugger.IsAttached Then
+                                                    Debugger.Break()
+                                                End If
                                             End If
                                         End If
                                     End If
@@ -1680,9 +1687,10 @@ Public Class ClsVerify
                                 cmdDIstance = PositionCursor.BasedOnSettings(cmds, settings, PositionCursor.ENUM_FOR.Dimension)
 
                             Else
-                                ' Non-VA items compare the feature cursor against the dimension
-                                ' cursor taken above.
-                                cmdDIstance = PositionCursor.BasedOnSettings(cmds, settings, PositionCursor.ENUM_FOR.Feature)
+                                ' Non-VA items use the feature cursor as anchor and compare the
+                                ' dimension cursor taken above against it.
+                                AnchorIndex = cmds.IndexOf(PositionCursor.BasedOnSettings(cmds, settings, PositionCursor.ENUM_FOR.Feature))
+                                cmdDIstance = CommandAtCursor
                             End If
 
                             ' An exception here reaches the outer Catch, which shows a message and
