@@ -459,7 +459,7 @@ Public Class ClsVerifyAll
             Dim result As TaskDialogInterop.TaskDialogResult = TaskDialogInterop.TaskDialog.Show(opt)
             Select Case result.CommandButtonResult
                 Case 0
-                    VM_CSVFeatures.IsWriteRMEASFeatures = False
+                    VM_CSVFeatures.IsWriteRMEASFeatures = True
                 Case 1
                     VM_CSVFeatures.IsWriteRMEASFeatures = False
 
