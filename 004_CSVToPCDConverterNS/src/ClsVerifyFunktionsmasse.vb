@@ -119,9 +119,6 @@ Friend Class ClsVerifyFunktionsmasse
 
                             Dim dimCommand As PCDLRN.DimensionCmd = command.DimensionCommand
 
-                            Dim temp_Messpunkt As New Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature
-                            Messpunkt = New ViewModel_CSVFeature(temp_Messpunkt)
-
                             Dim vm_Messpunkt_1 As ViewModel_CSVFeature = CSVFeaturesPresenter.VM_Funktionsmasse.Find_MesspunktByID(dimCommand.Feat1)
                             Dim vm_Messpunkt_2 As ViewModel_CSVFeature = CSVFeaturesPresenter.VM_Funktionsmasse.Find_MesspunktByID(dimCommand.Feat2)
 
@@ -144,20 +141,17 @@ Friend Class ClsVerifyFunktionsmasse
 
                             Dim featureNameCommand As PCDLRN.FeatureNameCmd = command.FeatureCommand
 
-                            Dim temp_Messpunkt As New Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature
-                            Messpunkt = New ViewModel_CSVFeature(temp_Messpunkt)
-
                             Dim cmdText As String = command.GetText(PCDLRN.ENUM_FIELD_TYPES.REF_ID, 1)
 
                             Dim cmdendText As String = command.GetText(PCDLRN.ENUM_FIELD_TYPES.REF_ID, 2)
 
                             Dim vm_Messpunkt As ViewModel_CSVFeature = CSVFeaturesPresenter.VM_Funktionsmasse.Find_MesspunktByID(cmdText)
-                            Dim vm_Messpunkt_Neu As ViewModel_CSVFeature = CSVFeaturesPresenter.VM_Funktionsmasse.Find_MesspunktByID(cmdText)
+                            Dim vm_Messpunkt_Neu As ViewModel_CSVFeature = CSVFeaturesPresenter.VM_Funktionsmasse.Find_MesspunktByID(cmdendText)
 
                             If vm_Messpunkt Is Nothing AndAlso vm_Messpunkt_Neu IsNot Nothing Then
                                 Messpunkt.ID = cmdText
                             ElseIf vm_Messpunkt_Neu Is Nothing AndAlso vm_Messpunkt IsNot Nothing Then
-                                Messpunkt.ID = cmdText
+                                Messpunkt.ID = cmdendText
                             End If
 
                         End If
@@ -220,7 +214,8 @@ Friend Class ClsVerifyFunktionsmasse
 
         Catch ex As Exception
 
-            CustomMessageBox.Show(ex.Message, $"{ConstClassName} - Verify_SingleFunktionsmass() {Item.ID}", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            Dim caption As String = $"{ConstClassName} - Verify_SingleFunktionsmass() {Item.ID}"
+            Application.Current.Dispatcher.Invoke(Sub() CustomMessageBox.Show(ex.Message, caption, MessageBoxButton.OK, MessageBoxImage.Exclamation))
 
         End Try
 
