@@ -171,7 +171,7 @@ Friend Class ClsVerifySelectedFunktionsmasse
 
             If FunktionsmassPresenter IsNot Nothing Then strAddInfo &= vbNewLine & "Funktionsmass ID : " & FunktionsmassPresenter.ID
 
-            CustomMessageBox.Show($"{ex.Message}{strAddInfo}", strTaskName, MessageBoxButton.OK, MessageBoxImage.Warning)
+            Throw New Exception($"{ex.Message}{strAddInfo}", ex)
 
         End Try
 
@@ -183,8 +183,8 @@ Friend Class ClsVerifySelectedFunktionsmasse
 
         Try
 
-            ' Exceptions thrown in DoWork are caught and shown there, so e.Error stays Nothing
-            ' for them and the Else branch still sets the status to Ready.
+            ' Exceptions thrown in DoWork are passed on with the dimension ID in e.Error and
+            ' shown here on the UI thread, so the status is not set to Ready for them.
             If e.Error IsNot Nothing Then
                 CustomMessageBox.Show(e.Error.Message)
             ElseIf e.Cancelled Then
