@@ -1304,7 +1304,7 @@ Friend Class ClsWriteFunktionsmasse
             ' then stores it as the measured value of generic feature <ID>_01, with the mean as
             ' its theoretical value. These names never start with a digit, so no "F_" prefix is
             ' added.
-            Schreibe_GenericFeature_Funktionsmass(item, sModeMINMAX & "_" & item.ID, mid.ToString)
+            Schreibe_GenericFeature_Funktionsmass(item, sModeMINMAX & "_" & item.ID, mid.ToString(System.Globalization.CultureInfo.InvariantCulture))
 
             ' Create Dimension 3D - 3MASS for FuMass
             '---------------------------------------
