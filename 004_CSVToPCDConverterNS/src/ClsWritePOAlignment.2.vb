@@ -353,6 +353,8 @@ Partial Public Class ClsWritePOAlignment
             cmd.Marked = True
             cmd.ReDraw()
 
+            retval = True
+
         Catch ex As Exception
             s_dialogService.ShowError(ex.Message, "Module_WritePOAlignment - Write_VectorBestfitAlignmentCommand()")
         End Try
