@@ -277,6 +277,7 @@ Partial Public Class ClsWritePOAlignment
             cmd.Marked = True
             cmd.ReDraw()
 
+            Write_VectorBestfitAlignmentCommandEx = True
         Catch ex As Exception
             ' On failure, the commands already written stay in the program and the function
             ' returns False.
@@ -379,6 +380,7 @@ Partial Public Class ClsWritePOAlignment
 
             ' Leaves the insertion point after the last written command for the caller.
             Cmds.InsertionPointAfter(cmd)
+            SchreibePOPunkte = True
         Catch ex As Exception
             s_dialogService.ShowError(ex.Message, ConstSubName)
         End Try
@@ -439,6 +441,7 @@ Partial Public Class ClsWritePOAlignment
                     Tip = Cmd.ActiveTipCommand.TipID
                 End If
 
+                Dim PrevUid As ClsUID = uid
                 Cmd = Cmds.Add(OBTYPE.OBTYPE_ActiveTipCmnd, True)
                 ' The vector point is placed behind this tip command.
                 uid = New ClsUID(Cmd)
@@ -449,6 +452,7 @@ Partial Public Class ClsWritePOAlignment
                 ' The new tip command is removed when it only repeats the tip already active.
                 If String.Equals(ActiveTipCmd.TipID, Tip) Then
                     Cmd.Remove()
+                    uid = PrevUid
                 End If
             End If
 
