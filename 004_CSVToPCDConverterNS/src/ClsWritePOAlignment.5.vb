@@ -285,7 +285,7 @@ Partial Public Class ClsWritePOAlignment
                         False, ENUM_INSERT_COMMAND_AT.NOT_DEFINED, Aln_Checks, True
                     )
                         WritePOVectorPoints.Write_ThePOVectorPointsInAlignment(
-                        CSVFeaturesPresenter, POXGroups,
+                        CSVFeaturesPresenter, POZGroups,
                         False, ENUM_INSERT_COMMAND_AT.NOT_DEFINED, Aln_Checks, True
                     )
 
