@@ -22,7 +22,7 @@ Partial Public Class ClsWritePOAlignment
     ''' <summary>
     ''' Writes the alignment block behind the current command. In insertion order it holds: an
     ''' optional WKS_LOOP_CNT reset, WKS_ALIGNMENT_S, a CHK_HRPS_CHG reset, the hole block,
-    ''' WKS_START, the main X/Y/Z block, WKS_HRPS_CHK with its condition, WKS_ALIGNMENT_E,
+    ''' WKS_START, the main X/Y/Z block, WKS_HRPS_CHK with its condition, a jump to WKS_ALIGNMENT_S,
     ''' WKS_ALLDONE, the Neben RPS block, WKS_ERROR and the error comment.
     ''' </summary>
     Private Async Function PerformAlignmentWriteOperations_OldPathAsync(ByVal progress As IProgress(Of ClsStatusBarInfo), ByVal cancellationToken As CancellationToken) As Task
@@ -215,7 +215,7 @@ Partial Public Class ClsWritePOAlignment
         End With
         With cmd.FlowControlCommand
             ' Label names are matched as plain text. WKS_ALIGNMENT_S, WKS_START, WKS_HRPS_CHK,
-            ' WKS_ALIGNMENT_E, WKS_ALLDONE and WKS_ERROR must keep this exact spelling
+            ' WKS_ALLDONE and WKS_ERROR must keep this exact spelling
             ' wherever they are referenced.
             .Label = "WKS_ALIGNMENT_S"
         End With
@@ -301,7 +301,7 @@ Partial Public Class ClsWritePOAlignment
             cmd = .Add(CType(73, OBTYPE), True)
         End With
         With cmd.FlowControlCommand
-            .Label = "WKS_ALIGNMENT_E"
+            .Label = "WKS_ALIGNMENT_S"
         End With
         cmd.Marked = True
         cmd.ReDraw()
