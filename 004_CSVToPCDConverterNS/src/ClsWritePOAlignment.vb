@@ -313,6 +313,8 @@ Partial Public Class ClsWritePOAlignment
             'Flag zurücksetzen
             Me.i_VM_AlignmentFeatures.IsPresentPartially = True
 
+            blnRetVal = True
+
         Catch ex As Exception
             s_dialogService.ShowError(ex.Message, ConstProcName)
         End Try
@@ -538,6 +540,8 @@ Partial Public Class ClsWritePOAlignment
             ' Saves the alignment with ID WKS to the external file WKS.ALN.
             aCmd.ExternalFileID = "WKS.ALN"
             aCmd.ExternalID = "WKS"
+
+            blnRetVal = True
 
         Catch ex As Exception
             s_dialogService.ShowError(ex.Message, "Module_WritePOAlignment - Write_RPSAlignmentCommand()")
