@@ -319,6 +319,7 @@ Public Class ClsWritePOAlignmentFromCSVFile
                 If Cmd.IsActiveTip Then
                     ActiveTipID = Cmd.ActiveTipCommand.TipID
                 End If
+                Dim Prev_UID As ClsUID = Cmd_UID
                 Cmd = Cmds.Add(PCDLRN.OBTYPE.OBTYPE_ACTIVETIP, True)
                 Cmd_UID = (New ClsUID(Cmd))
                 Dim ActiveTip = Cmd.ActiveTipCommand
@@ -329,7 +330,10 @@ Public Class ClsWritePOAlignmentFromCSVFile
 
                 ' A new tip command with the same tip ID as Cmd's tip is removed again, so
                 ' consecutive points do not repeat an identical tip.
-                If String.Equals(ActiveTip.TipID, ActiveTipID) Then Cmd.Remove()
+                If String.Equals(ActiveTip.TipID, ActiveTipID) Then
+                    Cmd.Remove()
+                    Cmd_UID = Prev_UID
+                End If
 
             End If
 
@@ -1387,7 +1391,6 @@ Public Class ClsWritePOAlignmentFromCSVFile
                     ALGCommandView = New ViewModel.ClsALGCommandPresenter(i_VM_CSVFeatures.ALGCommandsView, i_VM_AlignmentFeatures)
 
                     i_EinstellpunkteSchreiben = ENUM_EINSTELLPUNKTE_SCHREIBEN.Neue_Ausrichtung_In_PP
-                    Stop
                 Else
                     ALGCommandView = i_VM_CSVFeatures.ALGCommandsView.SelectedItem
                 End If
