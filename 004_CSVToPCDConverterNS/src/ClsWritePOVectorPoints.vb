@@ -133,9 +133,9 @@ Public Class ClsWritePOVectorPoints
             i_VM_StatusBar = i_VM_MainWindow.VM_StatusBar
             i_ICSVFeatures = _ICSVFeatures
             i_IsNebenRPS = IsNebenRPS
-            ' This is only ever set here, never cleared. A call without IsNebenRPS keeps whatever
-            ' mode an earlier call left behind.
-            If IsNebenRPS Then EINSTELLPUNKTESCHREIBEN = ENUM_EINSTELLPUNKTE_SCHREIBEN.NUR_EINSTELLPUNKTE
+            ' A call with IsNebenRPS writes Einstellpunkte only. A call without it returns to the
+            ' unset mode.
+            If IsNebenRPS Then EINSTELLPUNKTESCHREIBEN = ENUM_EINSTELLPUNKTE_SCHREIBEN.NUR_EINSTELLPUNKTE Else EINSTELLPUNKTESCHREIBEN = CType(-1, ENUM_EINSTELLPUNKTE_SCHREIBEN)
             i_VM_AlignmentFeatures = i_VM_CSVFeatures.VM_FeaturesAndOperationsInExecutionOrder.VM_AlignmentFeatures
             i_IsInsertAtLabel = IsInsertAtLabel
 
@@ -288,11 +288,15 @@ Public Class ClsWritePOVectorPoints
 
                 ' If the anchor is itself a tip command with the same TipID, the new tip command
                 ' is removed again. This way no redundant tip change stays in the program.
+                Dim AnchorCmd As PCDLRN.Command = Cmd
                 Cmd = Cmds.Add(OBTYPE.ACTIVE_TIP, True)
                 Dim tip = Cmd.ActiveTipCommand
                 tip.SetShankVector(LocTipShankVector.I, LocTipShankVector.J, LocTipShankVector.K)
                 Sub_AssignArm(Cmd, ARMASSIGNMENT)
-                If tip.TipID = TipName Then Cmd.Remove()
+                If tip.TipID = TipName Then
+                    Cmd.Remove()
+                    Cmd = AnchorCmd
+                End If
             End If
 
             ' Example for feature "L12": the point is named "L12_PO", or "L12_PO_N" for a Neben
@@ -339,6 +343,8 @@ Public Class ClsWritePOVectorPoints
 
         Dim Cmds As PCDLRN.Commands
         Dim ARMASSIGNMENT As ENUM_ARMASSIGNMENT
+        Dim PointData As ClsPCDPointDataWrapper = Nothing
+        Dim VectorData As ClsPCDPointDataWrapper = Nothing
 
         Try
 
@@ -355,8 +361,8 @@ Public Class ClsWritePOVectorPoints
                     LocCSVFeature.ArmAssignment = ARMASSIGNMENT
                 End If
             End If
-            Dim PointData As New ClsPCDPointDataWrapper()
-            Dim VectorData As New ClsPCDPointDataWrapper()
+            PointData = New ClsPCDPointDataWrapper()
+            VectorData = New ClsPCDPointDataWrapper()
             PointData.XYZ(LocCSVFeature.X, LocCSVFeature.Y, LocCSVFeature.Z)
 
             VectorData.IJK(LocCSVFeature.I, LocCSVFeature.J, LocCSVFeature.K)
@@ -410,9 +416,16 @@ Public Class ClsWritePOVectorPoints
             Cmd = Cmds.Add(OBTYPE.FEATURE_BY_POINT_AND_VECTOR, True)
             Sub_AssignArm(Cmd, ARMASSIGNMENT)
             ' Example: "L12" plus suffix "_X3" gives the ID "L12_X3". The feature references the
-            ' point "L12_PO", which must already be in the program.
+            ' written PO point, such as "L12_PO", which must already be in the program.
             Cmd.ID = $"{LocCSVFeature.CSVFeatureName}{FeatureName}"
-            Cmd.PutText($"{LocCSVFeature.CSVFeatureName}_PO", ENUM_FIELD_TYPES.REF_ID, 1)
+            Dim RefPointID As String = $"{LocCSVFeature.CSVFeatureName}_PO"
+            If i_IsNebenRPS Then RefPointID = RefPointID & "_N"
+            Select Case LocCSVFeature.CSVSettings.Firma
+                Case ENUM_COMPANIES.Mercedes,
+                     ENUM_COMPANIES.BMWFupa
+                    RefPointID = $"_{LocCSVFeature.CSVFeatureName}"
+            End Select
+            Cmd.PutText(RefPointID, ENUM_FIELD_TYPES.REF_ID, 1)
             Dim CmdFeat As PCDLRN.FeatCmd = Cmd.FeatureCommand
             ' Theoretical point and vector are entered in part coordinates of whichever alignment
             ' is current at the insertion point.
@@ -426,11 +439,12 @@ Public Class ClsWritePOVectorPoints
             If Not FeatOrOperation Is Nothing Then
                 FeatOrOperation.ID_InVectorBestFit = Cmd.ID
             End If
-            PointData.FinalReleasePointDataComObject()
-            VectorData.FinalReleasePointDataComObject()
 
         Catch ex As Exception
             Call CustomMessageBox.Show(ex.Message, $"Module_WritePOVectorPoints - {NameOf(Write_ConstOffsetPoint)}()", MessageBoxButton.OK, MessageBoxImage.Warning)
+        Finally
+            If Not PointData Is Nothing Then PointData.FinalReleasePointDataComObject()
+            If Not VectorData Is Nothing Then VectorData.FinalReleasePointDataComObject()
         End Try
 
     End Sub
@@ -505,6 +519,7 @@ Public Class ClsWritePOVectorPoints
             If Not WritePCDCommands.InitializePCD(i_PCD, i_Pp, i_Cmds, CSVFeaturesPresenter) Then Exit Sub
 
             i_VM_CSVFeatures = CSVFeaturesPresenter
+            i_Firma = CSVFeaturesPresenter.VM_CSVSettings.Firma
             i_VM_MainWindow = CSVFeaturesPresenter.VM_MainWindow
             i_VM_StatusBar = i_VM_MainWindow.VM_StatusBar
 
@@ -574,6 +589,8 @@ Public Class ClsWritePOVectorPoints
             i_VM_StatusBar = i_VM_MainWindow.VM_StatusBar
             i_FeaturesAndOperationsToBeWrittenView = FeaturesAndOperationsInExecutionOrderView
             i_IsNebenRPS = IsNebenRPS
+            ' A mode left by an earlier Einstellpunkt-only call is cleared.
+            EINSTELLPUNKTESCHREIBEN = CType(-1, ENUM_EINSTELLPUNKTE_SCHREIBEN)
             i_VM_AlignmentFeatures = i_VM_CSVFeatures.VM_FeaturesAndOperationsInExecutionOrder.VM_AlignmentFeatures
             i_IsInsertAtLabel = IsInsertAtLabel
 
@@ -806,6 +823,11 @@ Public Class ClsWritePOVectorPoints
                             If Not i_Cmds.Item(PO_PointID) Is Nothing OrElse
                                Not i_Cmds.Item(PO_Einstellpunkt_PointID) Is Nothing Then
                                 vm_FeatureOperation.IsMarkedForWriteIt = False
+                                If CSVFeature.IsMarkedForFlipVector Then
+                                    CSVFeature.I = CSVFeature.IUnflipped
+                                    CSVFeature.J = CSVFeature.JUnflipped
+                                    CSVFeature.K = CSVFeature.KUnflipped
+                                End If
                             Else
                                 ' The listed companies take the insertion label from the Lanromex
                                 ' settings. All others take it from the TELRILIN label. With
@@ -988,6 +1010,7 @@ Public Class ClsWritePOVectorPoints
                                             ' The wrapper keeps the constructed midpoint as the PO
                                             ' point of the operation.
                                             vm_FeatureOperation.POPunktWrapped = New ClsCommandWrapper(i_Cmd)
+                                            CSVFeature = CSV_OPR.CSVFeature
                                         Case Else
                                             CSVFeature.Operation = ENUM_OPERATION.WriteCSVFeaturesToPartProgram
                                             i_Cmd = Me.SchreibeTasterUndPOVektorPunkt(CSVFeature, TipShankVector, i_Cmd, i_IsNebenRPS)
@@ -1012,13 +1035,13 @@ Public Class ClsWritePOVectorPoints
                                 ' AssignArm is only filled in the plain-feature branch. For
                                 ' operations it stays empty, so this block always runs for them.
                                 ' Features with the "TELRILIN_ZZ" strategy get no point and no state
-                                ' update at all.
+                                ' update, only their vector is restored.
+                                If CSVFeature.IsMarkedForFlipVector Then
+                                    CSVFeature.I = CSVFeature.IUnflipped
+                                    CSVFeature.J = CSVFeature.JUnflipped
+                                    CSVFeature.K = CSVFeature.KUnflipped
+                                End If
                                 If AssignArm <> "TELRILIN_ZZ" Then
-                                    If CSVFeature.IsMarkedForFlipVector Then
-                                        CSVFeature.I = CSVFeature.IUnflipped
-                                        CSVFeature.J = CSVFeature.JUnflipped
-                                        CSVFeature.K = CSVFeature.KUnflipped
-                                    End If
                                     ' The UID is taken from the command now current after the
                                     ' written point. The cursor is then placed behind that
                                     ' command, found by its UID, so the next feature follows it.
