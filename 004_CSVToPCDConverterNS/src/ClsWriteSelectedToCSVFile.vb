@@ -840,7 +840,9 @@ Public Class ClsWriteSelectedToCSVFile
                                ' cancellation check, so it stays updated even when the export
                                ' is then cancelled.
                                Write_CSVHeaderToPP()
-                               Write_CSVHeaderToFile(i_SW)
+                               If Not Write_CSVHeaderToFile(i_SW) Then
+                                   Throw New OperationCanceledException()
+                               End If
 
                                'LZ & ZE Values
                                Dim loZE = 1
