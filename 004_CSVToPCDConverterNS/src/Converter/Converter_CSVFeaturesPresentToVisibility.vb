@@ -41,7 +41,6 @@ Namespace Converter
                 If String.Equals(senderElement, "UcCreateFeatures") Then
                 ElseIf String.IsNullOrEmpty(senderElement) Then
                 ElseIf String.Equals(senderElement, "CollectionView_POPointFeatures.Count") Then
-                    Stop
                 End If
 
                 If (cnt > 0) Then
