@@ -52,7 +52,7 @@ Namespace Converter
                         Case "SelectedItem"
                             Dim fao As ViewModel_FeatureAndOperation = TryCast(value, ViewModel_FeatureAndOperation)
                             If fao IsNot Nothing Then
-                                vis = fao
+                                vis = System.Windows.Visibility.Visible
                                 Exit Try
                             End If
                             ' otherwise it will be handled in general code
