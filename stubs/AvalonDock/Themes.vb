@@ -46,6 +46,20 @@ Namespace AvalonDock.Themes
         End Sub
     End Class
 
+    Public Class ExpressionDarkTheme
+        Inherits Theme
+        Public Sub New()
+            MyBase.New(Color.FromRgb(&H33, &H33, &H33), Color.FromRgb(&H46, &H46, &H46), Color.FromRgb(&H59, &H59, &H59))
+        End Sub
+    End Class
+
+    Public Class ExpressionLightTheme
+        Inherits Theme
+        Public Sub New()
+            MyBase.New(Color.FromRgb(&HE5, &HE5, &HE5), Color.FromRgb(&HD0, &HD0, &HD0), Color.FromRgb(&HB5, &HB5, &HB5))
+        End Sub
+    End Class
+
     Public Class VS2013BlueTheme
         Inherits Theme
         Public Sub New()

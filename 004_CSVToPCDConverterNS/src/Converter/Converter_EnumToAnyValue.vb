@@ -108,8 +108,8 @@ Namespace Converter
                     Case ENUM_AVALONTHEME.AERO : retObjekt = New AeroTheme
                     Case ENUM_AVALONTHEME.VS2010 : retObjekt = New VS2010Theme
                     Case ENUM_AVALONTHEME.METRO : retObjekt = New MetroTheme
-                    Case ENUM_AVALONTHEME.EXPRESSION_DARK : retObjekt = New AeroTheme
-                    Case ENUM_AVALONTHEME.EXPRESSION_LIGHT : retObjekt = New AeroTheme
+                    Case ENUM_AVALONTHEME.EXPRESSION_DARK : retObjekt = New ExpressionDarkTheme
+                    Case ENUM_AVALONTHEME.EXPRESSION_LIGHT : retObjekt = New ExpressionLightTheme
                     Case Else : retObjekt = value
                 End Select
 
