@@ -12,6 +12,18 @@ Namespace Converter
     '08/11/2022 OK
     Public Class Converter_ErrorWarningMessageTypeToImage
         Implements IValueConverter
+
+        Private Declare Function DeleteObject Lib "gdi32.dll" (hObject As IntPtr) As Boolean
+
+        Private Shared Function CreateSourceFromBitmap(bitmap As System.Drawing.Bitmap) As BitmapSource
+            Dim hBitmap As IntPtr = bitmap.GetHbitmap()
+            Try
+                Return Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+            Finally
+                DeleteObject(hBitmap)
+            End Try
+        End Function
+
         ''' <summary>
         ''' Picks the error, warning or plain message icon by the message's Type. Null or any other
         ''' bound type gives Nothing, so no image is shown.
@@ -44,17 +56,17 @@ Namespace Converter
                             ' Each conversion builds a new BitmapSource from the resource bitmap.
                             ' IntPtr.Zero means no palette, and Int32Rect.Empty takes the whole
                             ' bitmap.
-                            imageSource = Imaging.CreateBitmapSourceFromHBitmap(My.Resources.Resources.ErrorImage.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+                            imageSource = CreateSourceFromBitmap(My.Resources.Resources.ErrorImage)
 
                         Case ENUM_STATUS_TYPE.ENUM_WARNING,
                              ENUM_STATUS_TYPE.ENUM_FEATURE_CREATION_FAILED,
                              ENUM_STATUS_TYPE.ENUM_FEATURE_POSTPROCESSING_FAILED,
                              ENUM_STATUS_TYPE.ENUM_MESSAGE_LENGTH_EXCEEDED   '09.11.2022 OK
 
-                            imageSource = Imaging.CreateBitmapSourceFromHBitmap(My.Resources.Resources.WarningImage.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+                            imageSource = CreateSourceFromBitmap(My.Resources.Resources.WarningImage)
 
                         Case Else
-                            imageSource = Imaging.CreateBitmapSourceFromHBitmap(My.Resources.Resources.MessageImage.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+                            imageSource = CreateSourceFromBitmap(My.Resources.Resources.MessageImage)
 
                     End Select
 

@@ -41,6 +41,10 @@ Public Class ViewModel_ErrorWarningMessage
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
+    <System.Runtime.InteropServices.DllImport("gdi32.dll")>
+    Private Shared Function DeleteObject(hObject As IntPtr) As Boolean
+    End Function
+
     ''' <summary>
     ''' This constructor leaves the wrapped message as Nothing. Until ErrorWarningMessage is set,
     ''' ID, Description, AdditionalInformation, Line, Type and File throw.
@@ -110,6 +114,7 @@ Public Class ViewModel_ErrorWarningMessage
             ' change notification, so the icon has to be assigned here, before any binding reads
             ' it.
             Me.Image = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+            DeleteObject(hBitmap)
 
             ' The lookup key defaults to the CSV feature name, so a Nothing CSV feature ends up in
             ' the Catch.
