@@ -15,14 +15,13 @@ Namespace Converter
         Implements IValueConverter
         ''' <summary>
         ''' Visible only when the CSV settings select Chery, Audi, PIAGGIO, BMW, BMW_IPC_Comet or
-        ''' Lanromex. Any other company gives Collapsed. Results are Visibility values boxed as their
-        ''' Integer codes.
+        ''' Lanromex. Any other company gives Collapsed. Results are boxed Visibility values.
         ''' </summary>
         Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
             ' Hidden is the result for a missing view model, a missing VM_CSVFeatures or a caught
             ' exception. Hidden keeps the toolbar's layout space, unlike the Collapsed result for
             ' other companies.
-            Dim result As Object = CInt(Visibility.Hidden)
+            Dim result As Object = Visibility.Hidden
             Dim message As String = String.Format("{0} - {1}", NameOf(Converter_FeatureToolbarVisibility), NameOf(Convert))
 
             Try
@@ -47,24 +46,24 @@ Namespace Converter
                              ENUM_COMPANIES.Audi,
                              ENUM_COMPANIES.PIAGGIO
 
-                            result = CInt(Visibility.Visible)
+                            result = Visibility.Visible
                             Return result
 
                         Case ENUM_COMPANIES.BMW,
                              ENUM_COMPANIES.BMW_IPC_Comet     '05.02.2024 ADDED
 
-                            result = CInt(Visibility.Visible)
+                            result = Visibility.Visible
                             Return result
 
                         Case ENUM_COMPANIES.Lanromex
 
-                            result = CInt(Visibility.Visible)
+                            result = Visibility.Visible
                             Return result
 
                     End Select
                 End If
 
-                Return CInt(Visibility.Collapsed)
+                Return Visibility.Collapsed
 
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message,
