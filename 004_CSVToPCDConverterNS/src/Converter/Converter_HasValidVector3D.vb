@@ -59,9 +59,9 @@ Namespace Converter
             Catch ex As Exception
                 Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, "Converter_HasValidVector3D - Convert()", MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
-            ' A value that was not collapsed ends here, and so does the exception path. DoNothing
-            ' leaves the target at its current value rather than setting Visible.
-            Return Binding.DoNothing
+            ' A value that was not collapsed ends here, and so does the exception path. The
+            ' prepared result sets the target to Visible.
+            Return result
         End Function
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
