@@ -11,6 +11,10 @@ Namespace Converter
     Public Class Converter_PCDCommandTypeToImgage
         Implements System.Windows.Data.IValueConverter
 
+        <System.Runtime.InteropServices.DllImport("gdi32.dll")>
+        Private Shared Function DeleteObject(hObject As IntPtr) As Boolean
+        End Function
+
         Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
 
             'Input: Value; source value produced by the binding source.
@@ -41,7 +45,14 @@ Namespace Converter
                     Exit Function
                 End If
                 ' The GDI bitmap is copied into a new WPF BitmapSource on every conversion.
-                Dim bmpsource As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(image.GetHbitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions)
+                Dim bmpsource As BitmapSource = Nothing
+                Dim hBitmap As IntPtr = image.GetHbitmap
+                Try
+                    bmpsource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions)
+                Finally
+                    DeleteObject(hBitmap)
+                    image.Dispose()
+                End Try
 
                 If bmpsource IsNot Nothing Then
                     ReturnValue = bmpsource
