@@ -23,9 +23,9 @@ Namespace Converter
             Dim ParameterWithoutScheme As String = String.Empty
             Try
                 ' This check comes before the parameter is read, so a Nothing value always gives
-                ' Visibility.Collapsed, not a Boolean.
+                ' False.
                 If value Is Nothing Then
-                    ReturnValue = Visibility.Collapsed
+                    ReturnValue = False
                     Return ReturnValue
                 End If
 
