@@ -30,8 +30,8 @@ Public Class Converter_StandardPart_EditExisting : Implements IMultiValueConvert
             Dim D As Double = 0
 
             Try
-                ' A failed cast is caught locally. Exit Try in that Catch only leaves this inner
-                ' Try, so the Select Case below still runs.
+                ' A failed cast is caught locally. That Catch returns at once, so the Select Case
+                ' below does not run.
                 StandardPartSchlüsselTyp = CType(values(0), NORMTEILTYP)
                 StandardPartViewObjekt = CType(values(1), ViewModel.ViewModel_StandardPart)
 
@@ -44,7 +44,7 @@ Public Class Converter_StandardPart_EditExisting : Implements IMultiValueConvert
 
             Catch ex As Exception
                 ConvertRueckgabe = ConvertRueckgabe
-                Exit Try
+                Return ConvertRueckgabe
 
             End Try
 
