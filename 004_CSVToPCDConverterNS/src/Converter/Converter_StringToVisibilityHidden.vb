@@ -58,6 +58,8 @@ Namespace Converter
                         If CDbl(StringValue) <> 0 Then
                             returnValue = Visibility.Visible
                             Return returnValue
+                        Else
+                            returnValue = Visibility.Hidden
                         End If
                     Catch ex As Exception
                         ' Text that is not a number still counts as content and gives Visible.
