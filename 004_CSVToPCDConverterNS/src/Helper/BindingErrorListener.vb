@@ -105,8 +105,8 @@ Public Class BindingErrorListener
             End If
 
             ' Extrahiere ViewModel-Typ aus "object ''ViewModel_...''"
-            Dim vmMatch As Match = Regex.Match(errorMessage, "on 'object' ''([^']+)''")
-            ' Captures the text between doubled single quotes after "on 'object' ". Without a
+            Dim vmMatch As Match = Regex.Match(errorMessage, "on 'object' ''([^']+)'")
+            ' Captures the text after the doubled single quote following "on 'object' " up to the next quote. Without a
             ' match, ViewModelType stays Nothing and IsPropertyNotFound is False.
             If vmMatch.Success Then
                 info.ViewModelType = vmMatch.Groups(1).Value
