@@ -10,7 +10,8 @@ Imports PCDLRN
 
 ''' <summary>
 ''' The module keeps its state in module-level fields shared by the start method and the three
-''' worker handlers, so each call replaces the previous run's view models and worker.
+''' worker handlers, so each call replaces the previous run's view models and worker. A call
+''' while a run is still busy starts nothing and returns False.
 ''' </summary>
 Module Module_ChangeManager_Mappen
 
@@ -29,6 +30,7 @@ Module Module_ChangeManager_Mappen
     Public Function ChangeManagerMappen_FromBackgroundWorker(ByRef _ViewModel_CSVFeatures As ViewModel_CSVFeatures) As Boolean
         Dim ret As Boolean = False
         Try
+            If i_AsyncWorker IsNot Nothing AndAlso i_AsyncWorker.IsBusy Then Exit Try
             i_AsyncWorker = New BackgroundWorker
             i_VM_CSVFeatures = _ViewModel_CSVFeatures
             i_VM_Workspace = i_VM_CSVFeatures.VM_AvalonWorkspace
@@ -57,6 +59,7 @@ Module Module_ChangeManager_Mappen
                     .ProgressBar.Visibility = Visibility.Visible
                     .Progress.Visibility = Visibility.Visible
                     i_AsyncWorker.RunWorkerAsync(i_VM_CSVFeatures)
+                    ret = True
                 End With
             End If
         Catch ex As Exception
@@ -86,6 +89,8 @@ Module Module_ChangeManager_Mappen
                 Dim _Counter As Integer = 0
                 For Each VM_Feature_PP As ViewModel_FeatureAndOperation In _MFL
                     _Counter += 1
+                    _SBinf = New ClsStatusBarInfo
+                    _SBinf.PGBMaximum = _MFL.Count
                     _SBinf.Message = i_VM_CSVFeatures.Localize.Activity.Activity_UpdatingPPWithMappedFeaturesFor & " " & VM_Feature_PP.ID & "..."
                     ' The counter is passed as ProgressPercentage, not as a percent; the progress
                     ' handler shows it as "n of maximum".
