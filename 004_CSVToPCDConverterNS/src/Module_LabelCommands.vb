@@ -117,9 +117,9 @@ Module Module_LabelCommands
                                                                                     End If
                                                                                     Return False
                                                                                 End Function).ToList()
-            ' SingleOrDefault throws when two collected labels equal the same ID. The Catch then
-            ' ends the pass before any command is removed.
-            Dim selectedJLabels As List(Of ClsCommandWrapper) = listGrpCmd.Where(Function(x) searchResult.Where(Function(y) String.Equals(y.WFlowControl.Label, x.ID)).SingleOrDefault() Is Nothing).ToList()
+            ' A group is kept when at least one collected label equals its ID, however many
+            ' labels do.
+            Dim selectedJLabels As List(Of ClsCommandWrapper) = listGrpCmd.Where(Function(x) Not searchResult.Any(Function(y) String.Equals(y.WFlowControl.Label, x.ID))).ToList()
             sbI.PGBMaximum = listGrpCmd.Count
 
             For Each wcommand As ClsCommandWrapper In selectedJLabels
