@@ -116,6 +116,7 @@ Class ClsUpdateViewOnIsXYZOutputChange
       If i_AsyncWorker.IsBusy Then   ' if the last asynchronous operation is still active
         i_AsyncWorker.CancelAsync()
       Else
+        i_Date1 = DateTime.Now
         i_AsyncWorker.RunWorkerAsync(CSVFeaturesPresenter)
       End If
 
@@ -137,21 +138,22 @@ Class ClsUpdateViewOnIsXYZOutputChange
   ''' 
   Private Sub bwAsync_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
 
-    ' Exceptions are caught here, on the worker thread, so DoWork ends normally and
-    ' RunWorkerCompleted sees no e.Error for them and takes the success branch.
+    ' Exceptions are rethrown here, on the worker thread, so RunWorkerCompleted receives
+    ' them in e.Error and does not take the success branch.
     Try
 
       Dim i_InfoData As New ClsStatusBarInfo
-      i_InfoData.PGBMaximum = i_VM_MarkedFeatAndOPR.Count
+      i_InfoData.PGBMaximum = CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.Count
 
       Dim activityCounter As Integer = 0
       For Each vm_FeatOPR As ViewModel.ViewModel_FeatureAndOperation _
           In CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder
-        ' The same ClsStatusBarInfo instance is passed on every report and changed afterwards.
-        ' ProgressChanged runs later on the UI thread and shows whatever Message holds at that
-        ' moment.
-        i_AsyncWorker.ReportProgress(activityCounter, i_InfoData)
-        i_InfoData.Message = String.Concat(CSVFeaturesPresenter.Localize.Activity.Updating_ThePartProgram, " ", vm_FeatOPR.ID, "...")
+        ' A new ClsStatusBarInfo instance is passed on every report, so ProgressChanged, which runs
+        ' later on the UI thread, shows the message of the reported item.
+        activityCounter += 1
+        Dim stepInfo As New ClsStatusBarInfo With {.PGBMaximum = i_InfoData.PGBMaximum,
+          .Message = String.Concat(CSVFeaturesPresenter.Localize.Activity.Updating_ThePartProgram, " ", vm_FeatOPR.ID, "...")}
+        i_AsyncWorker.ReportProgress(activityCounter, stepInfo)
 
         ' Each entry is either a feature or an operation. An operation refreshes up to seven
         ' referenced features, and empty slots are skipped. A feature referenced by several
@@ -173,7 +175,7 @@ Class ClsUpdateViewOnIsXYZOutputChange
       Next
 
     Catch ex As Exception
-      Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, "Module_UpdateViewOnIsXYZOutputChange - BwAsync_DoWork()", MessageBoxButton.OK, MessageBoxImage.Warning)
+      Throw
     End Try
 
   End Sub
