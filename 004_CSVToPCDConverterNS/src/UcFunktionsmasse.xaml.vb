@@ -38,10 +38,10 @@ Public Class UcFunktionsmasse
                             objCurrentPresentation.FullName) Then Exit While
                         idx += 1
                     End While
-                    If objPowerPointApplication.Presentations.Item(1).Windows.Count > 0 Then
+                    If objPowerPointApplication.Presentations.Item(idx).Windows.Count > 0 Then
                         objPowerPointApplication.Presentations.Item(idx).Windows(1).Activate()
                     Else
-                        objPowerPointApplication.Presentations.Item(1).NewWindow()
+                        objPowerPointApplication.Presentations.Item(idx).NewWindow()
                     End If
 
                     ' Assigning the view's slide moves the active window there, so a window has to
@@ -85,7 +85,7 @@ Public Class UcFunktionsmasse
                 Clipboard.SetText(vm.ID)
             End If
         Catch ex As Exception
-
+            WindowDialogServices.DialogService.ShowError(ex.Message, "UcFunktionsmasse - MenuItem_Click")
         End Try
 
     End Sub
