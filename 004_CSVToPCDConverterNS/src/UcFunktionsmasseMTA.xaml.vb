@@ -50,7 +50,7 @@ Public Class UcFunktionsmasseMTA
                 Clipboard.SetText(vm.ID)
             End If
         Catch ex As Exception
-
+            WindowDialogServices.DialogService.ShowError(ex.Message, "UcFunktionsmasseMTA - MenuItem_Click")
         End Try
 
     End Sub
