@@ -7,6 +7,9 @@ Imports CSVToPCDConverter_NS.Messages
 Class UcPropertyGrid
     Inherits UserControl
 
+    ' Types that already have a LocalizedTypeDescriptionProvider registered.
+    Private Shared ReadOnly _localizedTypes As New HashSet(Of Type)()
+
     ''' <summary>
     ''' The messenger holds this control weakly, so it need not unregister. The handler runs on the
     ''' sending thread and touches UI, so the message must be sent from the UI thread.
@@ -40,11 +43,13 @@ Class UcPropertyGrid
             ' Expansion-State merken
             Dim isCategorized = PropertyGridControl.IsCategorized
 
-            ' The new provider wraps whichever one is currently registered for the type, so the
+            ' The provider, registered once per type, wraps the type's original provider, so the
             ' existing descriptors stay underneath the localized ones.
-            Dim provider = New LocalizedTypeDescriptionProvider(
-            TypeDescriptor.GetProvider(objType))
-            TypeDescriptor.AddProvider(provider, objType)
+            If _localizedTypes.Add(objType) Then
+                Dim provider = New LocalizedTypeDescriptionProvider(
+                TypeDescriptor.GetProvider(objType))
+                TypeDescriptor.AddProvider(provider, objType)
+            End If
 
             ' PropertyDescriptor-Cache leeren
             TypeDescriptor.Refresh(objType)

@@ -10,6 +10,9 @@ Imports Common.WpfCustomControlLib.SimplePropertyGrid
 ''' </summary>
 Public Class UcPropertyGridTwo
 
+    ' Types that already have a LocalizedTypeDescriptionProvider registered.
+    Private Shared ReadOnly _localizedTypes As New HashSet(Of Type)()
+
     Public Sub New()
         ' Dieser Aufruf ist für den Designer erforderlich.
         InitializeComponent()
@@ -37,9 +40,11 @@ Public Class UcPropertyGridTwo
             ' Save the grouping mode before the reset below, so it can be restored afterwards.
             Dim categorized As Boolean = Me.PropertyGridControl.IsCategorized
 
-            ' The new provider wraps the type's current provider and only changes categories;
-            ' everything else is passed through to the wrapped descriptors.
-            TypeDescriptor.AddProvider(New LocalizedTypeDescriptionProvider(TypeDescriptor.GetProvider(selectedType)), selectedType)
+            ' The provider, registered once per type, wraps the type's original provider and only
+            ' changes categories; everything else is passed through to the wrapped descriptors.
+            If _localizedTypes.Add(selectedType) Then
+                TypeDescriptor.AddProvider(New LocalizedTypeDescriptionProvider(TypeDescriptor.GetProvider(selectedType)), selectedType)
+            End If
             ' Clears cached descriptors for the type so the next lookup goes through the provider
             ' and reads categories in the current UI culture.
             TypeDescriptor.Refresh(selectedType)
