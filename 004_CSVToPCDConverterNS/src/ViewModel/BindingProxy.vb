@@ -111,12 +111,12 @@ Namespace ViewModel
             End Set
         End Property
         ''' <summary>
-        ''' Seconds is only the seconds component (0-59), not TotalSeconds. An interval set from 90
-        ''' is 1 min 30.010 s and reads back as 30.
+        ''' TotalSeconds is rounded to whole seconds. An interval set from 90 is 1 min 30.010 s and
+        ''' reads back as 90.
         ''' </summary>
         Public Property Interval_DispatcherTimerPP As Integer
             Get
-                Return VM_AvalonWorkspace.DispatcherTimer_PP.Interval.Seconds
+                Return CInt(Math.Round(VM_AvalonWorkspace.DispatcherTimer_PP.Interval.TotalSeconds))
             End Get
             Set(value As Integer)
                 ' The arguments are days, hours, minutes, seconds and milliseconds, so the
