@@ -38,7 +38,7 @@ Namespace ViewModel
                 Dim _conv = New ImageSourceConverter()
                 ' TryCast gives Nothing instead of throwing when the converter returns something
                 ' other than an ImageSource.
-                Me._IconSource = TryCast(_conv.ConvertFromInvariantString("pack://application:,,/Images/Warning.png"), ImageSource)
+                Me._IconSource = TryCast(_conv.ConvertFromInvariantString("pack://application:,,,/Images/Warning.png"), ImageSource)
                 ' This replaces the field's default title. If an earlier step throws, the pane
                 ' keeps "Prüfplan".
                 _Title = "DocumentContent_FeaturesAndOperation.Title"
