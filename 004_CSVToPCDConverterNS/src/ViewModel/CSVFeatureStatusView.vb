@@ -525,6 +525,14 @@ Namespace ViewModel
 
                 Tol1LowerView.ResetChangeStatus()
                 Tol1UpperView.ResetChangeStatus()
+                Tol2LowerView.ResetChangeStatus()
+                Tol2UpperView.ResetChangeStatus()
+                Tol3LowerView.ResetChangeStatus()
+                Tol3UpperView.ResetChangeStatus()
+                Tol4LowerView.ResetChangeStatus()
+                Tol4UpperView.ResetChangeStatus()
+                Tol5LowerView.ResetChangeStatus()
+                Tol5UpperView.ResetChangeStatus()
 
                 ret = True
             Catch ex As Exception
