@@ -407,8 +407,6 @@ Namespace ViewModel
                 AlignmentFeaturesView = _AlignmentFeaturesPresenter
                 Dim _SelectedFeaturesList = _SelectedALG.SelectMany(Function(presenter) presenter.AlignmentFeaturesView.AlignmentFeaturesFromCSVFileListView).ToList
 
-                Stop
-
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message & System.Environment.NewLine & System.Environment.NewLine, Methode, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
@@ -1101,7 +1099,7 @@ Namespace ViewModel
                            Catch ex As Exception
                                CustomMessageBox.Show(ex.Message, Methode, MessageBoxButton.OK, MessageBoxImage.Warning)
                            Finally
-                               CSVFeaturesPresenter.VM_MainWindow.Cursor = Cursors.Arrow
+                               If CSVFeaturesPresenter IsNot Nothing Then CSVFeaturesPresenter.VM_MainWindow.Cursor = Cursors.Arrow
                                PresenterServices.PumpEvents()
                            End Try
 
