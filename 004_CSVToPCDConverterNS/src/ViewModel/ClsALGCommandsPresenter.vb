@@ -50,7 +50,7 @@ Namespace ViewModel
         CSVFeaturesPresenter = _CSVFeaturesView
         Title = Localize.Title.Ausrichtungen
         Dim img = New ImageSourceConverter
-        Dim imageObject As Object = img.ConvertFromInvariantString("pack://application:,,/Images/CoordinateSystem.png")
+        Dim imageObject As Object = img.ConvertFromInvariantString("pack://application:,,,/Images/CoordinateSystem.png")
 
         IconSource = TryCast(imageObject, ImageSource)
 
@@ -73,13 +73,14 @@ Namespace ViewModel
         Next
 
         ' The view is built only after the collection is filled. If the constructor fails before
-        ' this line, the property stays Nothing and Command_UseSelectionForAlignment fails on its
-        ' first use.
+        ' this line, the catch below still creates the collection and the view.
         LCVAlgCommandsPresenter = New ListCollectionView(ObservableCollection_ALGCommandPresenter)
 
       Catch ex As Exception
-        ' After a failure the object is left half initialised instead of the exception
+        ' After a failure the collection and its view are still created instead of the exception
         ' propagating.
+        If _ObservableCollection_ALGCommandPresenter Is Nothing Then _ObservableCollection_ALGCommandPresenter = New ObservableCollection(Of ClsALGCommandPresenter)
+        If LCVAlgCommandsPresenter Is Nothing Then LCVAlgCommandsPresenter = New ListCollectionView(ObservableCollection_ALGCommandPresenter)
         CustomMessageBox.Show(ex.Message, MethodBase, MessageBoxButton.OK, MessageBoxImage.Warning)
       End Try
     End Sub
