@@ -517,7 +517,7 @@ Namespace ViewModel
                 Else
                     Dim EndGroupUid = IppFilesCommmentGroupWrapper.Uid.Group.FindEndGroupUid()
                     Dim IppFilesCommmentEndGroup = CType(cmdWrapper.FindByUniqueID(EndGroupUid.Hi, EndGroupUid.Lo), ClsCommandWrapper)
-
+                    IppFilesCommmentEndGroup.Uid.FindCommandAndPositionCursorAboveIt()
                 End If
                 ' CloseGroup runs again after the mapping comment has been added.
                 IppFilesCommmentGroupWrapper.Uid.CloseGroup()
@@ -695,6 +695,7 @@ Namespace ViewModel
                 ' keeps empty lines, so the line list matches what was joined.
                 FileContentCommentContent = CommentString.Split(vbLf, StringSplitOptions.None).ToList
                 RestoredInspectionFiles = XmlHelper.FromXml(Of IPP_DMS.ClsInspectionFiles)(CommentString)
+                InspectionFiles = RestoredInspectionFiles
                 TimeToReadTheCommentCommand = GetFormattedTimeSpan(StartTime)
 
                 Trace.WriteLine($"Time to execute { NameOf(Command_ReadFromCommentCommand)} { GetFormattedTimeSpan(StartTime)}")
@@ -827,7 +828,8 @@ Namespace ViewModel
         ''' </summary>
         Private Function CanExecuteCommand_ImportFeaturesFromCommentCommand() As Boolean
             If CSVFeaturesPresenter.VM_PCD IsNot Nothing AndAlso
-                CSVFeaturesPresenter.VM_PCD.IsPCDAccessible Then
+                CSVFeaturesPresenter.VM_PCD.IsPCDAccessible AndAlso
+                CSVFeaturesPresenter.VM_PCD.ActivePartProgramm IsNot Nothing Then
                 Dim T = CSVFeaturesPresenter.VM_PCD.ActivePartProgramm.Commands
                 CmdInspectionFilesComment = T.Item(Const_InspectionFiles_Comment)
                 If CmdInspectionFilesComment IsNot Nothing Then
@@ -879,8 +881,12 @@ Namespace ViewModel
                 End If
 
                 ' Existing top-level files in the target folder are deleted before writing;
-                ' subfolders stay.
+                ' subfolders stay. When the folder lookup failed and fell back to the application
+                ' directory, nothing is deleted or written.
                 Dim DirectoryToWrite = GetFolderInApplicationDataToSaveInspectionFiles()
+                If String.Equals(DirectoryToWrite.FullName, ApplicationContextAccessor.Current.ApplicationDirectory.FullName, StringComparison.OrdinalIgnoreCase) Then
+                    Exit Sub
+                End If
                 Dim existingFiles = IO.Directory.GetFiles(DirectoryToWrite.FullName, "*.*", IO.SearchOption.TopDirectoryOnly)
                 For Each existingFile In existingFiles
                     IO.File.Delete(existingFile)
