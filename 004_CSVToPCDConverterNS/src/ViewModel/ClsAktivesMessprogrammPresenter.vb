@@ -194,7 +194,7 @@ Namespace ViewModel
                 ' Every view model reached from here (Localize, WorkspacePresenter,
                 ' MainWindowView, StatusBarView, WrappedCommands) is looked up again on each read
                 ' through the currently assigned Messprogramm.
-                Return If(Messprogramm.CSVFeaturesPresenter, Nothing)
+                Return If(Messprogramm?.CSVFeaturesPresenter, Nothing)
             End Get
         End Property
 
