@@ -61,13 +61,16 @@ Namespace ViewModel
 
 					Trace.WriteLine("AktivesMessprogrammSettings : " & FISettings.FullName)
 					' The settings always come from the file, including the defaults written just
-					' above. If any step throws, _Settings can stay Nothing, and every property
-					' accessor below depends on it.
+					' above. If any step throws, defaults are used in memory instead, and every
+					' property accessor below depends on _Settings.
 					_Settings = ClsAktivesMessprogrammSettings.XmlDeserialize(FISettings.FullName)
 
 				End If
 
 			Catch ex As Exception
+				If _Settings Is Nothing Then
+					_Settings = New ClsAktivesMessprogrammSettings
+				End If
 				CustomMessageBox.Show(ex.Message, strMethodeName, MessageBoxButton.OK, MessageBoxImage.Exclamation)
 			End Try
 
