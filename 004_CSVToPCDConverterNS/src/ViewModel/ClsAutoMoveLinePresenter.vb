@@ -198,9 +198,9 @@ Public Class ClsAutoMoveLinePresenter
                     StartVektorPunktPresenter.ResultCADIntersectPointPresenter_CICO = Me.StartpointStepOnLineCICOList.Last()
                 End If
             End If
-            ' The end point steps inward only when its hit is out of bounds, not on a geometry
-            ' miss.
-            If _EndResultOfCICO = ClsAutoMoveVectorPointPresenter.ENUM_RESULT_CICO.HIT_FOUND_OUT_OF_BOUNCE Then
+            ' The end point steps inward when its hit is out of bounds or misses the geometry.
+            If _EndResultOfCICO = ClsAutoMoveVectorPointPresenter.ENUM_RESULT_CICO.HIT_FOUND_OUT_OF_BOUNCE _
+                OrElse _EndResultOfCICO = ClsAutoMoveVectorPointPresenter.ENUM_RESULT_CICO.HIT_FOUND_BUT_GEOMETRY_MISS Then
 
                 Me.EndpointStepOnLineCICOList = Me.FindCICOWithStepsOnLine(EndVektorPunktPresenter.VectorPoint, "EndlineStep")
                 If Me.EndpointStepOnLineCICOList.Last().ResultOfCICO = ClsAutoMoveVectorPointPresenter.ENUM_RESULT_CICO.HIT_FOUND_IS_VALID Then
@@ -232,6 +232,7 @@ Public Class ClsAutoMoveLinePresenter
         Dim RetVal = False
         Try
             If _PointPresenter IsNot Nothing Then
+                Dim _WrittenResult As ClsAutoMoveVectorPointPresenter = Nothing
                 _PointPresenter.Command_WriteVectorPoint.Execute(Me)
                 Me.WCommands.Add(_PointPresenter.WCommnd)
                 If _PointPresenter.ResultCADIntersectPointPresenter_CICO IsNot Nothing Then
@@ -239,16 +240,20 @@ Public Class ClsAutoMoveLinePresenter
                     If _PointPresenter.ResultCADIntersectPointPresenter_CICO.IsPointOnLine(Line) = True Then
                         _PointPresenter.ResultCADIntersectPointPresenter_CICO.Command_WriteVectorPoint.Execute(Me)
                         Me.WCommands.Add(_PointPresenter.ResultCADIntersectPointPresenter_CICO.WCommnd)
+                        _WrittenResult = _PointPresenter.ResultCADIntersectPointPresenter_CICO
                     End If
                 End If
 
                 If _CICOPointPresenterList IsNot Nothing Then
                     For Each CICOPointPresenter In _CICOPointPresenterList
                         ' Only valid step points are written, each one together with its CAD
-                        ' intersection point.
+                        ' intersection point; a step point already written as the end's result
+                        ' is not written again.
                         If CICOPointPresenter.ResultOfCICO = ClsAutoMoveVectorPointPresenter.ENUM_RESULT_CICO.HIT_FOUND_IS_VALID Then
-                            CICOPointPresenter.Command_WriteVectorPoint.Execute(Me)
-                            Me.WCommands.Add(CICOPointPresenter.WCommnd)
+                            If CICOPointPresenter IsNot _WrittenResult Then
+                                CICOPointPresenter.Command_WriteVectorPoint.Execute(Me)
+                                Me.WCommands.Add(CICOPointPresenter.WCommnd)
+                            End If
                             CICOPointPresenter.ResultCADIntersectPointPresenter_CICO.Command_WriteVectorPoint.Execute(Me)
                             Me.WCommands.Add(CICOPointPresenter.ResultCADIntersectPointPresenter_CICO.WCommnd)
                         End If
@@ -353,6 +358,7 @@ Public Class ClsAutoMoveLinePresenter
                         For Each _Command In Me.WCommands
                             _Command.Remove()
                         Next
+                        Me.WCommands.Clear()
                         Trace.WriteLine($"{NameOf(Command_DeleteMoveLine)} Done at : {GetFormattedTime()}")
                         Me.SwitchCursorInBase(Cursors.Arrow)
 
