@@ -109,7 +109,7 @@ Namespace ViewModel
             Trace.WriteLine($"{NameOf(Command_ClearListWithLines)} : {GetFormattedTime()}")
 
             Me.Clear()
-            LCVAutoMoveLines.Refresh()
+            LCVAutoMoveLines?.Refresh()
             Trace.WriteLine($"{NameOf(Command_ClearListWithLines)} Done at : {GetFormattedTime()}")
             SwitchTheCursor(Cursors.Arrow)
         End Sub
