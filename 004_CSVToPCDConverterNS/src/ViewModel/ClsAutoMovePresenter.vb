@@ -237,7 +237,7 @@ Namespace ViewModel
                         Title = $"Auto Move {PreviousFeature.ID.Substring(5, 4)}-{CurrentFeature.ID.Substring(5, 4)}"
                 End Select
                 Dim ims = New ImageSourceConverter
-                Dim img = ims.ConvertFromInvariantString("pack://application:,,/Images/AutoInsertMoves.png")
+                Dim img = ims.ConvertFromInvariantString("pack://application:,,,/Images/AutoInsertMoves.png")
                 ' If the conversion result is not an ImageSource, TryCast leaves the icon Nothing
                 ' instead of throwing.
                 IconSource = TryCast(img, ImageSource)
@@ -382,7 +382,7 @@ Namespace ViewModel
                     ' case the last entry can still hit the CAD, and callers take that last entry
                     ' as the move line.
                     If TresholdCounter = 20 Then
-                        Debugger.Break()
+                        If Debugger.IsAttached Then Debugger.Break()
                         Return returnValue
                     End If
                 Loop
@@ -413,7 +413,7 @@ Namespace ViewModel
 
                     TresholdCounter += 1
                     If TresholdCounter = 20 Then
-                        Debugger.Break()
+                        If Debugger.IsAttached Then Debugger.Break()
                         Return returnValue
                     End If
                 Loop
