@@ -670,6 +670,10 @@ Namespace ViewModel
                                                                                    ' in the program. Otherwise it is enabled only while
                                                                                    ' this presenter still holds written commands to
                                                                                    ' remove.
+                                                                                   If (WCommandsPCD Is Nothing) Then
+                                                                                       Return False
+                                                                                   End If
+
                                                                                    Return If(WCommandsPCD.ItemInPP(sSectionCutPlaneSlotId) Is Nothing, If(WCommands.Count > 0, True, False), True)
 
                                                                                End Function)
