@@ -60,6 +60,7 @@ Public Class ClsAutoMoveVectorPointPresenter
             AutoMovePresenter = _AutoMovePresenter
             CurrentFeature = AutoMovePresenter.CurrentFeature
 
+            LineLengthForCADIntersection = _LineLenght
             ResultOfCICO = _ResultOfCICO
 
         Catch ex As Exception
@@ -412,7 +413,7 @@ Return_Label:
 
             msg = $"{ConstMethodName} Done at : {GetFormattedTime()}"
             Trace.WriteLine($"{msg}")
-            _Result = CType(-1, ENUM_RESULT_CICO)
+            _Result = ENUM_RESULT_CICO.RESULT_ISUNKNOWN
 
         Catch ex As Exception
             CustomMessageBox.Show(ex.Message, Methode, MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -513,11 +514,11 @@ Return_Label:
                     End Sub,
                     Function()
                         ' Writing is enabled while nothing is written, or once the written command
-                        ' can no longer be found under ID. In that case the UID is cleared so the
+                        ' can no longer be found from its UID. In that case the UID is cleared so the
                         ' delete command disables again. Write and delete are therefore never
                         ' enabled together.
                         If UidWrittenCommand Is Nothing Then Return True
-                        If UidWrittenCommand.Cmds.Item(ID) IsNot Nothing Then
+                        If UidWrittenCommand.FindCommandFromUid() IsNot Nothing Then
                             Return False
                         Else
                             UidWrittenCommand = Nothing
@@ -573,9 +574,9 @@ Return_Label:
                 AddressOf Write_Command_DeleteVectorPoint,
                 Function()
                     ' Mirror of the write check. Delete is enabled only while the written command
-                    ' is still found under ID.
+                    ' is still found from its UID.
                     If UidWrittenCommand Is Nothing Then Return False
-                    If UidWrittenCommand.Cmds.Item(ID) IsNot Nothing Then
+                    If UidWrittenCommand.FindCommandFromUid() IsNot Nothing Then
                         Return True
                     Else
                         UidWrittenCommand = Nothing
