@@ -107,9 +107,8 @@ Namespace ViewModel
             End Sub,
             Function()
 
-              ' WrittenPoints reflects the last delete can-execute check, not the current item
-              ' state.
-              If WrittenPoints.Count = Me.Count Then
+              ' Evaluated from the current item state.
+              If Me.All(Function(x) x.UidWrittenCommand IsNot Nothing) Then
                 Return False
               Else
                 Return True
@@ -141,7 +140,7 @@ Namespace ViewModel
             End Sub,
             Function()
 
-              ' Side effect: this refreshes WrittenPoints, which both commands read.
+              ' Side effect: this refreshes WrittenPoints, which the delete command reads.
               WrittenPoints = (From m In Me Where m.UidWrittenCommand IsNot Nothing Select m.UidWrittenCommand).ToList
 
               If WrittenPoints.Count > 0 Then
