@@ -82,7 +82,7 @@ Public Class ClsCADAccessViewPresenter
             'Viewtitel setzen
             Me.Title = i18n.T(TextID.sCADAccessView)
             Dim _ImageSourceConverter = New ImageSourceConverter
-            Dim _ImageSource = _ImageSourceConverter.ConvertFromInvariantString("pack://application:,,/Images/cad-information.png")
+            Dim _ImageSource = _ImageSourceConverter.ConvertFromInvariantString("pack://application:,,,/Images/cad-information.png")
             ' TryCast gives Nothing instead of throwing when the converter result is not an
             ' ImageSource.
             Me.IconSource = TryCast(_ImageSource, ImageSource)
