@@ -43,8 +43,8 @@ Namespace ViewModel
     Private SleepRatio As Integer
     Public ReadOnly MeasurePreformance As New Common.BasisKlassen.MeasurePreformance.ClsMeasurePreformance
     ''' <summary>
-    ''' Guards MarkedUpdateCandidates, UpdateCandidates, PPInfo.IVWFeatures and
-    ''' AllCSVFeaturesAndOperationsInExecutionOrder while items are compared in parallel. Per-item
+    ''' Guards MarkedUpdateCandidates, UpdateCandidates, UpdateCandidatesVWMP, PPInfo.IVWFeatures
+    ''' and AllCSVFeaturesAndOperationsInExecutionOrder while items are compared in parallel. Per-item
     ''' state is written without it, so it only works while each item appears once in the list.
     ''' </summary>
     Private ReadOnly _parallelCompareLock As New Object
@@ -485,8 +485,8 @@ Namespace ViewModel
       Try
         Dim Total As Integer = CSVFeaturesPresenter.CompareOptimizedFeatAndOprPresenterList.Count
         For iFeature = ReadArea.StartIndex To ReadArea.EndIndex
-          iCount += 1
-          Dim VM_FeatAndOpr = CSVFeaturesPresenter.CompareOptimizedFeatAndOprPresenterList(iCount - 1)
+          Interlocked.Increment(iCount)
+          Dim VM_FeatAndOpr = CSVFeaturesPresenter.CompareOptimizedFeatAndOprPresenterList(iFeature - 1)
           CompareOneFeaturePresenter(CSVFeaturesPresenter.CompareOptimizedFeatAndOprPresenterList, i_Cmds, VM_FeatAndOpr)
           If ReadAreas.Count = 1 Then
             StatusBarInfo.Message = $"{CSVFeaturesPresenter.Localize.Activity.Activity_ComparingCSVListWithPPFor} {VM_FeatAndOpr.ID} {CSVFeaturesPresenter.Localize.Activity.Activity_Auf} {ReadAreas.Count} {CSVFeaturesPresenter.Localize.Activity.Activity_Thread}... ({iFeature} {CSVFeaturesPresenter.Localize.Activity.Activity_Of} {Total})"
@@ -693,6 +693,7 @@ Namespace ViewModel
       Dim DebugName As String = VM_FeatOrOPR.ID
       Dim isMeasurePreformanceEnabled As Boolean = MeasurePreformance.IsEnabled
       Dim totalStopwatch As Stopwatch = Nothing
+      Dim sw As Stopwatch = Nothing
 
       Try
         If isMeasurePreformanceEnabled Then
@@ -1413,13 +1414,17 @@ Namespace ViewModel
 
           If CSVFeature.AvailableESFOptical IsNot Nothing AndAlso CSVFeature.AvailableESFOptical.IsMarkedTactile Then
             VM_FeatOrOPR.IsMarkedToReplaceWithATKFeature = True
-            CSVFeaturesPresenter.UpdateCandidatesVWMP.Add(_CSVFeaturePresenter.CSVFeature)
+            SyncLock _parallelCompareLock
+              CSVFeaturesPresenter.UpdateCandidatesVWMP.Add(_CSVFeaturePresenter.CSVFeature)
+            End SyncLock
           End If
-          If VM_FeatOrOPR.IsMarkedToReplaceWithATKFeature AndAlso VM_FeatOrOPR.IsMarkedForWriteIt Then
-            CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.MarkedUpdateCandidates.Add(VM_FeatOrOPR)
-          Else
-            CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.MarkedUpdateCandidates.Remove(VM_FeatOrOPR)
-          End If
+          SyncLock _parallelCompareLock
+            If VM_FeatOrOPR.IsMarkedToReplaceWithATKFeature AndAlso VM_FeatOrOPR.IsMarkedForWriteIt Then
+              CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.MarkedUpdateCandidates.Add(VM_FeatOrOPR)
+            Else
+              CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.MarkedUpdateCandidates.Remove(VM_FeatOrOPR)
+            End If
+          End SyncLock
         End If
       Catch ex As Exception
 
@@ -1445,7 +1450,9 @@ Namespace ViewModel
           ' Needs both tactile availability and the tactile mark for the strategy.
           If VM_AvailableESF IsNot Nothing AndAlso VM_AvailableESF.IsAvailableTactile AndAlso VM_AvailableESF.IsMarkedTactile Then
             VM_FeatOrOPR.IsMarkedToReplaceWithATKFeature = True
-            CSVFeaturesPresenter.UpdateCandidatesVWMP.Add(VM_LocOPR.OPR)
+            SyncLock _parallelCompareLock
+              CSVFeaturesPresenter.UpdateCandidatesVWMP.Add(VM_LocOPR.OPR)
+            End SyncLock
           End If
         End If
 
@@ -1469,10 +1476,12 @@ Namespace ViewModel
         CompareModule.Compare_VWFeatureFromPPWithFeatureInList(VM_CSVFeature)
         ' Unchanged features are removed from UpdateCandidates, which then keeps only changed
         ' ones.
-        If VM_CSVFeature.VWFeature IsNot Nothing AndAlso VM_CSVFeature.IsChangeFeature = False _
-            AndAlso UpdateCandidates.FindByFeatureID(VM_CSVFeature.VWFeature.ID) IsNot Nothing Then
-          UpdateCandidates.Remove(VM_CSVFeature.VWFeature)
-        End If
+        SyncLock _parallelCompareLock
+          If VM_CSVFeature.VWFeature IsNot Nothing AndAlso VM_CSVFeature.IsChangeFeature = False _
+              AndAlso UpdateCandidates.FindByFeatureID(VM_CSVFeature.VWFeature.ID) IsNot Nothing Then
+            UpdateCandidates.Remove(VM_CSVFeature.VWFeature)
+          End If
+        End SyncLock
 
       Catch ex As Exception
 
@@ -1551,7 +1560,9 @@ Namespace ViewModel
 
         VM_CSVFeature.UpdateChangeStatus(VM_CSVFeature.VM_FeatOrOPR)
         If VM_CSVFeature.IsChangeFeature Then
-          If CSVFeaturesPresenter.UpdateCandidates.IndexOf(VM_CSVFeature.VWFeature) = -1 Then CSVFeaturesPresenter.UpdateCandidates.Add(VM_CSVFeature.VWFeature)
+          SyncLock _parallelCompareLock
+            If CSVFeaturesPresenter.UpdateCandidates.IndexOf(VM_CSVFeature.VWFeature) = -1 Then CSVFeaturesPresenter.UpdateCandidates.Add(VM_CSVFeature.VWFeature)
+          End SyncLock
           ' TryAdd keeps an existing entry for the ID; keys compare case-insensitively.
           CSVFeaturesPresenter.UpdateCandidatesDictionary.TryAdd(VM_CSVFeature.VWFeature.ID, VM_CSVFeature.VWFeature)
         End If
