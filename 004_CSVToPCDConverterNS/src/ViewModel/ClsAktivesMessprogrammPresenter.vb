@@ -291,7 +291,7 @@ Namespace ViewModel
         End Property
 
         ''' <summary>
-        ''' Has no backing field of its own; it reads and writes the workspace flag. Any assignment
+        ''' Has no backing field of its own; it reads and writes the workspace flag. Assigning True
         ''' also runs the key sequence through TurnPathLinesFromCursorOn, which blocks until the
         ''' workspace reports path lines as enabled. Requires WorkspacePresenter and an active part
         ''' program.
@@ -307,7 +307,7 @@ Namespace ViewModel
                 ' The current command is wrapped only so that its Uid can put the cursor back
                 ' after the key combination has moved it.
                 Dim _WCurrentCommand = New ClsCommandWrapper(_currentCommand, Nothing)
-                If TurnPathLinesFromCursorOn(_Cmds, _WCurrentCommand) Then
+                If value AndAlso TurnPathLinesFromCursorOn(_Cmds, _WCurrentCommand) Then
                     ' Reading the property here reads the workspace flag again, after the loop has
                     ' finished.
                     Trace.WriteLine(String.Format("IsPathLinesFromCursorRequested = {0}", IsPathLinesFromCursorRequested))
@@ -723,6 +723,8 @@ Namespace ViewModel
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message, MethodeName, MessageBoxButton.OK, MessageBoxImage.Warning)
             Finally
+                If MainWindowView IsNot Nothing Then MainWindowView.Cursor = System.Windows.Input.Cursors.Arrow
+                If StatusBarView IsNot Nothing AndAlso Localize IsNot Nothing Then StatusBarView.Hauptaktivität.Text = Localize.Activity.Ready
                 ' PC-DMIS is made visible whether building the view succeeded or failed. This
                 ' needs CSVFeaturesView.
                 CSVFeaturesView.VM_PCD.IsPCDVisible = True

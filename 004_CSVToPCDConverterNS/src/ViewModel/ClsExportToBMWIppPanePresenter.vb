@@ -320,15 +320,15 @@ Namespace ViewModel
             End Get
             Set(value As Boolean)
                 WorkspacePresenter.IsPathLinesFromCursorEnabled = value
-                ' TurnPathLinesFromCursorOn clears the workspace flag before retrying, so after
-                ' this call the getter reports the state that call reached, not the value just
-                ' assigned.
+                ' When value is True, TurnPathLinesFromCursorOn clears the workspace flag before
+                ' retrying, so after this call the getter reports the state that call reached, not
+                ' the value just assigned.
                 Dim _Cmds As Commands = WorkspacePresenter.VM_PCD.ActivePartProgramm.Commands
                 Dim _Cmd As Command = _Cmds.CurrentCommand
                 Dim _WCmd As New ClsCommandWrapper(_Cmd, Nothing)
 
                 ' The trace is written only when the switch succeeded.
-                If TurnPathLinesFromCursorOn(_Cmds, _WCmd) Then Trace.WriteLine($"IsPathLinesFromCursorRequested = {IsPathLinesFromCursorRequested}")
+                If value AndAlso TurnPathLinesFromCursorOn(_Cmds, _WCmd) Then Trace.WriteLine($"IsPathLinesFromCursorRequested = {IsPathLinesFromCursorRequested}")
                 OnPropertyChanged("IsPathLinesFromCursorRequested")
             End Set
         End Property
@@ -606,6 +606,8 @@ Namespace ViewModel
             Finally
                 ' Runs on success and on failure, so the measuring software is made visible again
                 ' after any attempt to build the view.
+                If MainWindowView IsNot Nothing Then MainWindowView.Cursor = Cursors.Arrow
+                If StatusBarView IsNot Nothing AndAlso Localize IsNot Nothing Then StatusBarView.Hauptaktivität.Text = Localize.Activity.Ready
                 CSVFeaturesPresenter.VM_PCD.IsPCDVisible = True
             End Try
         End Sub
