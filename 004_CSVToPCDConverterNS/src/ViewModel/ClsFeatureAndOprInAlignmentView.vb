@@ -34,7 +34,7 @@ Namespace ViewModel
             Try
                 Me.FeatureAndOprView = _FeatureAndOprView
                 Me.AlignmentFeaturesView = _AlignmentFeaturesView
-                ' May be Nothing, but setting SelectedItem then throws.
+                ' May be Nothing; SelectedItem is then kept but not forwarded.
                 Me.ALGCommandView = _ALGCommandView
                 Me.AlignmentFeaturesView.Add(Me.FeatureAndOprView)
                 Me.FeatureAndOprView.IsSelectedToCreateAnAlignment = True
@@ -82,10 +82,12 @@ Namespace ViewModel
                 Return _SelectedItem
             End Get
             Set(value As Object)
-                ' Stored before forwarding, so with no ALGCommandView the new value is kept but no
-                ' change is raised.
+                ' Stored before forwarding; with no ALGCommandView the new value is kept and the
+                ' change is raised, but nothing is forwarded.
                 _SelectedItem = value
-                Me.ALGCommandView.SelectedCSVFeatureInAlignmentViewItem = value
+                If Me.ALGCommandView IsNot Nothing Then
+                    Me.ALGCommandView.SelectedCSVFeatureInAlignmentViewItem = value
+                End If
                 OnPropertyChanged(NameOf(SelectedItem))
             End Set
         End Property
