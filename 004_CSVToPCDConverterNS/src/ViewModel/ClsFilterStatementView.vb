@@ -82,12 +82,14 @@ Public Class ClsFilterStatementView
          Dim operations = OperationsCollection.Where(Function(o) String.Equals(o.Id, FilterStatement.Operation.ToString())).ToList()
          If operations.Count = 1 Then SelectedOperationsCollectionItem = operations.Item(0)
 
-         ' A Nothing value throws NullReferenceException here. The catch reports it, and the
-         ' property and operation stay as already restored.
-         Dim objType As Type = FilterStatement.Value.GetType()
+         ' A Nothing value, as stored for operations that take no values, leaves the value views
+         ' as they are and the connector is still restored below.
+         Dim objType As Type = If(FilterStatement.Value Is Nothing, Nothing, FilterStatement.Value.GetType())
          Dim objList As IList = TryCast(FilterStatement.Value, IList)
 
-         If objType Is GetType(String) Then
+         If objType Is Nothing Then
+            ' No value to restore.
+         ElseIf objType Is GetType(String) Then
             If objList IsNot Nothing Then Throw New Exception("Not yet supported GenericList for strings")
 
             TextboxView.Text = CStr(FilterStatement.Value)
@@ -624,10 +626,18 @@ Public Class ClsFilterStatementView
                   Case Operation.Between
                      objValues.Add(Convert.ToInt32(NumericUpDownSecondValueView.Value))
                End Select
+            ElseIf (objPropertyType Is GetType(Double) OrElse
+                    objPropertyType Is GetType(Single) OrElse
+                    objPropertyType Is GetType(Decimal)) Then
+               objValues.Add(Convert.ChangeType(Convert.ToDecimal(NumericUpDownFirstValueView.Value), objPropertyType, CultureInfo.CurrentCulture))
+               Select Case SelectedOperation
+                  Case Operation.Between
+                     objValues.Add(Convert.ChangeType(Convert.ToDecimal(NumericUpDownSecondValueView.Value), objPropertyType, CultureInfo.CurrentCulture))
+               End Select
             ElseIf (objPropertyType Is GetType(Boolean)) Then
                Dim boolVal As Boolean = False
                If Boolean.TryParse(CStr(ComboboxEnumView.SelectedEnumItem), boolVal) Then
-                  objValues.Add(ComboboxEnumView.SelectedEnumItem)
+                  objValues.Add(boolVal)
                Else
                   ' Any selection other than the localized True label, including Nothing, yields
                   ' False.
