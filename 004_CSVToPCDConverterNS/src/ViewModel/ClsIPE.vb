@@ -93,6 +93,7 @@ Namespace ViewModel
                     objClsPCDPointDataWrapper.FinalReleasePointDataComObject()
                     objClsPCDPointDataWrapper = Nothing
                 End If
+                UpdateMeasurementRoutine = True
 
             Catch ex As Exception
                 CustomMessageBox.Show($"{ex.Message}{vbCrLf}{vbCrLf}UpdateMeasurementRoutine() - {IppDMSFeatureView.Name}", $"IppPointView - {IppDMSFeatureView.Name}", MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -295,6 +296,7 @@ Namespace ViewModel
                 Next
                 objClsPCDPointDataWrapper.FinalReleasePointDataComObject()
                 objClsPCDPointDataWrapper = Nothing
+                UpdateMeasurementRoutine = True
 
             Catch ex As Exception
                 CustomMessageBox.Show($"{ex.Message}{vbCrLf}{vbCrLf}UpdateMeasurementRoutine() - {IppDMSFeatureView.Name}", $"ClsIPERectangularHolePresenter{IppDMSFeatureView.Name}", MessageBoxButton.OK, MessageBoxImage.Warning)
