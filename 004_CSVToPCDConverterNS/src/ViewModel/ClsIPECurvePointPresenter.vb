@@ -136,7 +136,7 @@ Namespace ViewModel
             Try
 
                 ' With nothing flagged the routine is left untouched and True is returned. The
-                ' write path below leaves the result False.
+                ' write path below sets the result True once the writes are done.
                 If IsChangeFeature() = False Then
                     bReturn = True
                     Return bReturn
@@ -149,12 +149,13 @@ Namespace ViewModel
 
                     DccPointDataIPE = Vektor3.ToPCDPointData()
 
-                    ' One point data built from MainAxis2's x, y, z goes into the original center
-                    ' and the original vector, and then into the nominal vector.
-                    _VWFeature.PCDFeatCmd.PutData(DccPointDataIPE, PCDLRN.FDATA_TYPES.FDATA_CENTER, PCDLRN.FDATA_DATASET.FD_ORIGINAL, PCDLRN.FDATA_COORDSYS.FD_CURRENT_SYSTEM)
+                    ' One point data built from MainAxis2's x, y, z goes into the original vector,
+                    ' and then into the nominal vector.
                     _VWFeature.PCDFeatCmd.PutData(DccPointDataIPE, PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.FD_ORIGINAL, PCDLRN.FDATA_COORDSYS.FD_CURRENT_SYSTEM)
                     'to correct the Translation behaviour of PC-DMIS
                     _VWFeature.PCDFeatCmd.PutData(DccPointDataIPE, PCDLRN.FDATA_TYPES.FDATA_VECTOR, PCDLRN.FDATA_DATASET.FD_NOMINAL, PCDLRN.FDATA_COORDSYS.FD_CURRENT_SYSTEM)
+
+                    bReturn = True
 
                 End If
 
@@ -180,9 +181,9 @@ Namespace ViewModel
 
                 sPosition = $"{String.Format(FORMAT_VECTOR, DirectCast(VWFeature.SurfaceReportVector, Vektor3).I)}"
 
-                ' Comparisons run only for DCC or laser commands. For any other command, or none,
-                ' all flags stay cleared by the reset above.
-                If VWFeature.PCDCmd IsNot Nothing Then
+                ' Comparisons run only for DCC or laser commands with a MainAxis2. For any other
+                ' command, or none, all flags stay cleared by the reset above.
+                If VWFeature.PCDCmd IsNot Nothing AndAlso MainAxis2View IsNot Nothing Then
 
                     If DirectCast(VWFeature.PCDCmd, PCDLRN.ICommand).IsDCCFeature OrElse (VerifyIf.IsLaserFeature(DirectCast(VWFeature.PCDCmd, PCDLRN.ICommand)) = True) Then
 
