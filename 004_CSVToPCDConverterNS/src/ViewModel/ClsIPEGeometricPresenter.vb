@@ -197,7 +197,7 @@ Namespace ViewModel
             Try
                 If Not IsChangeFeature() Then Return True
 
-                If TouchDirectionView.IsChangeFeature Then
+                If TouchDirectionView IsNot Nothing AndAlso TouchDirectionView.IsChangeFeature Then
                     ' The touch vector goes to the actual data set only, as XYZ and IJK values.
                     _VWFeature.PCDFeatCmd.PutData(TouchDirectionView.ToPointData(),
                                                       EnFeatCmd_DataTyp.XYZIJKLabels, EnFeatCmd_DataSet.ACTL,
@@ -206,7 +206,7 @@ Namespace ViewModel
 
                 ' The origin is written to both the actual and the nominal set, so both hold the
                 ' service position.
-                If OriginView.IsChangeFeature Then
+                If OriginView IsNot Nothing AndAlso OriginView.IsChangeFeature Then
                     Dim _outPointData As PCDLRN.PointData = Nothing
                     _outPointData = OriginView.ToPointData
                     _VWFeature.PCDFeatCmd.PutData(_outPointData, EnFeatCmd_DataTyp.XYZLabels, EnFeatCmd_DataSet.ACTL, EnFeatCmd_CoordSys.AUTO, "", EnFeatCmd_PlaneType.CONSTR_PLANE)
@@ -267,22 +267,24 @@ Namespace ViewModel
                 If VWFeature.PCDCmd IsNot Nothing Then
                     If VWFeature.PCDCmd.IsDCCFeature OrElse VerifyIf.IsLaserFeature(VWFeature.PCDCmd) Then
                         sPrefix = tooltip.ChangeManager_Feature.PadRight(15) + " = "
-                        CompareTwoPoints(VWFeature.THEO.Point, OriginView.NominalPoint, OriginView, sPrefix, False)
+                        If OriginView IsNot Nothing Then
+                            CompareTwoPoints(VWFeature.THEO.Point, OriginView.NominalPoint, OriginView, sPrefix, False)
 
-                        ' The expected target starts at the service origin.
-                        Dim v3PointTarget As New Common.Math.WAI.Point(IPEGeometric.Origin.x, IPEGeometric.Origin.y, IPEGeometric.Origin.z)
+                            ' The expected target starts at the service origin.
+                            Dim v3PointTarget As New Common.Math.WAI.Point(IPEGeometric.Origin.x, IPEGeometric.Origin.y, IPEGeometric.Origin.z)
 
-                        sPrefix_target = tooltip.ChangeManager_TargCoord.PadRight(15) + " = "
-                        ' With flip vector marked and a main axis known, the expected target moves
-                        ' against the main axis by the thickness. Example: origin (10, 0, 5), main
-                        ' axis (0, 0, 1) and thickness 2 give a target of (10, 0, 3).
-                        If IppDMSFeatureView.MainAxis IsNot Nothing AndAlso VWFeature.CSVFeature.IsMarkedForFlipVector Then
-                            v3PointTarget.X = IPEGeometric.Origin.x - IppDMSFeatureView.MainAxis.x * IPEGeometric.MaterialThickness
-                            v3PointTarget.Y = IPEGeometric.Origin.y - IppDMSFeatureView.MainAxis.y * IPEGeometric.MaterialThickness
-                            v3PointTarget.Z = IPEGeometric.Origin.z - IppDMSFeatureView.MainAxis.z * IPEGeometric.MaterialThickness
+                            sPrefix_target = tooltip.ChangeManager_TargCoord.PadRight(15) + " = "
+                            ' With flip vector marked and a main axis known, the expected target moves
+                            ' against the main axis by the thickness. Example: origin (10, 0, 5), main
+                            ' axis (0, 0, 1) and thickness 2 give a target of (10, 0, 3).
+                            If IppDMSFeatureView.MainAxis IsNot Nothing AndAlso VWFeature.CSVFeature.IsMarkedForFlipVector Then
+                                v3PointTarget.X = IPEGeometric.Origin.x - IppDMSFeatureView.MainAxis.x * IPEGeometric.MaterialThickness
+                                v3PointTarget.Y = IPEGeometric.Origin.y - IppDMSFeatureView.MainAxis.y * IPEGeometric.MaterialThickness
+                                v3PointTarget.Z = IPEGeometric.Origin.z - IppDMSFeatureView.MainAxis.z * IPEGeometric.MaterialThickness
+                            End If
+
+                            CompareTwoPoints(VWFeature.TARG.Point, v3PointTarget, OriginView, sPrefix_target, False)
                         End If
-
-                        CompareTwoPoints(VWFeature.TARG.Point, v3PointTarget, OriginView, sPrefix_target, False)
 
                         If OrientationView IsNot Nothing Then
                             sPrefix = tooltip.ChangeManager_TheoVector.PadRight(15) + " = "
@@ -347,8 +349,10 @@ Namespace ViewModel
                     ' times that axis's reporting multiplier differs from the dimension nominal by
                     ' at least TRESH_COORD after rounding to four decimals. Example: x = 100,
                     ' multiplier -1 and nominal -100 give no flag. The reason shows the nominal to
-                    ' three decimals and the start location ID.
+                    ' three decimals and the start location ID. Without an origin there is nothing
+                    ' to compare them with.
                     For Each oChangeManager_LocationDimensionCommand As ChangeManager_LocationDimensionCommand In VWFeature.ChangeManagerLocationDimensionCommands
+                        If OriginView Is Nothing Then Exit For
                         With oChangeManager_LocationDimensionCommand
                             If oChangeManager_LocationDimensionCommand.DIMENSION_X_LOCATION IsNot Nothing Then
                                 ' The dimension's own flag is cleared before testing. OriginView's
