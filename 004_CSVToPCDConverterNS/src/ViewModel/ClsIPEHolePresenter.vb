@@ -137,7 +137,7 @@ Namespace ViewModel
 
                 Dim tooltip = IppDMSFeatureView.Localize.ToolTip
 
-                If VWFeature.PCDCmd IsNot Nothing Then
+                If VWFeature.PCDCmd IsNot Nothing AndAlso MainAxisView IsNot Nothing Then
 
                     If VWFeature.PCDCmd.IsDCCFeature OrElse VerifyIf.IsLaserFeature(VWFeature.PCDCmd) Then
 
