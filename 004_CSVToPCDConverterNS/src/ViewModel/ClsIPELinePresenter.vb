@@ -166,7 +166,7 @@ Namespace ViewModel
                 Dim Holeview As Localize_ToolTip = Me.IppDMSFeatureView.Localize.ToolTip
 
 
-                If VWFeature.PCDCmd IsNot Nothing Then
+                If VWFeature.PCDCmd IsNot Nothing AndAlso MainAxisView IsNot Nothing Then
                     ' Only features with IsDCCFeature set or laser features are compared. For any
                     ' other feature the axis stays unmarked after the reset.
                     If VWFeature.PCDCmd.IsDCCFeature OrElse ProcessINSFile.VerifyIf.IsLaserFeature(VWFeature.PCDCmd) Then
