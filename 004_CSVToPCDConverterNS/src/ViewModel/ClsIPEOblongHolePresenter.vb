@@ -67,6 +67,7 @@ Namespace ViewModel
         Public Function UpdateMeasurementRoutine(_VWFeature As ClsVWFeature) As Boolean
 
             UpdateMeasurementRoutine = False
+            Dim Size As ClsPCDPointDataWrapper = Nothing
             Try
                 If Not IsChangeFeature() Then
                     Return True
@@ -75,7 +76,7 @@ Namespace ViewModel
 
                 ' One point-data wrapper carries both sizes. The value goes into X with Y and Z at
                 ' 0, and the wrapper is released once after all writes.
-                Dim Size As New ClsPCDPointDataWrapper
+                Size = New ClsPCDPointDataWrapper
 
                 ' Width is written into the radius slot and length into the diameter slot.
                 ' CompareWithMeasurementRoutine reads Var1 against width and Var2 against length,
@@ -113,13 +114,15 @@ Namespace ViewModel
 
                 Next
 
-                Size.FinalReleasePointDataComObject()
+                Return True
             Catch ex As Exception
 
                 CustomMessageBox.Show($"{ex.Message}{vbCrLf}{vbCrLf}UpdateMeasurementRoutine() - {IppDMSFeatureView.Name}",
                                         $"ClsIPERectangularHolePresenter{IppDMSFeatureView.Name}",,
                                          MessageBoxImage.Exclamation)
 
+            Finally
+                If Size IsNot Nothing Then Size.FinalReleasePointDataComObject()
             End Try
 
         End Function
