@@ -189,8 +189,8 @@ Namespace ViewModel
         End Function
 
         ''' <summary>
-        ''' Writes the flagged parts into the program's feature command. The result is True only
-        ''' when nothing is flagged; otherwise it stays False.
+        ''' Writes the flagged parts into the program's feature command. The result is False only
+        ''' when a write fails.
         ''' </summary>
         Public Function UpdateMeasurementRoutine(_VWFeature As ClsVWFeature) As Boolean
             UpdateMeasurementRoutine = False
@@ -236,6 +236,7 @@ Namespace ViewModel
                         _VWFeature.PCDCmd.SetToggleString(PCDLRN.EnCmdToggleString_DSNO.NOMI, PCDLRN.ENUM_FIELD_TYPES.FI_CONSTRUCT_METHOD, 0)
                     End If
                 End If
+                UpdateMeasurementRoutine = True
             Catch ex As Exception
                 CustomMessageBox.Show(String.Concat(ex.Message, vbCrLf, vbCrLf, "UpdateMeasurementRoutine() - ", Me.IppDMSFeatureView.Name), String.Concat("ClsIPEGeometricPresenter - ", Me.IppDMSFeatureView.Name), MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End Try

@@ -107,7 +107,7 @@ Namespace ViewModel
 
         ''' <summary>
         ''' Writes the main axis into both the actual and the nominal set, as MAIN_AXIS data and as
-        ''' XYZ/IJK labels. The result is True only when nothing is flagged.
+        ''' XYZ/IJK labels. The result is False only when a write fails.
         ''' </summary>
         Public Function UpdateMeasurementRoutine(_VWFeature As ClsVWFeature) As Boolean
             UpdateMeasurementRoutine = False
@@ -121,6 +121,7 @@ Namespace ViewModel
                     _VWFeature.PCDFeatCmd.PutData(_outPointData, EnFeatCmd_DataTyp.XYZIJKLabels, EnFeatCmd_DataSet.ACTL, EnFeatCmd_CoordSys.AUTO, "", EnFeatCmd_PlaneType.CONSTR_PLANE)
                     _VWFeature.PCDFeatCmd.PutData(_outPointData, EnFeatCmd_DataTyp.XYZIJKLabels, EnFeatCmd_DataSet.NOM, EnFeatCmd_CoordSys.AUTO, "", EnFeatCmd_PlaneType.CONSTR_PLANE)
                 End If
+                UpdateMeasurementRoutine = True
             Catch ex As Exception
                 CustomMessageBox.Show(String.Concat(ex.Message, vbCrLf, vbCrLf, "UpdateMeasurementRoutine() - ", Me.IppDMSFeatureView.Name), String.Concat(ConstClassName, Me.IppDMSFeatureView.Name), MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End Try

@@ -143,6 +143,8 @@ Namespace ViewModel
                     _VWFeature.PCDFeatCmd.PutData(Punkt, FDATA_TYPES.FD_VECTOR, FDATA_DATASET.FD_DATASET_RESULT, FDATA_COORDSYS.CS_WORK, , ENUM_PLANE_TYPE.PT_NONE)
                 End If
 
+                UpdateMeasurementRoutine = True
+
             Catch ex As Exception
 
                 CustomMessageBox.Show($"{ex.Message}{vbCrLf}{vbCrLf}UpdateMeasurementRoutine() - {IppDMSFeatureView.Name}",

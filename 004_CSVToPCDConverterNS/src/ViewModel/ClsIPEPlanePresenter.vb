@@ -141,6 +141,8 @@ Namespace ViewModel
 
                 End If
 
+                UpdateMeasurementRoutine = True
+
             Catch ex As Exception
 
                 CustomMessageBox.Show($"{ex.Message}{vbCrLf}{vbCrLf}UpdateMeasurementRoutine() - {IppDMSFeatureView.Name}",
@@ -165,7 +167,7 @@ Namespace ViewModel
                 Dim Holeview As Localize_ToolTip = Me.IppDMSFeatureView.Localize.ToolTip
 
 
-                If VWFeature.PCDCmd IsNot Nothing Then
+                If VWFeature.PCDCmd IsNot Nothing AndAlso Me.MainAxisView IsNot Nothing Then
                     ' Only features with IsDCCFeature set or laser features are compared. Any
                     ' other plane stays unmarked after the reset.
                     If VWFeature.PCDCmd.IsDCCFeature OrElse ProcessINSFile.VerifyIf.IsLaserFeature(VWFeature.PCDCmd) Then
