@@ -77,12 +77,13 @@ Public Class ClsIPERoundHolePresenter
 
     Public Function UpdateMeasurementRoutine(ByVal _VWFeature As ClsVWFeature) As Boolean
         UpdateMeasurementRoutine = False
+        Dim IppDMS_PointDataWrapper As ClsPCDPointDataWrapper = Nothing
         Try
 
             ' If nothing is flagged, there is nothing to write, and that counts as success.
             If IsChangeFeature() = False Then Return True
 
-            Dim IppDMS_PointDataWrapper As New ClsPCDPointDataWrapper
+            IppDMS_PointDataWrapper = New ClsPCDPointDataWrapper
 
             ' The feature data is written only when the diameter itself is flagged. The diameter
             ' goes into the point-data wrapper and is put as FD_CURVE data in the rotated and
@@ -109,6 +110,7 @@ Public Class ClsIPERoundHolePresenter
             Return True
         Catch ex As Exception
             CustomMessageBox.Show(ex.Message & vbCrLf & vbCrLf & "UpdateMeasurementRoutine() - " & Me.IppDMSFeatureView.Name, "ClsIPERoundHolePresenter" & Me.IppDMSFeatureView.Name, MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            If IppDMS_PointDataWrapper IsNot Nothing Then IppDMS_PointDataWrapper.FinalReleasePointDataComObject()
         End Try
 
     End Function
