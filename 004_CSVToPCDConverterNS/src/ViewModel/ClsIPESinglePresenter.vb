@@ -54,8 +54,11 @@ Public Class ClsIPESinglePresenter
             IppDMSFeature = _IppDMSFeatureView.IppDMSFeature
 
             ' With no single element, the collections and views stay Nothing and
-            ' VisibilityCalculationNominalElement stays Visible.
-            If IppDMSFeature.IPESingle Is Nothing Then Exit Sub
+            ' VisibilityCalculationNominalElement is set to Collapsed.
+            If IppDMSFeature.IPESingle Is Nothing Then
+                VisibilityCalculationNominalElement = 2
+                Exit Sub
+            End If
 
             _IPESingle = IppDMSFeature.IPESingle
 
