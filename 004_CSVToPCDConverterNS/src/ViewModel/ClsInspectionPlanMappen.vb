@@ -322,6 +322,7 @@ Namespace ViewModel
                 WComm.CommentType = CType(3, ENUM_PCD_COMMENT_TYPES)
                 WComm.Comment = _MappenComment
                 WrpIPEUIDComment.ReDraw()
+                RVal = WrpIPEUIDComment
             Catch ex As Exception
                 Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, NameOfCurrentProc, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
@@ -476,7 +477,7 @@ Namespace ViewModel
                 Dim CommandExecutionTimeConsumption = DateTime.Now
                 WeakReferenceMessenger.Default.Send(WaitCursorMessage)
 
-                Dim ParentCommands = CmdInspectionFilesComment.Parent
+                Dim ParentCommands = CmdInspectionFilesComment?.Parent
                 CSVFeaturesPresenter.FeaturesFromImbeddedPlanInExecutionOrderPresenter.UpdateMappenComment()
                 Trace.WriteLine($"Time to execute {NameOf(Command_WriteMappedIPEFeatureToPCDCommentCommand)} {BasisKlassen.DateHelper.GetFormattedTimeSpan(CommandExecutionTimeConsumption)}")
             Catch ex As Exception
@@ -515,7 +516,7 @@ Namespace ViewModel
             Try
                 Dim CommandExecutionTimeConsumption = DateTime.Now
 
-                Dim ParentCommands = CmdInspectionFilesComment.Parent
+                Dim ParentCommands = CmdInspectionFilesComment?.Parent
 
                 Dim IppFeatureViewList As List(Of ClsIppDMSFeaturePresenter) = System.Windows.Data.CollectionViewSource.GetDefaultView(ListCollectionViewIppFeatures).Cast(Of ClsIppDMSFeaturePresenter).ToList
 
@@ -615,9 +616,9 @@ Namespace ViewModel
             If CSVFeaturesPresenter.VM_PCD IsNot Nothing AndAlso CSVFeaturesPresenter.VM_PCD.IsPCDAccessible Then
                 Dim WCmd = GetInspectionFilesComment(CSVFeaturesPresenter.VM_PCD.ActivePartProgramm.Commands)
                 If WCmd IsNot Nothing Then
-                    ' CanExecute stores the found comment as a side effect. The map, write and
-                    ' clear handlers read CmdInspectionFilesComment.Parent, so they depend on this
-                    ' poll or on an import having set it. Before that it is Nothing.
+                    ' CanExecute stores the found comment as a side effect. The map handler reads
+                    ' CmdInspectionFilesComment.Parent, so it depends on this poll or on an import
+                    ' having set it. Before that it is Nothing.
                     CmdInspectionFilesComment = WCmd
                     Return True
                 End If
@@ -679,6 +680,7 @@ Namespace ViewModel
 
                 Trace.WriteLine($"Time to execute {NameOf(Command_ImportFeaturesFromCommentCommand)} {BasisKlassen.DateHelper.GetFormattedTimeSpan(CommandExecutionTimeConsumption)}")
             Catch ex As Exception
+                WeakReferenceMessenger.Default.Send(New Messages.SwitchCursor(System.Windows.Input.Cursors.Arrow))
                 Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, NameOfCurrentProc, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             End Try
         End Sub
@@ -713,7 +715,7 @@ Namespace ViewModel
             Try
                 Dim CommandExecutionTimeConsumption = DateTime.Now
 
-                Dim ParentCommands = CmdInspectionFilesComment.Parent
+                Dim ParentCommands = CmdInspectionFilesComment?.Parent
 
                 Dim MappedIPEItemList = New ObservableCollection(Of ClsMappedIPEItem)
                 ' Clearing swaps in an empty view, after which CanExecute turns False. The table
