@@ -143,6 +143,8 @@ Namespace ViewModel
                     _VWFeature.PCDFeatCmd.PutData(Punkt, FDATA_TYPES.FD_VECTOR, FDATA_DATASET.FD_DATASET_RESULT, FDATA_COORDSYS.CS_WORK, , ENUM_PLANE_TYPE.PT_NONE)
                 End If
 
+                UpdateMeasurementRoutine = True
+
             Catch ex As Exception
 
                 CustomMessageBox.Show($"{ex.Message}{vbCrLf}{vbCrLf}UpdateMeasurementRoutine() - {IppDMSFeatureView.Name}",
@@ -166,7 +168,7 @@ Namespace ViewModel
                 Dim Holeview As Localize_ToolTip = Me.IppDMSFeatureView.Localize.ToolTip
 
 
-                If VWFeature.PCDCmd IsNot Nothing Then
+                If VWFeature.PCDCmd IsNot Nothing AndAlso MainAxisView IsNot Nothing Then
                     ' Only features with IsDCCFeature set or laser features are compared. For any
                     ' other feature the axis stays unmarked after the reset.
                     If VWFeature.PCDCmd.IsDCCFeature OrElse ProcessINSFile.VerifyIf.IsLaserFeature(VWFeature.PCDCmd) Then
