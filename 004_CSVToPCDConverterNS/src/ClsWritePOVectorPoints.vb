@@ -219,6 +219,21 @@ Public Class ClsWritePOVectorPoints
     End Function
 
     ''' <summary>
+    ''' Example for feature "L12": the point is named "L12_PO", or "L12_PO_N" for a Neben point.
+    ''' For Mercedes and BMWFupa it is always "_L12", whether or not it is a Neben point.
+    ''' </summary>
+    Private Shared Function POPointName(LocCSVFeature As ClsCSVFeature, IsNebenRPS As Boolean) As String
+        Dim FeatureName As String = $"{LocCSVFeature.CSVFeatureName}_PO"
+        If IsNebenRPS Then FeatureName = FeatureName & "_N"
+        Select Case LocCSVFeature.CSVSettings.Firma
+            Case ENUM_COMPANIES.Mercedes,
+                 ENUM_COMPANIES.BMWFupa
+                FeatureName = $"_{LocCSVFeature.CSVFeatureName}"
+        End Select
+        Return FeatureName
+    End Function
+
+    ''' <summary>
     ''' Schreibe Vektorpunkt mit Taster -> POVector_1 - POVector_5
     ''' <list type = "table">
     ''' <listheader> Parameters </listheader>
@@ -299,16 +314,7 @@ Public Class ClsWritePOVectorPoints
                 End If
             End If
 
-            ' Example for feature "L12": the point is named "L12_PO", or "L12_PO_N" for a Neben
-            ' point. For Mercedes and BMWFupa it is always "_L12", whether or not it is a Neben
-            ' point.
-            Dim FeatureName As String = $"{LocCSVFeature.CSVFeatureName}_PO"
-            If IsNebenRPS Then FeatureName = FeatureName & "_N"
-            Select Case LocCSVFeature.CSVSettings.Firma
-                Case ENUM_COMPANIES.Mercedes,
-                     ENUM_COMPANIES.BMWFupa
-                    FeatureName = $"_{LocCSVFeature.CSVFeatureName}"
-            End Select
+            Dim FeatureName As String = POPointName(LocCSVFeature, IsNebenRPS)
             Cmds.InsertionPointAfter(Cmd)
             Dim Cmdx As PCDLRN.Command = Schreibe_AutoVectorFeature_WithACTLThickness(LocCSVFeature, Cmd, LocCSVFeature.X, LocCSVFeature.Y, LocCSVFeature.Z, LocCSVFeature.I, LocCSVFeature.J, LocCSVFeature.K, "<Current Alignment>", FeatureName)
             Sub_AssignArm(Cmdx, ARMASSIGNMENT)
@@ -418,14 +424,7 @@ Public Class ClsWritePOVectorPoints
             ' Example: "L12" plus suffix "_X3" gives the ID "L12_X3". The feature references the
             ' written PO point, such as "L12_PO", which must already be in the program.
             Cmd.ID = $"{LocCSVFeature.CSVFeatureName}{FeatureName}"
-            Dim RefPointID As String = $"{LocCSVFeature.CSVFeatureName}_PO"
-            If i_IsNebenRPS Then RefPointID = RefPointID & "_N"
-            Select Case LocCSVFeature.CSVSettings.Firma
-                Case ENUM_COMPANIES.Mercedes,
-                     ENUM_COMPANIES.BMWFupa
-                    RefPointID = $"_{LocCSVFeature.CSVFeatureName}"
-            End Select
-            Cmd.PutText(RefPointID, ENUM_FIELD_TYPES.REF_ID, 1)
+            Cmd.PutText(POPointName(LocCSVFeature, i_IsNebenRPS), ENUM_FIELD_TYPES.REF_ID, 1)
             Dim CmdFeat As PCDLRN.FeatCmd = Cmd.FeatureCommand
             ' Theoretical point and vector are entered in part coordinates of whichever alignment
             ' is current at the insertion point.
