@@ -15,7 +15,7 @@ Namespace Converter
 
         Private Declare Function DeleteObject Lib "gdi32.dll" (hObject As IntPtr) As Boolean
 
-        Private Shared Function CreateSourceFromBitmap(bitmap As System.Drawing.Bitmap) As BitmapSource
+        Friend Shared Function CreateSourceFromBitmap(bitmap As System.Drawing.Bitmap) As BitmapSource
             Dim hBitmap As IntPtr = bitmap.GetHbitmap()
             Try
                 Return Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())

@@ -11,10 +11,6 @@ Namespace Converter
     Public Class Converter_PCDCommandTypeToImgage
         Implements System.Windows.Data.IValueConverter
 
-        <System.Runtime.InteropServices.DllImport("gdi32.dll")>
-        Private Shared Function DeleteObject(hObject As IntPtr) As Boolean
-        End Function
-
         Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
 
             'Input: Value; source value produced by the binding source.
@@ -46,11 +42,9 @@ Namespace Converter
                 End If
                 ' The GDI bitmap is copied into a new WPF BitmapSource on every conversion.
                 Dim bmpsource As BitmapSource = Nothing
-                Dim hBitmap As IntPtr = image.GetHbitmap
                 Try
-                    bmpsource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions)
+                    bmpsource = Converter_ErrorWarningMessageTypeToImage.CreateSourceFromBitmap(image)
                 Finally
-                    DeleteObject(hBitmap)
                     image.Dispose()
                 End Try
 

@@ -41,10 +41,6 @@ Public Class ViewModel_ErrorWarningMessage
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
-    <System.Runtime.InteropServices.DllImport("gdi32.dll")>
-    Private Shared Function DeleteObject(hObject As IntPtr) As Boolean
-    End Function
-
     ''' <summary>
     ''' This constructor leaves the wrapped message as Nothing. Until ErrorWarningMessage is set,
     ''' ID, Description, AdditionalInformation, Line, Type and File throw.
@@ -74,18 +70,18 @@ Public Class ViewModel_ErrorWarningMessage
             Dim iType As Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS_TYPE
             iType = Me.ErrorWarningMessage.Type
 
-            Dim hBitmap As IntPtr
+            Dim bitmap As System.Drawing.Bitmap
 
             ' When a status feature is present, its Status chooses the icon and the message Type
             ' is ignored. The Type is used only when StatusFeature is Nothing.
             If Not Me.StatusFeature Is Nothing Then
                 Select Case ErrorWarningMessage.StatusFeature.Status
                     Case Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS.ERR
-                        hBitmap = My.Resources.ErrorNew.GetHbitmap()
+                        bitmap = My.Resources.ErrorNew
                     Case Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS.WAR
-                        hBitmap = My.Resources.WarningImage.GetHbitmap()
+                        bitmap = My.Resources.WarningImage
                     Case Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS.INF
-                        hBitmap = My.Resources.Information_3.GetHbitmap()
+                        bitmap = My.Resources.Information_3
                     Case Else
                         Common.WpfCustomControlLib.CustomMessageBox.Show(String.Format("{0} - {1}", ConstClassName, "Sun New(1)"), "Unsupported case", MessageBoxButton.OK, MessageBoxImage.Warning)
                 End Select
@@ -99,22 +95,21 @@ Public Class ViewModel_ErrorWarningMessage
                     Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS_TYPE.Error_Alignment_type_is_unknown, _
                     Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS_TYPE.Error_Alignment_needs_to_exist, _
                     Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS_TYPE.Error_only_RPM_based_alignment_commands_are_allowed
-                        hBitmap = My.Resources.ErrorNew.GetHbitmap()
+                        bitmap = My.Resources.ErrorNew
                     Case Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS_TYPE.Warning_Feature_not_found_in_CSV, _
                     Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS_TYPE.Warning_CSV_Feature_not_found_in_INS, _
                     Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS_TYPE.Warning_Feature_is_using_the_same_PP_Command_number_more_than_one_time, _
                     Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS_TYPE.Warning_Feature_is_using_the_same_PP_Command_Text_more_than_one_time
-                        hBitmap = My.Resources.WarningImage.GetHbitmap()
+                        bitmap = My.Resources.WarningImage
                     Case Else
-                        hBitmap = My.Resources.Information_3.GetHbitmap()
+                        bitmap = My.Resources.Information_3
                 End Select
             End If
 
-            ' This turns the GDI bitmap handle into a WPF BitmapSource. The Image setter raises no
+            ' This turns the bitmap into a WPF BitmapSource. The Image setter raises no
             ' change notification, so the icon has to be assigned here, before any binding reads
             ' it.
-            Me.Image = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
-            DeleteObject(hBitmap)
+            Me.Image = Converter.Converter_ErrorWarningMessageTypeToImage.CreateSourceFromBitmap(bitmap)
 
             ' The lookup key defaults to the CSV feature name, so a Nothing CSV feature ends up in
             ' the Catch.
