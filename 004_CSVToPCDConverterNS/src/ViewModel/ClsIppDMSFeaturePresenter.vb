@@ -376,8 +376,8 @@ Namespace ViewModel
 
         ''' <summary>
         ''' Rebuilds a presenter from a stored mapping item. With a command list, it looks up the
-        ''' command by its UID halves and, when found, takes the command ID as Name. If the command
-        ''' is not found, IsValidUidAssigned stays False and NamePCDFeature stays Nothing.
+        ''' command by its UID halves and, when found, takes the command ID as NamePCDFeature. If the
+        ''' command is not found, IsValidUidAssigned stays False and NamePCDFeature stays Nothing.
         ''' </summary>
         Public Sub New(_MappenItem As Common.SerializableCommentClasses.IPP_DMS.ClsIPEMappenItem, _cmds As PCDLRN.Commands)
             Try
@@ -393,7 +393,7 @@ Namespace ViewModel
                     Dim Cmd As PCDLRN.Command = _cmds.FindByUniqueID(_MappenItem.PCDUidHi, _MappenItem.PCDUidLo)
                     If Cmd IsNot Nothing Then
                         Me.AssignPCDCommandAndUpdateView(Cmd)
-                        Me.Name = Cmd.ID
+                        Me.NamePCDFeature = Cmd.ID
                         Me.IsValidUidAssigned = True
                     End If
                 Else
@@ -992,7 +992,7 @@ Namespace ViewModel
             Get
                 Dim bmSource As System.Windows.Media.Imaging.BitmapSource = Nothing
                 If Me.CSVFeature IsNot Nothing AndAlso Me.CSVFeature.PCDFeatureTypePicture IsNot Nothing Then
-                    bmSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(Me.CSVFeature.PCDFeatureTypePicture.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions())
+                    bmSource = Converter.Converter_ErrorWarningMessageTypeToImage.CreateSourceFromBitmap(Me.CSVFeature.PCDFeatureTypePicture)
                 ElseIf Me.IPEType IsNot Nothing Then
                     bmSource = ClsCSVFeature.GetImageFromName(Me.IPEType.Name, Nothing)
                 End If
@@ -1143,6 +1143,7 @@ Namespace ViewModel
                 If Me.IPEPointView IsNot Nothing Then Me.IPEPointView.UpdateMeasurementRoutine(_VWFeature)
                 If Me.IPECurvePointView IsNot Nothing Then Me.IPECurvePointView.UpdateMeasurementRoutine(_VWFeature)
                 If Me.QCSinglesView IsNot Nothing Then Me.QCSinglesView.UpdateMeasurementRoutine(_VWFeature, Me.FeatureAndOperationPresenter.VM_CSVFeatures, New BackgroundWorker)
+                Success = True
 
             Catch ex As Exception
                 Dim MeThode As String = String.Format("{0} - {1}", ConstClassName, "UpdateMeasurementRoutine")
