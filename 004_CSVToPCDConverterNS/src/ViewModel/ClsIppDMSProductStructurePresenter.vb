@@ -359,13 +359,11 @@ Namespace ViewModel
                         ' above have already put the duplicate into the lists. The lists can then
                         ' hold more entries than the dictionary.
                         PartPresenterDictionary.TryAdd(ppart.SystemID.uuid, ppart)
-                        ' First() throws on a part without features. The Catch below then stops
-                        ' the loop, and RunWorkerCompleted still sees no error, so the views are
-                        ' built from the parts read so far.
-                        Dim Feature1 = ppart.Feature.First()
+                        ' A part without features is listed but not indexed by feature.
+                        Dim Feature1 = ppart.Feature?.FirstOrDefault()
                         ' Only the first feature of a single part is indexed, so lookups by any
                         ' other feature's uuid find nothing.
-                        PartPresenterByFeatureSystemIdDictionary.TryAdd(Feature1.SystemID.uuid, ppart)
+                        If Feature1 IsNot Nothing Then PartPresenterByFeatureSystemIdDictionary.TryAdd(Feature1.SystemID.uuid, ppart)
                     End If
 
                     Dim part2 = TryCast(part, IppDMSServiceLibraryNS.IppDmsNS.Part_Assembly)
