@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports CSVConverter.ViewModel
 Imports Common.BasisKlassen
@@ -68,7 +69,7 @@ Public Class ClsIppPropertyPresenter
          End If
          ' Non-numeric text leaves dValue at 0, so it is shown as a formatted zero, yet the type
          ' is still IS_STRING.
-         If IsNumeric(sValue) Then dValue = CDbl(sValue)
+         If Not Double.TryParse(sValue, NumberStyles.Any, CultureInfo.InvariantCulture, dValue) Then dValue = 0
          StringFormat = _sFormat
          PropertyType = ENUM_TYPE.IS_STRING
          PropertyValue = String.Format(_sFormat, dValue)
