@@ -44,7 +44,7 @@ Partial Public Class ClsIppQCSinglePresenter
          If _QCSingle.SystemID IsNot Nothing Then
             Name = _QCSingle.SystemID.uuid
          End If
-         UuidView = New ClsIppPropertyPresenter(_QCSingle.SystemID.uuid)
+         UuidView = New ClsIppPropertyPresenter(Name)
          ' This relies on Type being set above. The axis text is the tolerance type name, or
          ' Nothing when there is no tolerance type.
          DimensionAxisView = New ClsIppPropertyPresenter(Type)
