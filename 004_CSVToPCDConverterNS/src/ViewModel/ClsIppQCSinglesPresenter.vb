@@ -269,6 +269,7 @@ Namespace ViewModel
 
             Try
                 QCSingles?.ResetChangeStatus()
+                bResult = True
 
             Catch ex As Exception
                 Dim sMessage As String = String.Format("{0} - {1}", ConstClassName, NameOf(ResetChangeStatus))
@@ -588,13 +589,13 @@ Namespace ViewModel
             Dim bResult As Boolean = False
 
             Try
+                'Point-ID über das Dictionary prüfen
+                If (Not IsValidDimensionCommand(sLocationDimensinID, sDictionaryKey)) Then Return False
+
                 'Alle ohne Änderungen
                 QCSingleView.DimensionAxisView.ResetChangeStatus()
                 QCSingleView.LowerToleranceView.ResetChangeStatus()
                 QCSingleView.UpperToleranceView.ResetChangeStatus()
-
-                'Point-ID über das Dictionary prüfen
-                If (Not IsValidDimensionCommand(sLocationDimensinID, sDictionaryKey)) Then Return False
 
                 If (DimensionAxis Is Nothing) Then
                     QCSingleView.DimensionAxisView.IsChangeOnProperty = True
