@@ -996,7 +996,7 @@ Namespace ViewModel
 
                 Title = "Write to Comment"
                 Dim converter As New ImageSourceConverter
-                Me.IconSource = TryCast(converter.ConvertFromInvariantString("pack://application:,,/Images/AddComment.png"), ImageSource)
+                Me.IconSource = TryCast(converter.ConvertFromInvariantString("pack://application:,,,/Images/AddComment.png"), ImageSource)
 
                 If Not DILogfileDir.Exists Then
                     DILogfileDir.Create()

@@ -169,7 +169,7 @@ Namespace ViewModel
                 ' The pack URI is resolved from the application's resources. TryCast yields
                 ' Nothing if the converted value is not an ImageSource, leaving the pane without
                 ' an icon.
-                Dim TempIconSource = IconSourceConverter.ConvertFromInvariantString("pack://application:,,/Images/field-mapping.png")
+                Dim TempIconSource = IconSourceConverter.ConvertFromInvariantString("pack://application:,,,/Images/field-mapping.png")
                 IconSource = TryCast(TempIconSource, ImageSource)
 
                 Success = True

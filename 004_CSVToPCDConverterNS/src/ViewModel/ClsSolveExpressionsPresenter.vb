@@ -81,7 +81,7 @@ Public Class ClsReadFromCommandPresenter
             Title = "Read from Command"
             CanClose = True
             Dim imgConv As New ImageSourceConverter
-            Dim imgObj = imgConv.ConvertFromInvariantString("pack://application:,,/Images/ReadFromCommand.png")
+            Dim imgObj = imgConv.ConvertFromInvariantString("pack://application:,,,/Images/ReadFromCommand.png")
             Me.IconSource = TryCast(imgObj, System.Windows.Media.ImageSource)
             success = True
         Catch ex As Exception

@@ -184,7 +184,7 @@ Namespace ViewModel
                 Dim imgConverter As New System.Windows.Media.ImageSourceConverter()
 
                 ' Convert the invariant string to an image source
-                Dim _objValue = CType(imgConverter.ConvertFromInvariantString("pack://application:,,/Images/MeasurementRoutine.png"), System.Windows.Media.ImageSource)
+                Dim _objValue = CType(imgConverter.ConvertFromInvariantString("pack://application:,,,/Images/MeasurementRoutine.png"), System.Windows.Media.ImageSource)
 
                 IconSource = TryCast(_objValue, System.Windows.Media.ImageSource)
 
