@@ -423,15 +423,14 @@ Namespace ViewModel
                     _Command_MarkGroup = New RelayCommand.RelayCommand(
                         Sub(Parameter As Object)
                             Try
-                                ' Precondition: the parameter must be a ListCollectionView whose
-                                ' SourceCollection is a
-                                ' ViewModel_FeaturesAndOperationsInExecutionOrder. Otherwise a
+                                ' Precondition: the parameter must be a ListCollectionView.
+                                ' Otherwise the
                                 ' cast yields Nothing, the next member access throws, and the
                                 ' catch shows the message.
                                 Dim CollectionView As ListCollectionView = TryCast(Parameter, ListCollectionView)
-                                ' The selected item is read through VM_SortedLists of the source
+                                ' The selected item is read through VM_SortedLists of the
                                 ' presenter, not from this instance's SelectedItem.
-                                Dim SelectedItem As ViewModel_FeatureAndOperation = TryCast(CollectionView.SourceCollection, ViewModel_FeaturesAndOperationsInExecutionOrder).VM_SortedLists.SelectedItem
+                                Dim SelectedItem As ViewModel_FeatureAndOperation = FeaturesAndOprPresenter.VM_SortedLists.SelectedItem
                                 ' The first sort description is taken as the group key. The views
                                 ' built in the constructor keep the grouping property as their
                                 ' first sort key, and this code relies on that.
@@ -495,7 +494,7 @@ Namespace ViewModel
                                 For Each Fao As ViewModel_FeatureAndOperation In CollectionView
                                     Fao.IsMarkedForWriteIt = False
                                 Next
-                                Dim SelectedItem As ViewModel_FeatureAndOperation = TryCast(CollectionView.SourceCollection, ViewModel_FeaturesAndOperationsInExecutionOrder).VM_SortedLists.SelectedItem
+                                Dim SelectedItem As ViewModel_FeatureAndOperation = FeaturesAndOprPresenter.VM_SortedLists.SelectedItem
 
                                 Dim SD As SortDescription = CollectionView.SortDescriptions.Item(0)
                                 Dim PropertyName As String = SD.PropertyName
