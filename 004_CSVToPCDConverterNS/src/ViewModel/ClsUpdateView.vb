@@ -21,8 +21,8 @@ Namespace ViewModel
 
 #Region "Fields und Objects"
         ''' <summary>
-        ''' Snapshot of the view, rebuilt on each Refresh. Worker threads read it by position, so
-        ''' its order must match the view while they run.
+        ''' Snapshot of the view, rebuilt on each Refresh that starts a run. Worker threads read it by
+        ''' position, so its order must match the view while they run.
         ''' </summary>
         Private FeaturesAndOperationList As List(Of ViewModel_FeatureAndOperation)
         Private ReadOnly IsMultiThreadingEnabled As Boolean
@@ -93,17 +93,22 @@ Namespace ViewModel
             Try
                 ' Copies the default view in its current sort and filter order, because
                 ' ThreadWorkUpdateFeaturePresenter picks entries by position.
-                Me.FeaturesAndOperationList = New List(Of ViewModel_FeatureAndOperation)
+                If Not AsyncWorker.IsBusy Then
+                    Me.FeaturesAndOperationList = New List(Of ViewModel_FeatureAndOperation)
 
-                ' If the default view is not a ListCollectionView, TryCast gives Nothing, and the
-                ' For Each throws into the Catch.
-                columnsView = TryCast(CollectionViewSource.GetDefaultView(FeaturesAndOprPresenter.CollectionView_FeatureAndOperation), ListCollectionView)
-                For Each col In columnsView
-                    Me.FeaturesAndOperationList.Add(DirectCast(col, ViewModel_FeatureAndOperation))
-                Next
+                    ' If the default view is not a ListCollectionView, TryCast gives Nothing, and the
+                    ' For Each throws into the Catch.
+                    columnsView = TryCast(CollectionViewSource.GetDefaultView(FeaturesAndOprPresenter.CollectionView_FeatureAndOperation), ListCollectionView)
+                    For Each col In columnsView
+                        Me.FeaturesAndOperationList.Add(DirectCast(col, ViewModel_FeatureAndOperation))
+                    Next
+                End If
 
                 ' Das neue Programm "Asynchron" ausführen, in einem extra Thread, 
                 ' Voraussetzung ist, die zugeordneten Funktions & Ereignisbehandler wurden bereits instanziiert. Wichtig beim updaten von UI Elementen
+                RemoveHandler AsyncWorker.ProgressChanged, AddressOf BwAsync_UpdateViewProgressChanged
+                RemoveHandler AsyncWorker.RunWorkerCompleted, AddressOf BwAsync_UpdateViewRunWorkerCompleted
+                RemoveHandler AsyncWorker.DoWork, AddressOf BwAsync_UpdateViewDoWork
                 AddHandler AsyncWorker.ProgressChanged, AddressOf BwAsync_UpdateViewProgressChanged
                 AddHandler AsyncWorker.RunWorkerCompleted, AddressOf BwAsync_UpdateViewRunWorkerCompleted
                 AddHandler AsyncWorker.DoWork, AddressOf BwAsync_UpdateViewDoWork
@@ -117,6 +122,7 @@ Namespace ViewModel
                 If AsyncWorker.IsBusy Then
                     AsyncWorker.CancelAsync()
                 Else
+                    Me.iCount = 0
                     AsyncWorker.RunWorkerAsync()
                 End If
 
@@ -141,15 +147,15 @@ Namespace ViewModel
 
             For iIndex As Integer = readArea.StartIndex To readArea.EndIndex
                 ' Stops handing out entries once every entry of the view has been taken.
-                If Me.iCount < Me.FeaturesAndOprPresenter.CollectionView_FeatureAndOperation.Count Then
+                Dim iClaimed As Integer = Threading.Interlocked.Increment(Me.iCount)
+                If iClaimed <= Me.FeaturesAndOperationList.Count Then
                     Dim iPercentage As Integer
                     Dim feature As ViewModel_FeatureAndOperation
 
-                    Me.iCount += 1
                     ' Example: entry 1 of 3 gives 1 / 3 * 100 = 33.33, which CInt rounds to 33.
-                    iPercentage = CInt(Me.iCount / Me.FeaturesAndOprPresenter.CollectionView_FeatureAndOperation.Count * 100)
+                    iPercentage = CInt(iClaimed / Me.FeaturesAndOprPresenter.CollectionView_FeatureAndOperation.Count * 100)
 
-                    feature = Me.FeaturesAndOperationList(iCount - 1)
+                    feature = Me.FeaturesAndOperationList(iClaimed - 1)
                     ' Reset before the lookups, so an entry that is not found again does not keep
                     ' an index from an earlier refresh.
                     feature.IndexInPP = ViewModel_FeatureAndOperation.INDEX_Int32MaxValue
