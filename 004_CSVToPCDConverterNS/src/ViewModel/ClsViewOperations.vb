@@ -135,11 +135,9 @@ Namespace ViewModel
                                         ' das eigentliche Feature white it als True weitergeben
                                         feature.IsMarkedForWriteIt = True
 
-                                        ' Returns after the first calculated element. The
-                                        ' remaining DMS features and the VA/VB/VC pass below are
-                                        ' then not processed in this call.
+                                        ' The loop continues with the remaining DMS features,
+                                        ' and the VA/VB/VC pass below runs afterwards.
                                         isMarkedAsWriteIt = True
-                                        Return isMarkedAsWriteIt
                                     End If
                                 End With
                             Next
@@ -210,8 +208,8 @@ Namespace ViewModel
 
                                     End If
                                 Else
-                                    ' Here the operation is looked up by its Name, not by an ID.
-                                    Dim cVM_FeatureAndOperationOperation As ViewModel_FeatureAndOperation = Me.VM_CSVFeatures.VM_FeaturesAndOperationsInExecutionOrder.FindByID(oVM_CSVFeature.OPR.Name)
+                                    ' Here the operation is looked up by its ID.
+                                    Dim cVM_FeatureAndOperationOperation As ViewModel_FeatureAndOperation = Me.VM_CSVFeatures.VM_FeaturesAndOperationsInExecutionOrder.FindByID(oVM_CSVFeature.OPR.ID)
                                     If cVM_FeatureAndOperationOperation IsNot Nothing Then
                                         cVM_FeatureAndOperationOperation.IsMarkedForWriteIt = True
                                     End If
