@@ -46,9 +46,8 @@ Namespace ViewModel
                     AddChildren(Me.Filter.Statements, FilterBitOnLayerPaneView)
                 End If
 
-                ' This constructor is the only one that assigns Localize, and it does so after the
-                ' children are added. A failure in AddChildren is caught inside that method, so
-                ' this assignment still runs.
+                ' Localize is assigned after the children are added. A failure in AddChildren is
+                ' caught inside that method, so this assignment still runs.
                 Localize = FilterBitOnLayerPaneView.CSVFeaturesPresenter.Localize
 
             Catch ex As Exception
@@ -60,6 +59,7 @@ Namespace ViewModel
             MyBase.New
             Try
                 AddChildren(_FilterStatementOrGroup, FilterBitOnLayerPaneView)
+                Localize = FilterBitOnLayerPaneView.CSVFeaturesPresenter.Localize
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message, String.Format(CultureInfo.CurrentCulture, "{0} - Sub New()", "ClsFilterView"), MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
@@ -226,8 +226,8 @@ Namespace ViewModel
                 ' the new value stays stored.
                 Me.UpdateFilter()
 
-                ' This notifies under the name "value", with a lowercase first letter.
-                Me.OnPropertyChanged("value")
+                ' This notifies under the property name "Value".
+                Me.OnPropertyChanged("Value")
             End Set
             Get
                 Return _Value
