@@ -69,7 +69,7 @@ Public Class PCDApplicationPresenter
             ' A pack URI resolved against the application's resources. If the image is missing,
             ' the conversion throws and the warning is shown. Title is already set at that point
             ' and the result is False.
-            Dim imgObj = imgConv.ConvertFromInvariantString("pack://application:,,/Images/PCDApplication.png")
+            Dim imgObj = imgConv.ConvertFromInvariantString("pack://application:,,,/Images/PCDApplication.png")
             ' TryCast leaves IconSource as Nothing when the converted object is not an
             ' ImageSource.
             Me.IconSource = TryCast(imgObj, System.Windows.Media.ImageSource)
