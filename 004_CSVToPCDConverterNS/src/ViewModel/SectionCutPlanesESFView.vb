@@ -221,6 +221,7 @@ Namespace ViewModel
             Next
             Me.CollectionView_SectionCutPlanes = New ListCollectionView(AllDistinctSectionCutPlanes)
             Me.CollectionView_SectionCutPlanes.GroupDescriptions.Add(PrGrDescription_SetID)
+            OnPropertyChanged("CollectionView_SectionCutPlanes")
             ' Refreshes the feature list so it shows the new plane IDs and SetIDs.
             Me.ESFView.CollectionView_FeatureAndOperation.Refresh()
 
