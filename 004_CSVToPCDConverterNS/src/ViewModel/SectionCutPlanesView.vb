@@ -182,7 +182,7 @@ Public Class SectionCutPlanesView
 
                 ' This view sits on the plain list, not on the ObservableCollection. Items added
                 ' to or removed from the collection later do not appear here.
-                CollectionView_SectionCutPlanes = New ListCollectionView(CSVFeature_SectionCutPlanes)
+                CollectionView_SectionCutPlanes = New ListCollectionView(GroupedSectionCutPlanes)
 
                 If CSVFeature_SectionCutPlanes.Count > 0 Then
                     ' The first plane is preselected so the detail area has an item to show when
@@ -213,6 +213,7 @@ Public Class SectionCutPlanesView
 
             ' Enable progress reporting
             AsyncWorker.WorkerReportsProgress = True
+            AsyncWorker.WorkerSupportsCancellation = True
 
             VM_MainWindow.Cursor = Cursors.Arrow
             PresenterServices.PumpEvents()
@@ -540,6 +541,11 @@ Public Class SectionCutPlanesView
             Select Case Common.ProcessIPDFile.ProcessIPDFile.IPDDefaults.ImportIPDFileAndManageAllConditions(VM_CSVFeatures.CSVFeatures.IPDDefaults, IPDFileName, Avalon_Window.WindowTitle)
                 ' Only NONE aborts. AVAILABLE, MORETHANONE and ERROR all continue to the write.
                 Case Common.ProcessIPDFile.ProcessIPDFile.IPDDefaults.ENUM_IPDFILE.NONE 'Nicht möglich, wird beim Erstellen der Liste abgefangen, also hier kein Einlesen möglich, Vorgang abbrechen oder nochmal Button drücken
+                    VM_StatusBar.Hauptaktivität.Text = VM_CSVFeatures.Localize.Activity.Ready
+                    prgBar.Visibility = Visibility.Hidden
+                    VM_StatusBar.Progress.Visibility = Visibility.Collapsed
+                    VM_CSVFeaturesView.Cursor = Cursors.Arrow
+                    PresenterServices.PumpEvents()
                     Exit Sub
 
                 Case Common.ProcessIPDFile.ProcessIPDFile.IPDDefaults.ENUM_IPDFILE.AVAILABLE 'Verfügbar, Vorhanden, herrschen > Alles gut
@@ -636,6 +642,11 @@ Public Class SectionCutPlanesView
             Dim wPP As New ClsPPWrapper(AClsPCD.ActivePartProgram)
 
             For Each SectionCutPlane As ViewModel_CSVFeature In SectionCutPlanesList
+
+                If Me.AsyncWorker.CancellationPending Then
+                    e.Cancel = True
+                    Exit For
+                End If
 
                 ' Gives a 1-based position within the filtered view. Example: the third of 10
                 ' items reports "3 of 10" and ReportProgress(3).
