@@ -28,7 +28,7 @@ Public Class SettingsESFMatchCADView
         ' always completes.
         Try
 
-            Me.IconSource = TryCast(ISC.ConvertFromInvariantString("pack://application:,,/Images/MappenCAD.png"), ImageSource)
+            Me.IconSource = TryCast(ISC.ConvertFromInvariantString("pack://application:,,,/Images/MappenCAD.png"), ImageSource)
             SettingsViewModel = _SettingsViewModel
 
             Me.Title = "Update CAD"
