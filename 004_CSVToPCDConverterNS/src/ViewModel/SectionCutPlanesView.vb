@@ -651,6 +651,7 @@ Public Class SectionCutPlanesView
                 ' Gives a 1-based position within the filtered view. Example: the third of 10
                 ' items reports "3 of 10" and ReportProgress(3).
                 Dim i As Integer = SectionCutPlanesList.IndexOf(SectionCutPlane) + 1
+                StatusBarInfo = New ClsStatusBarInfo With {.PGBMaximum = SectionCutPlanesList.Count}
                 StatusBarInfo.Message = $"{WritingSectionCutPlaneForActivity} - {SectionCutPlane.CSVFeatureName} {i} {ofActivity} {SectionCutPlanesList.Count}"
 
 

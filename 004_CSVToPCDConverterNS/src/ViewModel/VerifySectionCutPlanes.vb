@@ -152,10 +152,10 @@ Namespace ViewModel
 
                         REM Check, ob Section Cut Plane bereits im Programm vorhanden ist
                         Dim CSVFeatureIndex As Integer = .IndexOf(CSVFeature) + 1
-                        ' Every report passes the same StatusBarInfo instance. The text shown is
-                        ' whatever Message holds when the UI thread handles the event, which may
-                        ' belong to a later plane. The index is 1-based, so the third plane
-                        ' reports 3 of MaxCount.
+                        ' Every report passes its own StatusBarInfo instance, so the text shown
+                        ' always belongs to the plane of that report. The index is 1-based, so the
+                        ' third plane reports 3 of MaxCount.
+                        StatusBarInfo = New Common.BasisKlassen.ClsStatusBarInfo With {.PGBMaximum = MaxCount}
                         StatusBarInfo.Message = $"{msg01} - {CSVFeature.CSVFeatureName} {CSVFeatureIndex} {msg02} {MaxCount}"
 
                         REM Prüfen, ob SCP bereits vorhanden ist
