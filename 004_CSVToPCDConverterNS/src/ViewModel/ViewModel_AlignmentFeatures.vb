@@ -259,11 +259,15 @@ Namespace ViewModel
                     If ItemGroup IsNot Nothing Then
                         ' When the group label exists, the range grows at both ends. It starts at
                         ' the group command and ends at the first command of Type 753 at or after
-                        ' the end label. The loop relies on Next() moving ItemEnd itself.
+                        ' the end label, or at the end label when none follows. The loop relies on
+                        ' Next() moving ItemEnd itself.
                         Dim UID As New Common.PCDWrapper.ClsUID(ItemEnd)
                         ' hier muss der letzte Befehl vor dem KOPF gelöscht werden
                         Do Until CInt(ItemEnd.Type) = 753
-                            ItemEnd.Next()
+                            If Not ItemEnd.Next() Then
+                                ItemEnd = cmds.Item(lbl_E)
+                                Exit Do
+                            End If
                         Loop
                         ItemStart = ItemGroup
                     End If
@@ -348,7 +352,10 @@ Namespace ViewModel
                         ' Same range widening as in Command_RemoveAlignmentFromPCDFkt, so the
                         ' execution block covers exactly what removal would delete.
                         Do Until CInt(ItemEnde.Type) = 753
-                            ItemEnde.Next()
+                            If Not ItemEnde.Next() Then
+                                ItemEnde = cmds.Item(Eigene_Label_Alignment_E)
+                                Exit Do
+                            End If
                         Loop
                         ItemStart = ItemGruppe
                     End If
@@ -567,6 +574,7 @@ Namespace ViewModel
                 For Each ClsFeatureAndOprInAlignmentView As ClsFeatureAndOprInAlignmentView In Me.AlignmentFeaturesFromCSVFileListView
                     ClsFeatureAndOprInAlignmentView.FeatureAndOprView.IsMarkedForWriteIt = True
                 Next
+                isSuccessful = True
 
 
             Catch ex As Exception
