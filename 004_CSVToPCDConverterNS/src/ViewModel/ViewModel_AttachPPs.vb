@@ -113,8 +113,8 @@ Namespace ViewModel
     End Property
     ''' <summary>
     ''' Searches in collection order and returns the first command with sID, setting
-    ''' ViewModel_AttachPP to its owner. An attached file that PCD no longer has open ends the whole
-    ''' search. On no match or an error, both results are Nothing and errors are only shown.
+    ''' ViewModel_AttachPP to its owner. An attached file that PCD no longer has open is skipped.
+    ''' On no match or an error, both results are Nothing and errors are only shown.
     ''' </summary>
     Public Function Find_CmdByID_InAllAttachedPPs(sID As String, PCD As PCDLRN.Application, ByRef ViewModel_AttachPP As ViewModel_AttachPP) As PCDLRN.Command
       Dim item As PCDLRN.Command = Nothing
@@ -123,7 +123,7 @@ Namespace ViewModel
         For Each AttachPP As ViewModel_AttachPP In Me
           Dim PP As PCDLRN.PartProgram = PCD.PartPrograms.Item(AttachPP.FileName)
           If PP Is Nothing Then
-            Exit For
+            Continue For
           End If
           item = PP.Commands.Item(sID)
           If item IsNot Nothing Then
@@ -138,7 +138,7 @@ Namespace ViewModel
     End Function
     ''' <summary>
     ''' Same search as Find_CmdByID_InAllAttachedPPs: the first match in collection order wins, and
-    ''' a file not open in PCD stops it.
+    ''' a file not open in PCD is skipped.
     ''' </summary>
     Public Function Find_CmdByID_InAttachedPP(sID As String, PCD As PCDLRN.Application, ByRef ViewModel_AttachPP As ViewModel_AttachPP) As PCDLRN.Command
       Dim item As PCDLRN.Command = Nothing
@@ -147,7 +147,7 @@ Namespace ViewModel
         For Each AttachPP As ViewModel_AttachPP In Me
           Dim PP As PCDLRN.PartProgram = PCD.PartPrograms.Item(AttachPP.FileName)
           If PP Is Nothing Then
-            Exit For
+            Continue For
           End If
           item = PP.Commands.Item(sID)
           If item IsNot Nothing Then
