@@ -217,16 +217,10 @@ Namespace ViewModel
                 ElseIf Me.PCDFeatureTypePicture IsNot Nothing Then
 
                     Dim BMP As System.Drawing.Bitmap = Me.PCDFeatureTypePicture
-                    Dim hBmp As IntPtr = BMP.GetHbitmap()
-                    ' Int32Rect.Empty copies the whole bitmap, and FromEmptyOptions keeps its
-                    ' original size.
-                    Me.ImageSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBmp,
-                                                                           IntPtr.Zero,
-                                                                           System.Windows.Int32Rect.Empty,
-                                                                           BitmapSizeOptions.FromEmptyOptions())
+                    ' The whole bitmap is copied at its original size, and its GDI handle is freed.
+                    Me.ImageSource = Converter.Converter_ErrorWarningMessageTypeToImage.CreateSourceFromBitmap(BMP)
                 End If
 
-                bReturn = True
                 ' Dictionary.Add throws on a duplicate key, so this method can run only once per
                 ' instance. PropertyStates must already be created before the call.
                 PropertyStates.Add("IsChangeOn_X", False)
@@ -258,6 +252,7 @@ Namespace ViewModel
                 PropertyStates.Add("IsChangeOn_T1", False)
                 PropertyStates.Add("IsChangeOn_T2", False)
                 PropertyStates.Add("IsChangeOn_T3", False)
+                bReturn = True
 
             Catch ex As Exception
                 Dim Message As String
@@ -341,6 +336,7 @@ Namespace ViewModel
 
                 isInternalChange = False
             Catch ex As Exception
+                isInternalChange = False
                 Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message & System.Environment.NewLine & System.Environment.NewLine & Me.ID, ConstProcName, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
         End Sub
