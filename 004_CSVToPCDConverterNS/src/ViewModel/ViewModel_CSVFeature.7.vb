@@ -157,6 +157,7 @@ Partial Public Class ViewModel_CSVFeature
             ' slot therefore overwrite each other's RoleName, and the last call wins.
             If VWFeature IsNot Nothing Then
                 VWFeature.RoleName = RoleEnum
+                functionReturnValue = True
             End If
 
         Catch ex As Exception
@@ -486,6 +487,7 @@ Exit_Function:
                 ' When the condition fails, both fields keep whatever they held before.
                 _VM_BMWIppChanges = New ViewModel_BMWIppChanges(Me)
                 _VM_BMWIppProperties = New ViewModel_BMWIppProperties(CSVFeature, Me)
+                functionReturnValue = True
             End If
         Catch ex As Exception
             Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, "ViewModel_CSVFeature - Initialize_BMWIppProperties()", MessageBoxButton.OK, MessageBoxImage.Warning)
