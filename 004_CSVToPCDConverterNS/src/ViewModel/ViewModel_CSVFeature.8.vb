@@ -188,10 +188,11 @@ Partial Public Class ViewModel_CSVFeature
                 writer.Schreibe_Taster(cmd, 2, CSVFeature.CSVSettings.InkrementB)
                 writer.Schreibe_MoveCenterElementsitz(cmd, 2, 10D)
                 writer.Schreibe_AutoFeature(cmd)
+                IsAlreadyPresentInPP = True
                 If vmInExecutionOrder IsNot Nothing Then
-                    ' The lookup uses the anchor command's ID, so the entry with that ID is the
-                    ' one marked present.
-                    Dim vmFound As ViewModel_FeatureAndOperation = vmInExecutionOrder.FindByID(cmd.ID)
+                    ' The lookup uses this feature's ID, so the entry for the written feature is
+                    ' the one marked present.
+                    Dim vmFound As ViewModel_FeatureAndOperation = vmInExecutionOrder.FindByID(ID)
                     If vmFound IsNot Nothing Then
                         vmFound.IsAlreadyPresentInPP = True
                     End If
