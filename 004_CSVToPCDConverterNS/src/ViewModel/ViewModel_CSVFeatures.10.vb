@@ -270,10 +270,10 @@ Namespace ViewModel
                 ' program, only the file name is kept.
                 If objPartProgram IsNot Nothing AndAlso FI_Probe IsNot Nothing AndAlso FI_Probe.Exists Then
                     Dim ProbeName As String = FI_Probe.Name
-                    ' Replace is case-sensitive. "Probe1.prb" gives "PROBE1", while "Probe1.PRB"
-                    ' gives "PROBE1.PRB". The result has to match a probe name in the active
+                    ' The extension is removed in any case, so "Probe1.prb" and "Probe1.PRB" both
+                    ' give "PROBE1". The result has to match a probe name in the active
                     ' program.
-                    ProbeName = ProbeName.Replace(".prb", "").ToUpper()
+                    ProbeName = Regex.Replace(ProbeName, "\.prb", "", RegexOptions.IgnoreCase).ToUpper()
                     Dim objProbe As PCDLRN.Probe = objPartProgram.Probes.Item(ProbeName)
                     Dim CurrentItem As ProbedatItem = Nothing
                     Dim ParentItem As ProbedatItem = Nothing
