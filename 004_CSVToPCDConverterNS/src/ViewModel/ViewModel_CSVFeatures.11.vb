@@ -194,9 +194,8 @@ Namespace ViewModel
                                                                                filename = Me.VM_PCD.PCD.ActivePartProgram.Name.Split("."c, StringSplitOptions.None)(0) & ".xml"
                                                                            End If
                                                                            Dim newFileInfo As IO.FileInfo = s_fileDialogService.PickSaveFile(New Services.FileDialogOptions() With {.Title = "Select CM File", .InitialDirectory = CMLastDirectory, .DefaultFileName = filename, .DefaultExtension = ".xml", .FilterDisplayName = "XMLDataAccess File", .FilterPattern = "*.xml"})
-                                                                           ' When the dialog returns Nothing, only the settings
-                                                                           ' update is skipped; the save below still runs with
-                                                                           ' the file taken from the stored last path.
+                                                                           ' When the dialog returns Nothing, the save is not
+                                                                           ' performed.
                                                                            If newFileInfo IsNot Nothing Then
                                                                                CMLastFileInfo = newFileInfo
                                                                                ' The chosen path is stored in the user settings and
@@ -205,6 +204,8 @@ Namespace ViewModel
                                                                                My.Settings.LetzteStatusCMDatei = CMLastFileInfo.FullName
                                                                                My.Settings.Save()
                                                                                Me.VM_CSVSettings.LetzteStatusCMDatei = CMLastFileInfo.FullName
+                                                                           Else
+                                                                               Return
                                                                            End If
                                                                            Dim OnlyChecked As Boolean = True
                                                                            Dim statusSaver As ClsChangeManagerSaveStatus = New ClsChangeManagerSaveStatus(Me)
@@ -216,8 +217,8 @@ Namespace ViewModel
 
 
                                                                    End Function, Function()
-                                                                                     ' Saving is always enabled. The file is chosen, or
-                                                                                     ' taken from settings, inside the handler.
+                                                                                     ' Saving is always enabled. The file is chosen
+                                                                                     ' inside the handler.
                                                                                      Return True
                                                                                  End Function)
                 End If
