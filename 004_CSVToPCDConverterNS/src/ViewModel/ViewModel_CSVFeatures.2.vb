@@ -156,11 +156,11 @@ Namespace ViewModel
                 If Not IsLizensePresent() Then Return
 
                 Dim dInit As DirectoryInfo = Nothing
-                ' The stored path is used only if it names an existing directory. An empty
-                ' setting, a missing folder or a path that is not a directory falls back to My
+                ' The folder of the stored INS file is used only if it exists. An empty
+                ' setting or a missing folder falls back to My
                 ' Documents.
-                If My.Settings.sLastSelectedCSVFile <> String.Empty Then
-                    Dim d As New DirectoryInfo(My.Settings.sLastSelectedCSVFile)
+                If My.Settings.sLastSelectedINSFile <> String.Empty Then
+                    Dim d As New DirectoryInfo(Path.GetDirectoryName(My.Settings.sLastSelectedINSFile))
                     If d.Exists Then dInit = d
                 End If
                 If dInit Is Nothing Then
