@@ -210,7 +210,7 @@ Partial Public Class ViewModel_CSVFeatures
                     ' caller.
                     Throw New Exception("Not yet supported : " & VM_CSVSettings.Firma.ToString)
             End Select
-            bRetVal = False
+            bRetVal = True
         Catch ex As Exception
             ' Shown as information rather than as an error.
             s_dialogService.ShowInformation(ex.Message, String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, NameOf(ResetCompareThresholdsIfNeeded)))
