@@ -378,6 +378,8 @@ Namespace ViewModel
                 ' results just computed.
                 VM_ErrorWarningMessages = New ViewModel_ErrorsWarningsMessages(_CSVFeatures, Me)
 
+                Update_ViewModel = True
+
             Catch ex As Exception
                 s_DialogService.ShowError(ex.Message, sProcedureName)
             End Try
@@ -444,9 +446,9 @@ Namespace ViewModel
                     _Localize = _AvalonWorkspaceView.Localize
                     sXmlSettings = _AvalonWorkspaceView.CSVSettings
                 Else
+                    sXmlSettings = New XMLSettingsReader().GetSettings
                     Common.Localization.CSVKonverter.Resources.ResourceCSVConverter.Culture = sXmlSettings.SelectedCulture
                     _Localize = New Common.Localization.CSVConverterView.ViewModel.LocalizeCSV
-                    sXmlSettings = New XMLSettingsReader().GetSettings
                 End If
 
                 CSVFeaturesToCompare = New ClsCSVFeatures(sXmlSettings, Localize)
@@ -591,7 +593,9 @@ Namespace ViewModel
 
                 ' The handlers below run last. If any construction above throws, the members
                 ' already built stay assigned and the error is shown.
-                AddHandler DebugSettingsPresenter.ShowDebugControlPropertyChanged, AddressOf UpdateVisibility
+                If DebugSettingsPresenter IsNot Nothing Then
+                    AddHandler DebugSettingsPresenter.ShowDebugControlPropertyChanged, AddressOf UpdateVisibility
+                End If
 
             Catch ex As Exception
                 s_DialogService.ShowError(ex.Message, sProcedureName)
