@@ -406,20 +406,23 @@ Namespace ViewModel
                     Return
                 End If
                 ' The export path depends on the inspection file type: IPP_DMS exports at once,
-                ' and BMW_IPP creates a new export pane presenter.
+                ' and BMW_IPP opens the export pane, creating its presenter when none is open.
                 Select Case AccessTheInspectionFilesComment.InspectionFiles.InspectionFilesType
                     Case ClsInspectionFiles.ENUM_INPECTIONFILES_TYPE.IPP_DMS
                         Dim exportToIppDMS As New ClsExportToBMWIppDMS(Me)
                         exportToIppDMS.ExportToBMWIppDMS_FromBackgroundWorker()
                     Case ClsInspectionFiles.ENUM_INPECTIONFILES_TYPE.BMW_IPP
-                        ExportToBMWIppPresenter = New ClsExportToBMWIppPanePresenter(Me)
+                        Dim existingExportPane As ClsExportToBMWIppPanePresenter = VM_AvalonWorkspace._files.OfType(Of ClsExportToBMWIppPanePresenter)().FirstOrDefault()
+                        If existingExportPane Is Nothing Then
+                            ExportToBMWIppPresenter = New ClsExportToBMWIppPanePresenter(Me)
+                            VM_AvalonWorkspace._files.Add(ExportToBMWIppPresenter)
+                        Else
+                            ExportToBMWIppPresenter = existingExportPane
+                        End If
+                        ' The presenter is selected even when a matching pane already exists in the
+                        ' workspace.
+                        ExportToBMWIppPresenter.IsSelected = True
                 End Select
-                If CType(VM_AvalonWorkspace._files.Where(Function(f) TypeOf f Is ClsExportToBMWIpp).FirstOrDefault(), ClsExportToBMWIpp) Is Nothing Then
-                    VM_AvalonWorkspace._files.Add(ExportToBMWIppPresenter)
-                End If
-                ' The presenter is selected even when a matching pane already exists in the
-                ' workspace.
-                ExportToBMWIppPresenter.IsSelected = True
             Catch ex As Exception
                 s_dialogService.ShowError(ex.Message, methodName)
             End Try
