@@ -183,6 +183,7 @@ Namespace ViewModel
                 TimeItTakesList.Add(timeitTakes)
                 IsBusy = False
             Catch ex As Exception
+                IsBusy = False
                 s_dialogService.ShowError(ex.Message, sMethodeName)
             End Try
         End Sub
@@ -232,11 +233,10 @@ Namespace ViewModel
                     ' features discarded.
                     m_AllCSVFeatures = New ClsCSVFeatures 'reset CSVFeatures, so that there will be no probably orphaned Feature commands persist in PCDMIS.
 
-                    ' String.Contains is an ordinal, case-sensitive match, and Option Compare Text
-                    ' does not change it, so "part_PLAN.xml" falls through to the exception. The
-                    ' whole path is tested, so a folder named "x_plan" also selects this branch,
-                    ' and "_plan" wins over "_structure" when both occur.
-                    If fileInfo.FullName.Contains("_plan") Then
+                    ' Only the file name is tested, ignoring case, so "part_PLAN.xml" selects this
+                    ' branch and the folder name plays no part. "_plan" wins over "_structure"
+                    ' when both occur.
+                    If fileInfo.Name.IndexOf("_plan", StringComparison.OrdinalIgnoreCase) >= 0 Then
                         'the import of a product structure is necessary, unless reloaded inspection plan form last converrter session
                         ImportIppDms.ProductStructureUpdateCommentMode = ImportIppDms.GetProductStructureFileStatus(paths.Select(Function(f) f.FullName).ToList)
                         ' With no product structure update needed, the method stops here, and the
@@ -249,7 +249,7 @@ Namespace ViewModel
 
                         ImportIppDms.ImportTheIppDmsFileAsync(fileInfo.FullName, ENUM_OPERATION.colFeatures_For_EachOF_ColOperation, Nothing)
 
-                    ElseIf fileInfo.FullName.Contains("_structure") Then
+                    ElseIf fileInfo.Name.IndexOf("_structure", StringComparison.OrdinalIgnoreCase) >= 0 Then
                         ImportIppDms.ImportProductStructure(fileInfo.FullName)
                     Else
                         Throw New Exception("Filename must contain substring '_plan' or '_structure'")
@@ -323,6 +323,7 @@ Namespace ViewModel
 
                 IsBusy = False
             Catch ex As Exception
+                IsBusy = False
                 s_dialogService.ShowError(ex.Message, sMethodeName)
             End Try
         End Sub
@@ -375,6 +376,7 @@ Namespace ViewModel
 
                 IsBusy = False
             Catch ex As Exception
+                IsBusy = False
                 s_dialogService.ShowError(ex.Message, sMethodeName)
             End Try
         End Sub
@@ -412,6 +414,7 @@ Namespace ViewModel
                 TimeItTakesList.Add(timeitTakes)
                 IsBusy = False
             Catch ex As Exception
+                IsBusy = False
                 s_dialogService.ShowError(ex.Message, sMethodeName)
             End Try
         End Sub
@@ -472,6 +475,7 @@ Namespace ViewModel
             Catch ex As Exception
                 s_dialogService.ShowError(ex.Message, sMethodeName)
             Finally
+                IsBusy = False
                 VM_MainWindow.Cursor = Windows.Input.Cursors.Arrow
             End Try
         End Sub
