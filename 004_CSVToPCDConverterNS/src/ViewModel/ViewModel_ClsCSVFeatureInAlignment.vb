@@ -163,6 +163,7 @@ Namespace ViewModel
                         StatusAlignmentFeatureView.IsAln_Z = True
                     End If
                 Next
+                ReadAlignmentFeatureStatusFromFeatureCommentInMR = AsSplit.Any(Function(p) p = "fx" OrElse p = "fy" OrElse p = "fz")
             Catch ex As Exception
                 CustomMessageBox.Show($"{ex.Message}", Method, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
@@ -194,10 +195,13 @@ Namespace ViewModel
                         If sComparison.StartsWith($"CHK_{_FeatureLabel.uidLabel_ESPDimension.ID}_") Then
                             If sComparison.EndsWith("X") Then
                                 StatusAlignmentFeatureView.IsAln_X = True
+                                ReadAlignmentFeatureStatusForEinstellpunktFromAssignments = True
                             ElseIf sComparison.EndsWith("Y") Then
                                 StatusAlignmentFeatureView.IsAln_Y = True
+                                ReadAlignmentFeatureStatusForEinstellpunktFromAssignments = True
                             ElseIf sComparison.EndsWith("Z") Then
                                 StatusAlignmentFeatureView.IsAln_Z = True
+                                ReadAlignmentFeatureStatusForEinstellpunktFromAssignments = True
                             End If
                         End If
                     End If
