@@ -144,6 +144,10 @@ Partial Public Class ViewModel_Commands
                 Catch ex As Exception
                     retVal = ENUM_PROCESS.NOTACCESSIBLE
                     Return retVal
+                Finally
+                    For Each wProcess As Process In ProcessesPCD
+                        wProcess.Dispose()
+                    Next
                 End Try
             End If
 
@@ -303,10 +307,8 @@ Partial Public Class ViewModel_Commands
                                     BMWAnalysesLRNFilename = System.IO.Path.Combine(CSVFeaturesPresenter.VM_PCD.sPPExchangePfad, ClsPPExchange.CBMW_LRN_Datei)
                                 End If
 
-                                ' The flag starts True and is cleared whenever the LRN file is
-                                ' missing, even when the copy below succeeds. A first run
-                                ' therefore copies the general file and still stops at the check
-                                ' below, and the next run finds the file in place.
+                                ' The flag starts True, is cleared when the LRN file is missing,
+                                ' and is set again when the copy below succeeds.
                                 Dim bHasBMW_LRN_FileAndVPS As Boolean = True
                                 Try
                                     If FileIO.FileSystem.FileExists(BMWAnalysesLRNFilename) Then
@@ -322,6 +324,7 @@ Partial Public Class ViewModel_Commands
                                         ' That, a missing general file or any other copy error
                                         ' lands in the catch and clears the flag.
                                         FileIO.FileSystem.CopyFile(General_LRNFileName, BMWAnalysesLRNFilename, FileIO.UIOption.AllDialogs, FileIO.UICancelOption.ThrowException)
+                                        bHasBMW_LRN_FileAndVPS = True
 
 
                                     End If
@@ -348,6 +351,7 @@ Partial Public Class ViewModel_Commands
                                 ' on requenst, show the windows form file selector to anser the question Do you want to import the Meas.Plan
                                 '--------------------------------------------------------------------------------------------------------------------------------------------------
                                 Dim bt As MessageBoxButton = MessageBoxButton.YesNo
+                                msgText = "Do you want to import the Meas.Plan for mapping purposes?"
 
 
                                 '--------------------------------------------------------------------------------------------------------------------------------------------------
@@ -562,16 +566,22 @@ Partial Public Class ViewModel_Commands
             IGESExporter.Header.NameOfAuthor = Environment.UserName
             IGESExporter.Header.AuthorsOrganization = Environment.UserDomainName
             IGESExporter.Header.ProductIdentificationFromSendingSystem = CSVFeaturesPresenter.VM_MainWindow.Title
-            IGESExporter.Header.FileName = "G:\_tmp\_tmp\123.igs"
+            Dim saveFileDialog1 As New SaveFileDialog()
+            saveFileDialog1.DefaultExt = "igs"
+            saveFileDialog1.Filter = "IGES (*.igs)|*.igs"
+            If saveFileDialog1.ShowDialog() <> DialogResult.OK Then
+                Exit Sub
+            End If
+            IGESExporter.Header.FileName = saveFileDialog1.FileName
             IGESExporter.Header.NativeSystemID = CSVFeaturesPresenter.VM_MainWindow.Title
             IGESExporter.Header.PreprocessorVersion = CSVFeaturesPresenter.VM_MainWindow.Title
 
-            IGESExporter.Header.DateAndTimeOfExchangeFileGeneration = String.Format("{0:yyyyMMdd.hhmmss}", DateTime.Now.ToLocalTime)
+            IGESExporter.Header.DateAndTimeOfExchangeFileGeneration = String.Format("{0:yyyyMMdd.HHmmss}", DateTime.Now.ToLocalTime)
             IGESExporter.Header.ApproximateMaximumCoordinateValueOccurringInTheModel = 1234.99
 
 
             Dim formatedHeader As List(Of String) = IGESExporter.CreateIGESFormattedHeaderLines
-            Dim IGESFile As New FileInfo("G:\_tmp\_tmp\123.igs")
+            Dim IGESFile As New FileInfo(saveFileDialog1.FileName)
             If IGESFile.Exists Then
                 IGESFile.Delete()
             End If
