@@ -187,13 +187,14 @@ Namespace ViewModel
                         Async Function() As Task
                             Dim procedureName As String
                             procedureName = String.Format(CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Command_CompareTwoExternalInspectionFiles")
+                            Dim ofd As CommonOpenFileDialog = Nothing
                             Try
                                 Trace.WriteLine(procedureName)
                                 If My.Settings.sLastSelectedCompareTwoFiles = String.Empty Then
                                     Dim myDocuments As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
 
                                 End If
-                                Dim ofd As CommonOpenFileDialog = New CommonOpenFileDialog
+                                ofd = New CommonOpenFileDialog
 
                                 AddHandler ofd.SelectionChanged, AddressOf Dialog_SelectionChanged
 
@@ -243,6 +244,8 @@ Namespace ViewModel
                                 End If
                             Catch ex As Exception
                                 CustomMessageBox.Show(ex.Message, procedureName, MessageBoxButton.OK, MessageBoxImage.Warning)
+                            Finally
+                                ofd?.Dispose()
                             End Try
                         End Function,
                         Function() True
