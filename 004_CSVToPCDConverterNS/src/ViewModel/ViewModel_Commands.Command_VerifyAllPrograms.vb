@@ -199,6 +199,7 @@ Namespace ViewModel
                     _Command_CompareInternalWithExternalInspectionFile = New Common.BasisKlassen.RelayCommand.AsyncRelayCommand(Of Object)(
                                              Async Function(Obj As Object) As Task
                                                  Dim _ClassAndMethod As String = String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Command_CompareInternalWithExternalInspectionFile")
+                                                 Dim dialog As CommonOpenFileDialog = Nothing
                                                  Try
 
                                                      Trace.WriteLine(_ClassAndMethod)
@@ -217,7 +218,6 @@ Namespace ViewModel
                                                      _View.VM_AvalonWorkspace = _w
 
 
-                                                     Dim dialog As CommonOpenFileDialog
                                                      Dim DirQuelle As String
 
                                                      If My.Settings.sLastSelectedCompareTwoFiles = String.Empty Then
@@ -265,6 +265,8 @@ Namespace ViewModel
 
                                                  Catch ex As Exception
                                                      CustomMessageBox.Show(ex.Message, _ClassAndMethod, MessageBoxButton.OK, MessageBoxImage.Warning)
+                                                 Finally
+                                                     dialog?.Dispose()
                                                  End Try
                                              End Function,
                                              Function(Obj As Object) As Boolean
