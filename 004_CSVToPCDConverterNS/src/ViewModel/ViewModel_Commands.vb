@@ -57,8 +57,8 @@ Namespace ViewModel
                     shellItems.GetCount(count)
 
                     ' Files weren't selected in the order we expected them
-                    For i As UInteger = 0 To count - 1
-                        shellItems.GetItemAt(i, shellItem)
+                    For i As UInteger = 1 To count
+                        shellItems.GetItemAt(i - 1UI, shellItem)
                         ' SIGDN_FILESYSPATH asks for the full file-system path rather than the
                         ' name shown in the dialog.
                         shellItem.GetDisplayName(ShellItemDesignNameOptions.SIGDN_FILESYSPATH, pszString)
@@ -66,6 +66,7 @@ Namespace ViewModel
                         ' pszString points to an unmanaged UTF-16 string written by the shell.
                         ' PtrToStringUni copies it into a managed String.
                         Dim filePath As String = Marshal.PtrToStringUni(pszString)
+                        Marshal.FreeCoTaskMem(pszString)
                         files.Add(filePath)
                     Next
 
