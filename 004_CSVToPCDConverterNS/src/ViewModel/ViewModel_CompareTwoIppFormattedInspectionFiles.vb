@@ -236,7 +236,7 @@ Namespace ViewModel
                 Dim SourceConverter As New ImageSourceConverter()
                 ' TryCast gives Nothing if the converter returns anything that is not an
                 ' ImageSource.
-                Me.IconSource = TryCast(SourceConverter.ConvertFromInvariantString("pack://application:,,/Images/Compare.png"), ImageSource)
+                Me.IconSource = TryCast(SourceConverter.ConvertFromInvariantString("pack://application:,,,/Images/Compare.png"), ImageSource)
 
             Catch exc As Exception
                 ' Constructor errors are only shown, never rethrown, so the caller always receives
