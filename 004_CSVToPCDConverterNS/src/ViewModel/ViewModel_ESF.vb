@@ -177,10 +177,9 @@ Public Class ViewModel_ESF
                     End If
 
                     ' String.Equals compares ordinally and case-sensitively, regardless of Option
-                    ' Compare Text. SingleOrDefault throws if two assignment commands share the
-                    ' same left side "SET_<ID>". The outer Catch then ends the whole loop, so the
-                    ' remaining input rows are never added.
-                    Dim FoundSetCmd As Common.PCDWrapper.ClsCommandWrapper = wAssignCmdsList.Where(Function(x) String.Equals(x.WFlowControl.AssignmentCommand.LeftSideOfExpression, "SET_" & ViewModel_FeatureAndOperation.ID)).SingleOrDefault
+                    ' Compare Text. If two assignment commands share the same left side
+                    ' "SET_<ID>", the first one is used.
+                    Dim FoundSetCmd As Common.PCDWrapper.ClsCommandWrapper = wAssignCmdsList.Where(Function(x) String.Equals(x.WFlowControl.AssignmentCommand.LeftSideOfExpression, "SET_" & ViewModel_FeatureAndOperation.ID)).FirstOrDefault
                     If FoundSetCmd IsNot Nothing Then
                         Dim SetID As String = FoundSetCmd.WFlowControl.GetRightSideOfExpression
 
@@ -1124,15 +1123,13 @@ Public Class ViewModel_ESF
             Dim MethodName As String = String.Format("{0}- {1}", NameOf(ViewModel_ESF), NameOf(Command_CloseDocument))
 
             If _Command_CloseDocument Is Nothing Then
-                ' Removes this pane and the first open pane whose type name is
-                ' SectionCutPlanesESFView, which may belong to another document. If two such panes
-                ' are open, SingleOrDefault throws after this pane has already been removed.
+                ' Removes this pane and its own section cut planes pane, if that one is open.
                 _Command_CloseDocument = New RelayCommand(Sub()
                                                               Try
 
                                                                   If Me.WorkspaceView IsNot Nothing Then
                                                                       Me.WorkspaceView._files.Remove(Me)
-                                                                      Dim sCol As Object = Me.WorkspaceView._files.Where(Function(x) String.Equals(TypeName(x), "SectionCutPlanesESFView")).SingleOrDefault
+                                                                      Dim sCol As Object = Me.SectionCutPlanesESFView
 
                                                                       If sCol IsNot Nothing Then
                                                                           Me.WorkspaceView._files.Remove(sCol)
@@ -1176,12 +1173,13 @@ Public Class ViewModel_ESF
 
                                                                      Try
 
-                                                                         ' Adds the instance on every execution; nothing here
-                                                                         ' checks whether it is already in _files. For
-                                                                         ' instances built without features,
+                                                                         ' Adds the instance only when it is not already in
+                                                                         ' _files. For instances built without features,
                                                                          ' SectionCutPlanesESFView is Nothing.
                                                                          Me.SectionCutPlanesESFView.IsSelected = True
-                                                                         Me.WorkspaceView._files.Add(Me.SectionCutPlanesESFView)
+                                                                         If Not Me.WorkspaceView._files.Contains(Me.SectionCutPlanesESFView) Then
+                                                                             Me.WorkspaceView._files.Add(Me.SectionCutPlanesESFView)
+                                                                         End If
 
                                                                      Catch ex As Exception
                                                                          CustomMessageBox.Show(ex.Message, MethodName, MessageBoxButton.OK, MessageBoxImage.Error)
@@ -1251,7 +1249,7 @@ Public Class ViewModel_ESF
             Select Case Me.SelectedGroupFilterExportESF
                 Case ENUM_FILTER_EXPORT_ESF.SETS
 
-                    Dim ListOfVMFeatureAndOperation As List(Of Object) = TryCast(dropInfo.Data, List(Of Object))
+                    Dim ListOfVMFeatureAndOperation As IEnumerable(Of Object) = TryCast(dropInfo.Data, IEnumerable(Of Object))
                     If ListOfVMFeatureAndOperation IsNot Nothing Then
                         For Each VM_FeatureAndOperation In ListOfVMFeatureAndOperation
 
@@ -1285,7 +1283,7 @@ Public Class ViewModel_ESF
                         End If
 
                         'Aendern von SET_FA_Asymmetric = "ESF_AS" in SET_FA_Asymmetric = "ESF_XY"
-                        Dim FoundSetCmd As Common.PCDWrapper.ClsCommandWrapper = wAssignCmdsList.Where(Function(x) String.Equals(x.WFlowControl.AssignmentCommand.LeftSideOfExpression, "SET_" & VM_FeatureAndOperation.ID)).SingleOrDefault
+                        Dim FoundSetCmd As Common.PCDWrapper.ClsCommandWrapper = wAssignCmdsList.Where(Function(x) String.Equals(x.WFlowControl.AssignmentCommand.LeftSideOfExpression, "SET_" & VM_FeatureAndOperation.ID)).FirstOrDefault
                         If FoundSetCmd IsNot Nothing Then
                             ' The new value is written back with quotes, e.g. ESF_XY becomes
                             ' "ESF_XY". This is the form that the constructor reads and strips
@@ -1308,7 +1306,7 @@ Public Class ViewModel_ESF
                     ' Fall Drag&Drop von links nach rechts und Symmetry wird in UpdateSymmetryValue() aktualisiert
                     '<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<
 
-                    Dim lst As List(Of Object) = TryCast(dropInfo.Data, List(Of Object))
+                    Dim lst As IEnumerable(Of Object) = TryCast(dropInfo.Data, IEnumerable(Of Object))
                     If lst IsNot Nothing Then
                         For Each VM_FeatureAndOperation In lst
                             UpdateSymmetryValue(VM_FeatureAndOperation, sGroupIDTo)
@@ -1449,7 +1447,7 @@ Public Class ViewModel_ESF
                     End If
 
                     'Aendern von SET_FA_Asymmetric = "ESF_AS" in SET_FA_Asymmetric = "ESF_XY"
-                    Dim FoundSetCmd As Common.PCDWrapper.ClsCommandWrapper = wAssignCmdsList.Where(Function(x) String.Equals(x.WFlowControl.AssignmentCommand.LeftSideOfExpression, "SET_" & VM_FeatureAndOperation.ID)).SingleOrDefault
+                    Dim FoundSetCmd As Common.PCDWrapper.ClsCommandWrapper = wAssignCmdsList.Where(Function(x) String.Equals(x.WFlowControl.AssignmentCommand.LeftSideOfExpression, "SET_" & VM_FeatureAndOperation.ID)).FirstOrDefault
                     If FoundSetCmd IsNot Nothing Then
                         Dim sAssignedValue As String = String.Format("""{0}""", WindowView.SetID)
                         FoundSetCmd.WFlowControl.SetRightSideOfAssignment(sAssignedValue)
