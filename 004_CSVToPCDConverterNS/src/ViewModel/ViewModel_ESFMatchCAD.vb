@@ -776,7 +776,7 @@ Namespace ViewModel
                 Dim imageConv As New System.Windows.Media.ImageSourceConverter
                 ' TryCast leaves IconSource Nothing if the converter returns something other than
                 ' an ImageSource.
-                IconSource = TryCast(imageConv.ConvertFromInvariantString("pack://application:,,/Images/MappenCAD.png"), System.Windows.Media.ImageSource)
+                IconSource = TryCast(imageConv.ConvertFromInvariantString("pack://application:,,,/Images/MappenCAD.png"), System.Windows.Media.ImageSource)
                 blnARetVal = True
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message, "ViewModel_ESF - InitializePresenter()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
