@@ -209,6 +209,8 @@ Namespace ViewModel
           Me.HasItems = True
         Else
           Me.HasItems = False
+          Me.HasMarkedItems = False
+          Me.HasSelectedItems = False
         End If
 
         ' This reuses the variable of the removed item. After this point it no longer refers to
