@@ -36,6 +36,8 @@ Namespace ViewModel
                 _CSVFeatures = allCSVFeatures
                 VM_CSVFeatures = _VM_CSVFeatures
                 _Errors = New ViewModel_ErrorWarningMessageList(VM_CSVFeatures)
+                _Warnings = New ViewModel_ErrorWarningMessageList(VM_CSVFeatures)
+                _Messages = New ViewModel_ErrorWarningMessageList(VM_CSVFeatures)
                 ' TryCast gives Nothing when the resource is missing or of another type; the
                 ' status description is then shown as it is.
                 Dim app As LocalizeCSV = TryCast(Windows.Application.Current.TryFindResource("AppLocalize"), LocalizeCSV)
