@@ -65,17 +65,26 @@ Namespace ViewModel
     Public Sub New(DuplicateVWFeatureCommands As ProcessThePPCommands.PCDCommandClass, ByRef _VM_CSVFeatures As ViewModel_CSVFeatures)
       Const msg As String = "ViewModel_ErrorsWarningsMessages - Sub New()"
       Try
+        VM_CSVFeatures = _VM_CSVFeatures
+        VM_Workspace = _VM_CSVFeatures.VM_AvalonWorkspace
+        Initialize()
         Dim ppFileName = DuplicateVWFeatureCommands(0).Parent.Parent.Name
         For Each EditCmd In DuplicateVWFeatureCommands
           Dim Msg_diff As String = "The feature exists more than once."
           Dim ErrorMessage As New Common.ProcessINSFile.ProcessINSFile.clsErrorWarningMessage(EditCmd.ID, DuplicateVWFeatureCommands.IndexOf(EditCmd), Msg_diff, Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS_TYPE.DifferentFeaturesWithSameName, ppFileName, "")
           Dim clsCSVFeature As New Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature
           clsCSVFeature.CSVFeatureName = EditCmd.ID
+          ErrorMessage.StatusFeature = New Common.ProcessINSFile.ProcessINSFile.ClsStatusFeature(clsCSVFeature, Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS.Error_, Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS_TYPE.DifferentFeaturesWithSameName, Msg_diff)
           Dim new_errorwarningmessage As New ViewModel_ErrorWarningMessage(ErrorMessage, clsCSVFeature, _VM_CSVFeatures)
           If Me.Errors IsNot Nothing Then
             Me.Errors.Add(new_errorwarningmessage)
           End If
         Next
+
+        Dim newables = Me.Errors.Union(Me.Warnings).Union(Me.Messages).ToList
+        AllErrorsWarningsMessages = New ViewModel_ErrorWarningMessageList(newables, VM_CSVFeatures)
+
+        LCV.Filter = AddressOf FilteredFeatures          ' this sets up the DataGrid filtering
       Catch ex As Exception
         CustomMessageBox.Show(ex.Message, msg, MessageBoxButton.OK, MessageBoxImage.Warning)
       End Try
