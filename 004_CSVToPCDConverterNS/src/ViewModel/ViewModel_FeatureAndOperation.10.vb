@@ -99,6 +99,7 @@ Namespace ViewModel
                 VM_CSVFeatures.VM_MainWindow.Cursor = Cursors.Arrow
                 PresenterServices.PumpEvents()
             Catch ex As Exception
+                VM_CSVFeatures.VM_MainWindow.Cursor = Cursors.Arrow
                 CustomMessageBox.Show(ex.Message, sFunctionName, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
 
@@ -341,8 +342,9 @@ Namespace ViewModel
                 If IppDmsFeatureView IsNot Nothing Then
                     IppDmsFeatureView.Name = value
                 End If
-                ' The change notice is raised as "IPEName", so only bindings listening to that
-                ' name are refreshed.
+                ' The change notice is raised as "Name" and as "IPEName", so bindings listening to
+                ' either name are refreshed.
+                MyBase.OnPropertyChanged(NameOf(Name))
                 MyBase.OnPropertyChanged("IPEName")
             End Set
         End Property
@@ -461,7 +463,7 @@ Namespace ViewModel
                     Return False
                 End If
 
-                Dim cmd = VM_FeaturesAndOperationsInExecutionOrder.SelectedItem
+                Dim cmd = VM_FeaturesAndOperationsInExecutionOrder?.SelectedItem
                 If cmd IsNot Nothing AndAlso cmd.WrappedCmd IsNot Nothing AndAlso cmd.WrappedCmd.Uid IsNot Nothing Then
                     Dim uid As ClsUID = cmd.WrappedCmd.Uid
                     Dim Commandscol As PCDLRN.Commands = cmd.WrappedCmd.Commands
@@ -653,7 +655,8 @@ Namespace ViewModel
                 End If
 
 
-                Dim selectedItems As New List(Of ViewModel_FeatureAndOperation) From {selectedFeature}
+                Dim selectedItems As New List(Of ViewModel_FeatureAndOperation)
+                If selectedFeature IsNot Nothing Then selectedItems.Add(selectedFeature)
 
 
                 ' Clear previously marked states if needed
