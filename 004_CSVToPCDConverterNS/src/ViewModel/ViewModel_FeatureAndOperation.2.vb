@@ -266,7 +266,7 @@ Partial Public Class ViewModel_FeatureAndOperation
                 'Kein Feature in Settings verfügbar, PointType = FreeFormPoint
                 If Me._IOPR.OperationType = "TELRILIN_EDGE" Then
                     If Me._IOPR.CSVFeature Is Nothing Then
-                        _PCDFeatureType = CStr(Me._IOPR.CSVFeature.PCDFeatureType)
+                        _PCDFeatureType = Me._IOPR.OperationType
                     Else
                         _PCDFeatureType = Me._IOPR.CSVFeature.MST.StrategyName
                     End If
@@ -1076,7 +1076,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         End Get
         Set(value As ViewModel_FileInfo)
             _VM_FileInfo_ImportCSV = value
-            OnPropertyChanged("VM_FileInfo")
+            OnPropertyChanged("VM_FileInfo_ImportCSV")
         End Set
     End Property
 
