@@ -578,7 +578,7 @@ Namespace ViewModel
         ''' </summary>
         Public Property IsVWMPFeatureInSettingsTab As Boolean
             Set(value As Boolean)
-                If value <> _IsSelected Then
+                If value <> _IsVWMPFeatureInSettingsTab Then
                     _IsVWMPFeatureInSettingsTab = value
                     OnPropertyChanged("IsSelected")
                 End If
@@ -730,9 +730,10 @@ Namespace ViewModel
 
 
             Catch ex As Exception
-                ' Any exception is shown to the user as a warning and not rethrown. Steps after
-                ' the failing one are skipped, so VM or Localize can stay unset.
+                ' Any exception is shown to the user as a warning and then rethrown, so no
+                ' partly built object reaches the caller.
                 Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, conMethodName, MessageBoxButton.OK, MessageBoxImage.Warning)
+                Throw
             End Try
         End Sub
 #End Region

@@ -155,9 +155,10 @@ Namespace ViewModel
                 End With
 
             Catch ex As Exception
-                ' The exception is not rethrown, so the caller still receives a partially
-                ' initialised instance.
+                ' The exception is shown as a warning and then rethrown, so no partly built
+                ' object reaches the caller.
                 Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, Methodname, MessageBoxButton.OK, MessageBoxImage.Warning)
+                Throw
             End Try
         End Sub
 
