@@ -353,7 +353,7 @@ Namespace ViewModel
                             If _VM_OPR.VM_Feature1.VM_BMWIppProperties Is Nothing Then
                                 ' feature is not in csv feature list DWU0506_0000
                                 Dim _VM_FeatureAndOperation As ViewModel_FeatureAndOperation = (From featureAndOperation In Parent
-                                                                                                Where featureAndOperation.VM_CSVFeature?.RawFeatureName Is _VM_OPR.VM_Feature1.RawFeatureName).SingleOrDefault
+                                                                                                Where String.Equals(featureAndOperation.VM_CSVFeature?.RawFeatureName, _VM_OPR.VM_Feature1.RawFeatureName)).SingleOrDefault
 
                                 If _VM_FeatureAndOperation IsNot Nothing Then
                                     _VM_OPR.VM_Feature1 = _VM_FeatureAndOperation.VM_CSV
@@ -385,7 +385,7 @@ Namespace ViewModel
                             '  Da in die Messstrategie auch Features eines anderen CSV-Features sind und der Konstruktor nur die BMWIpproperties gesetzt hat nachträglich VM_InterfacedFeatureCategoryIPP setzten
                             If _VM_OPR.VM_Feature2.VM_BMWIppProperties Is Nothing Then
                                 Dim _VM_FeatureAndOperation As ViewModel_FeatureAndOperation = (From featureAndOperation In Parent
-                                                                                                Where featureAndOperation.VM_CSVFeature?.RawFeatureName Is _VM_OPR.VM_Feature2.RawFeatureName).SingleOrDefault
+                                                                                                Where String.Equals(featureAndOperation.VM_CSVFeature?.RawFeatureName, _VM_OPR.VM_Feature2.RawFeatureName)).SingleOrDefault
 
                                 If _VM_FeatureAndOperation IsNot Nothing Then
                                     _VM_OPR.VM_Feature2 = _VM_FeatureAndOperation.VM_CSV
