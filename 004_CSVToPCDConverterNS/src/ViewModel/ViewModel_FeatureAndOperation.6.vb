@@ -36,8 +36,8 @@ Namespace ViewModel
                 Return _IsMarkedForWriteIt
             End Get
             Set
-                ' The underlying item takes the requested value before the guard below runs. So it
-                ' receives True even when this view model then refuses the mark and stays False.
+                ' The underlying item takes the requested value before the guard below runs. When
+                ' the guard refuses the mark, the item is set back to False there.
                 FeatureOrOperation.IsMarkedForWriteIt = value
                 ' Items that are incompletely defined or lack their Normteil cannot be marked for
                 ' writing. A True request is turned into False, while a False request always
@@ -45,6 +45,7 @@ Namespace ViewModel
                 If IsIncompletlyDefined OrElse
                    IsNormteilMissing Then
                     If value Then
+                        FeatureOrOperation.IsMarkedForWriteIt = False
                         _IsMarkedForWriteIt = False
                         ' The notification is raised even though the field did not change. A
                         ' checkbox that already shows the user's click as checked will then
@@ -71,7 +72,9 @@ Namespace ViewModel
                             ' item sits in at most one of the two lists.
                             If IsChangeFeature OrElse
                            Me.IsMarkedToReplaceWithATKFeature Then
-                                VM_FeaturesAndOperationsInExecutionOrder.MarkedUpdateCandidates.Add(Me)
+                                If Not VM_FeaturesAndOperationsInExecutionOrder.MarkedUpdateCandidates.Contains(Me) Then
+                                    VM_FeaturesAndOperationsInExecutionOrder.MarkedUpdateCandidates.Add(Me)
+                                End If
                             Else
                                 Dim tmpNr As Integer = VM_FeaturesAndOperationsInExecutionOrder.MarkedItems.IndexOf(Me)
                                 ' The index check keeps this item from appearing twice in
@@ -114,7 +117,9 @@ Namespace ViewModel
 
                     If VM_ESF IsNot Nothing Then
                         If value Then
-                            VM_ESF.MarkedItems.Add(Me)
+                            If Not VM_ESF.MarkedItems.Contains(Me) Then
+                                VM_ESF.MarkedItems.Add(Me)
+                            End If
                         Else
                             VM_ESF.MarkedItems.Remove(Me)
                         End If
