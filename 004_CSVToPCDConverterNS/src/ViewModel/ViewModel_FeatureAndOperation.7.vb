@@ -308,7 +308,7 @@ Namespace ViewModel
 		Public ReadOnly Property IsVWContourpoint As Boolean
 			Get
 				Dim bRet As Boolean
-				If CSVFeature IsNot Nothing AndAlso CSVFeature.ID.Substring(ID.Length - 2).StartsWith("B"c) Then
+				If CSVFeature IsNot Nothing AndAlso CSVFeature.ID.Substring(CSVFeature.ID.Length - 2).StartsWith("B"c) Then
 					bRet = True
 				Else
 					bRet = False
