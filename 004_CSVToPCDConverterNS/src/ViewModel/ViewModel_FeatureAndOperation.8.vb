@@ -103,6 +103,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         Dim functionReturnValue As Boolean = False
 
         Dim strFunctionName As String = $"{ConstClassName} - RemoveFeatureFromPCD"
+        Dim waitCursorShown As Boolean = False
 
         Try
             If VM_PCD Is Nothing OrElse VM_PCD.PCD Is Nothing OrElse VM_PCD.PCD.ActivePartProgram Is Nothing Then
@@ -128,19 +129,14 @@ Partial Public Class ViewModel_FeatureAndOperation
                         End If
                         If wrappedCmds.CommentListWrapped Is Nothing Then
                             wrappedCmds.CommentListWrapped = wrappedCmds.Where(Function(x) (x.IsComment)).ToList
-                            ' The FIDES list is built only in the same pass that builds the
-                            ' comment list.
-                            If wrappedCmds.FidesCommentListWrapped Is Nothing Then
-                                wrappedCmds.FidesCommentListWrapped = wrappedCmds.CommentListWrapped.Where(Function(x) (x.CommentCommand.Comment).Contains("FIDES")).ToList
-
-                            End If
-
+                        End If
+                        ' The FIDES list is built from the comment list whenever it is missing.
+                        If wrappedCmds.FidesCommentListWrapped Is Nothing Then
+                            wrappedCmds.FidesCommentListWrapped = wrappedCmds.CommentListWrapped.Where(Function(x) (x.CommentCommand.Comment).Contains("FIDES")).ToList
 
                         End If
-                        ' More than one FIDES comment containing this ID makes SingleOrDefault
-                        ' throw. The catch block then ends the removal before any command is
-                        ' deleted, and the method returns False.
-                        Dim cmmt = wrappedCmds.FidesCommentListWrapped.Where(Function(x) (x.CommentCommand.Comment).Contains(Me.ID)).SingleOrDefault
+                        ' The first FIDES comment containing this ID is taken.
+                        Dim cmmt = wrappedCmds.FidesCommentListWrapped.Where(Function(x) (x.CommentCommand.Comment).Contains(Me.ID)).FirstOrDefault
                     End If
                 Case Common.CommonEnumerations.ENUM_COMPANIES.VW
                     Dim wrappedCmds As Common.PCDWrapper.ClsCommandsWrapper = VM_CSVFeatures.WrappedCommands
@@ -167,8 +163,9 @@ Partial Public Class ViewModel_FeatureAndOperation
                 ' lookups below can run.
                 Me.FeatureLabel = New Common.PCDWrapper.SharedClasses.ClsFeatureLabel("", Me.ID, "TELRILIN")
             End If
-            ' The wait cursor is reset to the arrow only on the normal path through the method.
+            ' The wait cursor is reset to the arrow when the method ends.
             VM_CSVFeatures.VM_MainWindow.Cursor = Cursors.Wait
+            waitCursorShown = True
 
 
             ' The feature command is looked up before anything is deleted.
@@ -199,7 +196,7 @@ Partial Public Class ViewModel_FeatureAndOperation
             End If
 
             ' When a BMW IPP label exists, every branch below returns early, so none of the later
-            ' cleanup in this method runs for that case.
+            ' cleanup in this method, apart from the cursor reset, runs for that case.
             If Me.FeatureLabel IsNot Nothing AndAlso Me.FeatureLabel.uidLabel_BMWIppFeature IsNot Nothing Then
                 If Me.FeatureLabel.uidGroupStart IsNot Nothing Then
                     ' The group is opened before it is deleted.
@@ -295,7 +292,7 @@ Partial Public Class ViewModel_FeatureAndOperation
                 ElseIf UidPOVektorPunkt IsNot Nothing Then
                     UidPOPunkt = UidPOVektorPunkt
                 Else
-                    Debugger.Break()
+                    If Debugger.IsAttached Then Debugger.Break()
                 End If
 
                 ' PoPunkte können im Norm als std teile zugewiesen werden. Damit bleibt immer ein Pointer im Norm übrig.
@@ -434,6 +431,8 @@ Partial Public Class ViewModel_FeatureAndOperation
         Catch ex As Exception
             ' Nach Löschen ein Feature das in Festpunkte.pp enthalten ist immer mit STOP rechnen!!!
             CustomMessageBox.Show(ex.Message, strFunctionName, MessageBoxButton.OK, MessageBoxImage.Warning)
+        Finally
+            If waitCursorShown Then VM_CSVFeatures.VM_MainWindow.Cursor = Cursors.Arrow
         End Try
 
         ' True only when every step up to the cursor reset has run; an exception yields False.
