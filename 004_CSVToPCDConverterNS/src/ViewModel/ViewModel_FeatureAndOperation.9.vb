@@ -229,7 +229,7 @@ Namespace ViewModel
 
                 ' If the start ID equals the feature name, there is no comment block in front of
                 ' the feature, so nothing is removed and the call counts as successful.
-                If String.Equals(Cmd_CSVIDAsString, cmdName) Then
+                If String.Equals(CSV_SK.ID, cmdName) Then
                     _bIsOperationOK = True
                     Return _bIsOperationOK
                 End If
@@ -624,7 +624,7 @@ Namespace ViewModel
                 End Select
                 ' this assignment is just to be safe that the member is filled
                 If _FeatOrOprPresenter.FileInfoPP Is Nothing Then
-                    Dim _PartProgramm As PartProgram = _FeatOrOprPresenter.POPunktWrapped.Command.Parent.Parent
+                    Dim _PartProgramm As PartProgram = _Cmd.Parent.Parent
                     _FeatOrOprPresenter.FileInfoPP = New System.IO.FileInfo(_PartProgramm.FullName)
 
                 End If
