@@ -190,7 +190,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         Dim caption As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Command_CreateFeatureCoordinateSystem")
         Try
 
-            If obj Is Nothing Then
+            If obj Is Nothing AndAlso System.Diagnostics.Debugger.IsAttached Then
                 System.Diagnostics.Debugger.Break()
             End If
 
@@ -260,7 +260,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         Dim caption As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Command_CreateHitPattern")
         Try
 
-            If obj Is Nothing Then
+            If obj Is Nothing AndAlso System.Diagnostics.Debugger.IsAttached Then
                 System.Diagnostics.Debugger.Break()
             End If
 
@@ -372,7 +372,7 @@ Partial Public Class ViewModel_FeatureAndOperation
         Dim caption As String = String.Format(Globalization.CultureInfo.CurrentCulture, "{0} - {1}", ConstClassName, "Command_CreateHitPatternFlipped")
 
         Try
-            If obj Is Nothing Then
+            If obj Is Nothing AndAlso System.Diagnostics.Debugger.IsAttached Then
                 System.Diagnostics.Debugger.Break()
             End If
 

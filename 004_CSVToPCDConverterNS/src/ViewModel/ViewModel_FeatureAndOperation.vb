@@ -203,7 +203,7 @@ Partial Public Class ViewModel_FeatureAndOperation
                     Sub(obj As Object)
                         Dim message As String = $"{ConstClassName} - {NameOf(Command_CreateHitPatternFlipped)}"
                         Try
-                            If obj Is Nothing Then Stop
+                            If obj Is Nothing AndAlso Debugger.IsAttached Then Stop
                             ' TryCast gives Nothing for any other parameter type. The ThrowIfNull
                             ' below then turns that case, and a missing CSVFeature, into an
                             ' exception that the Catch shows.
@@ -434,7 +434,7 @@ Partial Public Class ViewModel_FeatureAndOperation
                         Dim message As String = $"{ConstClassName} - {CONST_Method_Name}"
 
                         Dim VM_FeatureAndOperation As IViewModel_CSVFeature = TryCast(obj, IViewModel_CSVFeature)
-                        If VM_FeatureAndOperation IsNot Nothing Then
+                        If VM_FeatureAndOperation IsNot Nothing AndAlso Debugger.IsAttached Then
                             Debugger.Break()
                         End If
                     End Sub,
