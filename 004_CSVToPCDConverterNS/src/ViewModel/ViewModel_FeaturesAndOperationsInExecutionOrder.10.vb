@@ -278,7 +278,7 @@ Namespace ViewModel
 
                 searchCriteria = TryCast(obj, ViewModel_CSVFeature)
                 If searchCriteria Is Nothing Then
-                    Stop
+                    Exit Sub
                 Else
                     ' The pattern is kept between calls and reused by the loop below.
                     i_LastSelectedSearchID = searchCriteria.ID
@@ -367,22 +367,26 @@ Namespace ViewModel
         ''' </summary>
         Private Sub OnExecute_Command_RefreshListCollectionView()
 
+            Dim statusTextSet As Boolean = False
             Try
                 VM_CSVFeatures.VM_MainWindow.VM_StatusBar.Hauptaktivität.Text = "Refresh View"
+                statusTextSet = True
                 PresenterServices.PumpEvents()
                 SwitchTheCursor(Cursors.Wait)
 
                 Dim a As ClsUpdateView = New ClsUpdateView(Me)
                 a.Refresh()
 
-                SwitchTheCursor(Cursors.Arrow)
-                VM_CSVFeatures.VM_MainWindow.VM_StatusBar.Hauptaktivität.Text = s_localizationService.GetString(NameOf(My.Resources.XmlResource.Activity_Ready))
-                PresenterServices.PumpEvents()
-
             Catch ex As Exception
                 Dim s As String = $"{ConstClassName} - {NameOf(Command_RefreshListCollectionView)}()"
 
                 s_dialogService.ShowError(ex.Message, s)
+            Finally
+                SwitchTheCursor(Cursors.Arrow)
+                If statusTextSet Then
+                    VM_CSVFeatures.VM_MainWindow.VM_StatusBar.Hauptaktivität.Text = s_localizationService.GetString(NameOf(My.Resources.XmlResource.Activity_Ready))
+                    PresenterServices.PumpEvents()
+                End If
             End Try
         End Sub
 
