@@ -123,7 +123,7 @@ Namespace ViewModel
                                                        Sub()
                                                            Dim dataGrid = TryCast(Application.Current.MainWindow, Window).FindVisualChildren(Of DataGrid)().FirstOrDefault()
                                                            If dataGrid IsNot Nothing Then
-                                                               Dim expander As Expander = TryCast(dataGrid.FindVisualChildOfType(Of Expander)(), Expander)
+                                                               Dim expander As Expander = dataGrid.FindVisualChildren(Of Expander)().FirstOrDefault(Function(x) Object.ReferenceEquals(x.DataContext, group))
                                                                If expander IsNot Nothing Then
                                                                    expander.IsExpanded = True
                                                                End If
