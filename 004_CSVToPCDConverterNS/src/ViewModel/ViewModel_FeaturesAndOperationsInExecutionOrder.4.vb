@@ -84,8 +84,8 @@ Namespace ViewModel
         End Sub
 
         ''' <summary>
-        ''' Like Add, this only runs when called through this type. It changes the list alone, so
-        ''' the entry Add put in the presenter dictionary under the item's ID stays there.
+        ''' Like Add, this only runs when called through this type. It also drops the entry Add
+        ''' put in the presenter dictionary under the item's ID.
         ''' </summary>
         Protected Shadows Sub Remove(ByVal item As ViewModel_FeatureAndOperation)
             Const MethodName As String = "Remove()"
@@ -93,6 +93,14 @@ Namespace ViewModel
             Try
 
                 MyBase.Remove(item)
+
+                If Not String.Equals(item.FeatureType, "IPE_Group") Then
+                    If CSVFeaturesPresenter IsNot Nothing Then
+
+                        CSVFeaturesPresenter.FeatureAndOprPresenterDictionary.Remove(item.ID)
+
+                    End If
+                End If
 
                 ' Removing the last item drops Count to 0 and sets HasItems to False.
                 If Me.Count > 0 Then
