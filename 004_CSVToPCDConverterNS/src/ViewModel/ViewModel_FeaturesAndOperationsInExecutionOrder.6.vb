@@ -333,10 +333,10 @@ Namespace ViewModel
             Try
                 'Featureliste: .TP2;ML_8_107_RF;ML_8_107_RF;ML_8_107_RF...
                 If ID.Contains("ITEM") Then ID = ID.Split("."c)(0)
-                ' Replace removes every underscore, not only the leading one, so "_ML_8_107"
-                ' becomes "ML8107". Only this shared overload strips underscores; the instance
-                ' FindByID and Find_VM_FeatureAndOPR_ById keep them.
-                If ID.StartsWith("_"c) Then ID = ID.Replace("_", "")
+                ' Only the leading underscore is removed, so "_ML_8_107" becomes "ML_8_107".
+                ' Only this shared overload strips it; the instance FindByID and
+                ' Find_VM_FeatureAndOPR_ById keep it.
+                If ID.StartsWith("_"c) Then ID = ID.Substring(1)
                 If ID.EndsWith("_PO") Then ID = ID.Replace("_PO", "")
                 If ID.EndsWith("_PO_N") Then ID = ID.Replace("_PO_N", "")
 
@@ -607,6 +607,7 @@ Namespace ViewModel
                         End If
                     End If
                 Next
+                LokStatus = True
 
             Catch ex As Exception
                 s_dialogService.ShowError(ex.Message, CurrentMethodeName)
