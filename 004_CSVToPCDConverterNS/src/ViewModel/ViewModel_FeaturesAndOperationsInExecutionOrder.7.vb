@@ -262,6 +262,8 @@ Namespace ViewModel
                     Add(ViewModel_FeatureAndOperation)
                 Next
 
+                blnRetVal = True
+
             Catch ex As Exception
                 s_dialogService.ShowError(ex.Message, $"{mn}: {tmp.ID}")
             End Try
