@@ -854,6 +854,18 @@ Partial Friend NotInheritable Class MySettings
 
     <Global.System.Configuration.UserScopedSettingAttribute(), _
      Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.Configuration.DefaultSettingValueAttribute("0")> _
+    Public Property SelectedGroupFilterGM() As Integer
+        Get
+            Return CType(Me("SelectedGroupFilterGM"), Integer)
+        End Get
+        Set(value As Integer)
+            Me("SelectedGroupFilterGM") = value
+        End Set
+    End Property
+
+    <Global.System.Configuration.UserScopedSettingAttribute(), _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
      Global.System.Configuration.DefaultSettingValueAttribute("")> _
     Public Property sLastSelectedINSFile() As String
         Get

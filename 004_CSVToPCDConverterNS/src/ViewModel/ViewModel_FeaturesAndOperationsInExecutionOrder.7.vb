@@ -154,6 +154,7 @@ Namespace ViewModel
                 SelectedGroupFilterEvlelix = CType(My.Settings.SelectedGroupFilterEvlelix, ENUM_FILTER_EVLELIX)
                 SelectedGroupFilterNorralor = CType(My.Settings.SelectedGroupFilterNorralor, ENUM_FILTER_NORRALOR)
                 SelectedGroupFilterGeneric = CType(My.Settings.SelectedGroupFilterGeneric, ENUM_FILTER_GENERIC)
+                SelectedGroupFilterGM = CType(My.Settings.SelectedGroupFilterGM, ENUM_FILTER_GM)
                 SelectedGroupFilterBMW = CType(My.Settings.SelectedGroupFilterBMW, ENUM_FILTER_BMW)
 
                 CollectionView_FeatureAndOperation_UpdateSorting()

@@ -541,7 +541,7 @@ Public Property SelectedGroupFilterGM As ENUM_FILTER_GM
     Set(ByVal value As ENUM_FILTER_GM)
         _SelectedGroupFilterGM = value
         Me.Get_GroupedCollectionViewFromSelectedGMGroupFilter(_SelectedGroupFilterGM)
-        My.Settings.SelectedGroupFilterEvlelix = value
+        My.Settings.SelectedGroupFilterGM = value
         My.Settings.Save()
 
         OnPropertyChanged("SelectedGroupFilterGM")
