@@ -266,7 +266,7 @@ alignfeatures:
 
         Public Sub New(ByRef FeaturesAndOperations As ICSVFeatures)
             MyBase.New()
-            Dim strFunctionName As String = $"NameOf(ViewModel_FeaturesAndOperationsInExecutionOrder) - Sub New(5)"
+            Dim strFunctionName As String = $"{NameOf(ViewModel_FeaturesAndOperationsInExecutionOrder)} - Sub New(5)"
             Try
                 AddHandler _refreshTimer.Tick, AddressOf OnRefreshTick
                 Dim dtStart As DateTime = Date.Now()
