@@ -512,6 +512,7 @@ Namespace ViewModel
                                 End If
 
                                 If IsFilterActive Then
+                                    ActiveFilter = newFilter.ToString.Replace(String.Format("{0}.", "VM_BitOnLayer"), "")
                                     AppliedFilter = GetLocalizeFilter(newFilter, FilterView)
                                 End If
 
@@ -1220,7 +1221,7 @@ Namespace ViewModel
             Dim sSAme As String = String.Format("{0} - {1}", ConstClassName, "GetLocalizeFilter")
 
             If LocalizedString Is Nothing Then
-                ReturnValue = String.Empty
+                ReturnValue = If(ActiveFilter, String.Empty)
             Else
                 ReturnValue = LocalizedString
             End If
@@ -1266,9 +1267,11 @@ Namespace ViewModel
                     End If
 
                     ' ***4. Schritt: LocalizedString schreiben
-                    ReturnValue = ActiveFilter.Replace(FilterStatementView.SelectedPropertyID, PropertyId).
-                            Replace(FilterStatementView.SelectedConnectorID.ToUpper, ConnectorID.ToUpper).
-                            Replace(FilterStatementView.SelectedOperationID, OperationID)
+                    ' Whole words only, so that "Bit1" leaves "Bit10" and "Equals" leaves "NotEquals"
+                    ' of another statement unchanged.
+                    ReturnValue = Text.RegularExpressions.Regex.Replace(ReturnValue, "\b" & FilterStatementView.SelectedPropertyID & "\b", Function(m) PropertyId)
+                    ReturnValue = Text.RegularExpressions.Regex.Replace(ReturnValue, "\b" & FilterStatementView.SelectedConnectorID.ToUpper & "\b", Function(m) ConnectorID.ToUpper)
+                    ReturnValue = Text.RegularExpressions.Regex.Replace(ReturnValue, "\b" & FilterStatementView.SelectedOperationID & "\b", Function(m) OperationID)
                     ' CStr(True) is "True" in Visual Basic, so every "True" is replaced, then
                     ' every "False". With a localized true text "Yes", the value in "Bit0 Equals
                     ' True" becomes "Yes".
