@@ -180,19 +180,11 @@ Public Class ViewModel_Funktionsmass
     Public Property Image() As System.Windows.Media.Imaging.BitmapSource
         Get
             ' The bitmap source is built only on the first read and then kept. A later change of
-            ' DimensionBitmap, for example through Art, does not reach it unless Image is set to
-            ' Nothing. Reading it requires DimensionBitmap to be set, and DimensionBitmap is
-            ' Nothing for types without a picture.
-            If (_Image Is Nothing) Then
-                'get the HBitmap of the dimension bitmap
-                Dim hBitmap As IntPtr = DimensionBitmap.GetHbitmap()
-
-                'get the bitmap source
-                _Image = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(
-                  hBitmap,
-                  IntPtr.Zero,
-                  Int32Rect.Empty,
-                  System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions())
+            ' DimensionBitmap, for example through Art, clears it so that it is built again.
+            ' DimensionBitmap is Nothing for types without a picture, and then Image is Nothing.
+            If (_Image Is Nothing) AndAlso (DimensionBitmap IsNot Nothing) Then
+                'get the bitmap source; the HBitmap of the dimension bitmap is freed again
+                _Image = Converter.Converter_ErrorWarningMessageTypeToImage.CreateSourceFromBitmap(DimensionBitmap)
             End If
             Return _Image
         End Get
@@ -208,7 +200,9 @@ Public Class ViewModel_Funktionsmass
         End Get
         Set(ByVal value As System.Drawing.Bitmap)
             _DimensionBitmap = value
+            _Image = Nothing
             OnPropertyChanged("DimensionBitmap")
+            OnPropertyChanged("Image")
         End Set
     End Property
 
