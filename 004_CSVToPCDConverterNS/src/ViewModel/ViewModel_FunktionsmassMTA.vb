@@ -309,12 +309,10 @@ Namespace ViewModel
             End Set
 
             Get
-                ' Converted only once: after _Image is filled, a later change of DimensionBitmap
-                ' does not replace it. Image also raises no PropertyChanged when DimensionBitmap
-                ' changes.
+                ' Converted once per bitmap: setting DimensionBitmap clears _Image and raises
+                ' PropertyChanged for Image, so the next read converts the new bitmap.
                 If Me._Image Is Nothing AndAlso Me.DimensionBitmap IsNot Nothing Then
-                    Dim hBitmap As IntPtr = Me.DimensionBitmap.GetHbitmap()
-                    Me._Image = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+                    Me._Image = Converter.Converter_ErrorWarningMessageTypeToImage.CreateSourceFromBitmap(Me.DimensionBitmap)
                 End If
 
                 Return Me._Image
@@ -331,7 +329,9 @@ Namespace ViewModel
             End Get
             Set(value As Bitmap)
                 Me._DimensionBitmap = value
+                Me._Image = Nothing
                 OnPropertyChanged(NameOf(Me.DimensionBitmap))
+                OnPropertyChanged(NameOf(Me.Image))
             End Set
         End Property
 
