@@ -49,9 +49,9 @@ Namespace ViewModel
 
                     Select Case value
 
-                        ' Index 0 leaves the view ungrouped. Any filter set earlier stays on the
-                        ' view.
+                        ' Index 0 leaves the view ungrouped and removes any filter.
                         Case 0
+                            i_VM_FunktionsmassseMTA.ListCollectionView_FunktionsmasseMTA.Filter = Nothing
 
                         Case 1
 
