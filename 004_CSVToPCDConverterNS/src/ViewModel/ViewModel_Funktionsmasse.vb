@@ -39,14 +39,16 @@ Namespace ViewModel
         Public Sub New(ByRef _CSVFeaturesPresenter As ViewModel_CSVFeatures)
             MyBase.New()
             ' Any exception is shown in a message box and swallowed, so the object can be returned
-            ' half built. For example, a file error leaves ListCollectionView_Funktionsmasse as
-            ' Nothing.
+            ' half built. For example, a file error skips the rest of the header setup.
             Try
                 ' The presenter must be assigned before the next line, because i_VM_Workspace is
                 ' read from it.
                 Me.CSVFeaturesPresenter = _CSVFeaturesPresenter
                 Me.i_VM_Workspace = Me.CSVFeaturesPresenter.VM_AvalonWorkspace
                 Me.VM_FzStrukturKz = New ViewModel_FzStrukturKz(Me)
+                ' The view wraps this collection itself. It is built before the header load, so a
+                ' failed header load does not leave it unset.
+                Me._ListCollectionView_Funktionsmasse = New ListCollectionView(Me)
                 ' DI is a field initializer, so it is already set here. The file lives under
                 ' AppData\CompanyName\ProductName.
                 FI = New FileInfo(DI.FullName & "\DefaultFUMHeaderInfo.xml")
@@ -64,9 +66,6 @@ Namespace ViewModel
                         Me._HeaderInfo.XMLSerialize(FI.FullName)
                     End If
                 End If
-                ' The view wraps this collection itself. It is built last, so a failed header load
-                ' leaves it unset.
-                Me._ListCollectionView_Funktionsmasse = New ListCollectionView(Me)
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message, "ViewModel_Funktionsmasse - New()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End Try
@@ -208,7 +207,7 @@ Namespace ViewModel
             End Get
             Set(value As ViewModel_FzStrukturKz)
                 _VM_FzStrukturKz = value
-                Me.OnPropertyChanged(New PropertyChangedEventArgs("VM_FmMTAFilter"))
+                Me.OnPropertyChanged(New PropertyChangedEventArgs("VM_FzStrukturKz"))
             End Set
         End Property
 
@@ -328,10 +327,9 @@ Namespace ViewModel
             Try
                 For Each fm As ViewModel_Funktionsmass In Me
                     ' Only a slice of each ID is compared. For example, ID "AB0012" with
-                    ' startIndex 2 and length 4 compares "0012". An ID that is too short makes
-                    ' Substring throw. The error is shown, the loop stops, and Nothing is returned
-                    ' even if a later item would match.
-                    If String.Equals(fm.ID.Substring(startIndex, length), ID) Then
+                    ' startIndex 2 and length 4 compares "0012". An ID that is too short is
+                    ' skipped, and the search goes on with the next item.
+                    If fm.ID.Length >= startIndex + length AndAlso String.Equals(fm.ID.Substring(startIndex, length), ID) Then
                         myResult = fm
                         Exit For
                     End If
@@ -516,7 +514,7 @@ Namespace ViewModel
                 ' Closes all Funktionsmasse panes in the workspace, then empties this collection.
                 ' The result of Close_AllPanes is ignored.
                 Me.Close_AllPanes()
-                Me.Items.Clear()
+                Me.Clear()
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message, "ViewModel_Commands - Command_CloseDocument()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End Try

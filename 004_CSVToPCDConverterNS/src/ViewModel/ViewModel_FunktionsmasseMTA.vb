@@ -67,6 +67,9 @@ Namespace ViewModel
             Try
                 Me.CSVFeaturesPresenter = _CSVFeaturesPresenter
                 Me.i_VM_Workspace = Me.CSVFeaturesPresenter.VM_AvalonWorkspace
+                Me._ListCollectionView_FunktionsmasseMTA = New ListCollectionView(Me)
+                Me._MarkedItems = New MTObservableCollection(Of ViewModel_FunktionsmassMTA)
+                Me._VM_FmMTAFilter = New ViewModel_FunktionsmassMTAFilters(Me)
                 'Header-Informationen laden ...
                 Me.FI = New FileInfo(DI.FullName + "\DefaultFUMHeaderInfo.xml")
                 If Not FI.Exists Then
@@ -80,9 +83,6 @@ Namespace ViewModel
                         Me._HeaderInfo.XMLSerialize(Me.FI.FullName)
                     End If
                 End If
-                Me._ListCollectionView_FunktionsmasseMTA = New ListCollectionView(Me)
-                Me._MarkedItems = New MTObservableCollection(Of ViewModel_FunktionsmassMTA)
-                Me._VM_FmMTAFilter = New ViewModel_FunktionsmassMTAFilters(Me)
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message, MyName, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
@@ -360,7 +360,7 @@ Namespace ViewModel
             Dim myRetValue As ViewModel_FunktionsmassMTA = Nothing
             Try
                 For Each FunktionsmassMTA As ViewModel_FunktionsmassMTA In Me
-                    If String.Equals(FunktionsmassMTA.ID.Substring(startIndex, length), ID) Then
+                    If FunktionsmassMTA.ID.Length >= startIndex + length AndAlso String.Equals(FunktionsmassMTA.ID.Substring(startIndex, length), ID) Then
                         myRetValue = FunktionsmassMTA
                         Exit For
                     End If
@@ -566,7 +566,7 @@ Namespace ViewModel
 
             Try
                 Close_AllPanes()
-                MyBase.Items.Clear()
+                MyBase.Clear()
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message, "ViewModel_Commands - Command_CloseDocument()", MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try

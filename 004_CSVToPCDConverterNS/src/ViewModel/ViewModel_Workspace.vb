@@ -2054,7 +2054,7 @@ Namespace ViewModel
             End Get
             Set(value As ViewModel_FzStrukturKz)
                 _VM_FzStrukturKz = value
-                OnPropertyChanged("VM_FmMTAFilter")
+                OnPropertyChanged("VM_FzStrukturKz")
             End Set
         End Property
 
