@@ -52,9 +52,10 @@ Namespace ViewModel
 
                     Select Case value
 
-                        ' Index 0 leaves the view ungrouped. Any filter set earlier stays on the
-                        ' view.
+                        ' Index 0 leaves the view ungrouped and removes any filter set earlier.
                         Case 0
+
+                            i_VM_Funktionsmassse.ListCollectionView_Funktionsmasse.Filter = Nothing
 
                         Case 1
 
