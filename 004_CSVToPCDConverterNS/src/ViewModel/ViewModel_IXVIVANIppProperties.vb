@@ -124,7 +124,7 @@ Public Class ViewModel_IXVIVANIppProperties
             ' lookup returns Nothing.
             If Type Is Nothing Then Type = CSVFeature.Get_ValueFromDictionaryIfKeyExist("IPE.TYPE")
             Comment = CSVFeature.Get_ValueFromDictionaryIfKeyExist("IPE.Comment.Text")
-            If Comment Is Nothing Then Stop
+            If Comment Is Nothing Then Comment = String.Empty
 
             '' Punkt
             X = CSVFeature.Get_ValueFromDictionaryIfKeyExist("IPE.Origin.X")
@@ -759,8 +759,9 @@ Public Class ViewModel_IXVIVANIppProperties
                 End If
 
                 ' The mandatory flag is taken from the quality criteria by the original key
-                ' letter. A letter outside X, Y, Z and 1 to 6 leaves IsMandatory False.
-                Select Case AxisLetterCSV
+                ' letter. A letter outside X, Y, Z and 1 to 6, or a feature without attributes,
+                ' leaves IsMandatory False.
+                Select Case If(CSVFeature.IXVIVANAttributes Is Nothing, "", AxisLetterCSV)
                     Case "X"
                         IsMandatory = CSVFeature.IXVIVANAttributes.QualityCriteria.Characteristic_X.IsMandatory
                     Case "Y"
