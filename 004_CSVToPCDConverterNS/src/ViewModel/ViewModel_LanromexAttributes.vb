@@ -36,7 +36,7 @@ Namespace ViewModel
         ''' LanromexIDAttributes Nothing.
         ''' </summary>
         Public Sub New(ByRef CurCSVFeature As ClsCSVFeature)
-            Dim MethodeName As String = "ConstClassName Sub New()"
+            Dim MethodeName As String = ConstClassName & " Sub New()"
 
             ' Must come first, because the checks below read the feature through the CSVFeature
             ' property, which returns this field.
