@@ -111,7 +111,7 @@ Public Class ClsAutoMappenFeatures
         End If
 
         If pp_Feat.VM_FeaturesToMap IsNot Nothing Then
-          If pp_Feat.VM_FeaturesToMap.Count = 1 Then      '' Es wurde ein Feature gefunden
+          If pp_Feat.VM_FeaturesToMap.Count = 1 AndAlso pp_Feat.VM_FeaturesToMap.VM_ClosestFeature IsNot Nothing Then      '' Es wurde ein Feature gefunden
             pp_Feat.VM_MappedFeature = pp_Feat.VM_FeaturesToMap.VM_ClosestFeature
             pp_Feat.IndexSelectedMappedFeature = 0
             pp_Feat.IndexInList = pp_Feat.VM_MappedFeature.VM_Feature.IndexInList
@@ -239,7 +239,7 @@ Public Class ClsAutoMappenFeatures
         End If
 
         If pp_Feat.VM_FeaturesToMap IsNot Nothing Then
-          If pp_Feat.VM_FeaturesToMap.Count = 1 Then      '' Es wurde ein Feature gefunden
+          If pp_Feat.VM_FeaturesToMap.Count = 1 AndAlso pp_Feat.VM_FeaturesToMap.VM_ClosestFeature IsNot Nothing Then      '' Es wurde ein Feature gefunden
             pp_Feat.VM_MappedFeature = pp_Feat.VM_FeaturesToMap.VM_ClosestFeature
             pp_Feat.IndexSelectedMappedFeature = 0
             pp_Feat.IndexInList = pp_Feat.VM_MappedFeature.VM_Feature.IndexInList

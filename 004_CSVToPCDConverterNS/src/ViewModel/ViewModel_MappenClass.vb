@@ -403,11 +403,13 @@ Public Class ViewModel_MappenClass
 
 
                     ' MyThreshold starts at -1 to mean "nothing found yet", so the first matching
-                    ' CSV feature always becomes the closest. Distances are lengths and never
-                    ' negative, so -1 cannot collide with a real value.
+                    ' CSV feature not already used for mapping becomes the closest. Distances are
+                    ' lengths and never negative, so -1 cannot collide with a real value.
                     If Delta < MyThreshold OrElse MyThreshold = -1 Then
-                        MyThreshold = Delta
-                        VM_ToReturn = New ViewModel_FeatureToMap(VM_FeaturePP, VM_FeatAndOpr, Delta)
+                        If Not VM_FeatAndOpr.IsAlreadyUsedForMapping Then
+                            MyThreshold = Delta
+                            VM_ToReturn = New ViewModel_FeatureToMap(VM_FeaturePP, VM_FeatAndOpr, Delta)
+                        End If
                     End If
 
                     ' Every matching CSV feature goes into the list with distance 0, so this list
