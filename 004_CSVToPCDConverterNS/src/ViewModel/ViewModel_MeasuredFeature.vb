@@ -42,6 +42,9 @@ Namespace ViewModel
 
                         ' The row number is the presenter's Count at this moment plus one.
                         Me.MeasuredFeatureDataInstance = ViewModel_MeasuredFeature.BuildDynamicTypeWithProperties(_ICSVFeatureNonStatic.ImportDictionary, Me.VM_MeasuredFeatures.Count + 1)
+                        If Me.MeasuredFeatureDataInstance Is Nothing Then
+                            Exit Sub
+                        End If
 
                         ' Created on first use. The cast assumes the property holds a List(Of
                         ' Object); otherwise the exception is shown and the row is not added.
@@ -124,8 +127,8 @@ Namespace ViewModel
                 Dim sPropertyName As String = sPrivateVariableName
                 Dim propertyType As Type = _PropertyType
                 Dim sPropertyAttributes As PropertyAttributes = PropertyAttributes.HasDefault
-                Dim sPropertyGetterMethodName As String = "Get"
-                Dim sPropertySetterMethodName As String = "Set"
+                Dim sPropertyGetterMethodName As String = "get_" & sPropertyName
+                Dim sPropertySetterMethodName As String = "set_" & sPropertyName
                 Dim sMethodAttributes As MethodAttributes = MethodAttributes.HideBySig Or MethodAttributes.SpecialName Or MethodAttributes.Private
                 ' FamANDAssem (2) Or Family (4) gives 6, which is the Public access value, so both
                 ' accessors are public.
@@ -164,6 +167,7 @@ Namespace ViewModel
                 ' Without these calls the property would have no accessors and could not be read
                 ' or set.
                 property1.SetSetMethod(method1)
+                bOK = True
 
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message, $"{"ViewModel_MeasuredFeature"} - {"BuildProperty"}", MessageBoxButton.OK, MessageBoxImage.Warning)
