@@ -154,7 +154,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_SchreibeElementMessungFromUIButton As RelayCommand.RelayCommand
             Get
                 If _Command_SchreibeElementMessungFromUIButton Is Nothing Then
-                    _Command_SchreibeElementMessungFromUIButton = New RelayCommand.RelayCommand(Sub(obj As Object)
+                    _Command_SchreibeElementMessungFromUIButton = New RelayCommand.RelayCommand(Async Sub(obj As Object)
                                                                                                    Try
                                                                                                        ' TryCast gives Nothing for any other parameter
                                                                                                        ' type. The next line then throws, and the outer
@@ -171,11 +171,10 @@ Namespace ViewModel
                                                                                                        Dim CSVFeature As Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature = FOVM.VM_CSVFeature.CSVFeature
                                                                                                        CSVFeaturesVM.CSVFeatures.AllCSVFeaturesAndOperationsInExecutionOrder.IndexOf(CSVFeature)
                                                                                                        Dim oWritePCDCommands = New ClsWritePCDCommands(CSVFeaturesVM)
-                                                                                                       ' This is not awaited, so the command returns before
-                                                                                                       ' writing finishes. An exception rethrown inside the
-                                                                                                       ' task never reaches the outer Catch and only shows
-                                                                                                       ' up in the trace output.
-                                                                                                       Task.Run(Async Function()
+                                                                                                       ' The task is awaited, so an exception rethrown inside
+                                                                                                       ' the task is written to the trace output and then
+                                                                                                       ' reaches the outer Catch, which reports it.
+                                                                                                       Await Task.Run(Async Function()
                                                                                                                     Try
                                                                                                                         Await oWritePCDCommands.WritePCDCommandsAsync(False)
                                                                                                                     Catch ex As Exception
