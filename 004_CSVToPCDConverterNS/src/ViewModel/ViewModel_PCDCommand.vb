@@ -133,10 +133,9 @@ Namespace ViewModel
             Try
                 ' Ineinem ViewModel_CSVFeature aufteilen
                 Dim oCSVFeature = New ClsCSVFeature
-                ' The name, attach PP and ToolKitID are taken from VM_PCDCommands.SelectedItem,
-                ' while the lookup below uses this command's ID. A Nothing SelectedItem goes to
-                ' the Catch, which returns Nothing.
-                oCSVFeature.CSVFeatureName = Me.VM_CSVFeatures.VM_PCDCommands.SelectedItem.ID
+                ' The name, attach PP and ToolKitID are taken from this command, as is the ID
+                ' used by the lookup below. An error goes to the Catch, which returns Nothing.
+                oCSVFeature.CSVFeatureName = Me.ID
 
                 ' An existing feature is reused and changed in place. A new one is only returned
                 ' and is not added to VM_CSVFeatures here.
@@ -148,8 +147,8 @@ Namespace ViewModel
 
                 ' Clear first so the feature ends up with exactly one attach PP.
                 VM_CSVFeature.VM_AttachPPs.Clear()
-                VM_CSVFeature.VM_AttachPPs.Add(Me.VM_CSVFeatures.VM_PCDCommands.SelectedItem.VM_AttachPP)
-                VM_CSVFeature.ToolKitID = Me.VM_CSVFeatures.VM_PCDCommands.SelectedItem.ToolKitID
+                VM_CSVFeature.VM_AttachPPs.Add(Me.VM_AttachPP)
+                VM_CSVFeature.ToolKitID = Me.ToolKitID
                 VM_CSVFeature.IsAlreadyPresentInPP = True
 
                 Return VM_CSVFeature
