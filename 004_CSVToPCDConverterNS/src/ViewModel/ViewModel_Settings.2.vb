@@ -490,7 +490,7 @@ Namespace ViewModel
                                                                          ' early.
                                                                          If WorkspacePresenter IsNot Nothing Then
 
-                                                                             Stop
+                                                                             If Debugger.IsAttached Then Stop
 
                                                                              IsVisible = False
                                                                          End If
