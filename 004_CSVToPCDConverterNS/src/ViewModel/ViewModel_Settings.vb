@@ -57,6 +57,7 @@ Namespace ViewModel
 				' Creates an empty file and releases its handle straight away, so XMLSerialize can
 				' open it later. Nothing is saved until a setter runs.
 				If Not FISettings.Exists Then FISettings.Create().Dispose()
+				FISettings.Refresh()
 				If Not FISettings.Exists Then
 					Trace.WriteLine("Error - DefaultSettingsFile does not exist : " & FISettings.FullName)
 				Else
@@ -659,9 +660,9 @@ Namespace ViewModel
 				Return _Settings.DimensionTolerance
 			End Get
 			Set(value As Double)
-				' This value and the next two are not saved when set. They reach the file only
-				' when some other setter saves.
+				' This value and the next two are saved when set, like the other settings.
 				_Settings.DimensionTolerance = value
+				If FISettings.Exists Then _Settings.XMLSerialize(FISettings.FullName)
 				OnPropertyChanged("DimensionTolerance")
 			End Set
 		End Property
@@ -672,6 +673,7 @@ Namespace ViewModel
 			End Get
 			Set(value As String)
 				_Settings.DimensionAxisForSurfaceVector = value
+				If FISettings.Exists Then _Settings.XMLSerialize(FISettings.FullName)
 				OnPropertyChanged("DimensionAxisForSurfaceVector")
 			End Set
 		End Property
@@ -682,6 +684,7 @@ Namespace ViewModel
 			End Get
 			Set(value As Boolean)
 				_Settings.CreateDimensions = value
+				If FISettings.Exists Then _Settings.XMLSerialize(FISettings.FullName)
 				OnPropertyChanged("CreateDimensions")
 			End Set
 		End Property
