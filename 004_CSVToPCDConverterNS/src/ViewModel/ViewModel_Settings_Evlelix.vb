@@ -330,7 +330,7 @@ Namespace ViewModel
         <Browsable(False)>
         Public Overloads Property IsWriteGroups As Boolean
             Get
-                Return False
+                Return i_VM_Settings.IsWriteGroups
             End Get
             Set(ByVal value As Boolean)
                 i_VM_Settings.IsWriteGroups = value

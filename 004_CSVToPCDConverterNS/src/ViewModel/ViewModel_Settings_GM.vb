@@ -252,7 +252,7 @@ Namespace ViewModel
         <Browsable(False)>
         Public Property IsWriteGroups() As Boolean
             Get
-                Return False
+                Return i_VM_Settings.IsWriteGroups
             End Get
             Set(value As Boolean)
                 i_VM_Settings.IsWriteGroups = value
