@@ -122,13 +122,13 @@ Namespace ViewModel
                 Return i_VM_Settings.Firma
             End Get
             Set(value As Common.CommonEnumerations.ENUM_COMPANIES)
-                OnPropertyChanged("Firma")
                 ' Many setters write the value twice: once into i_VM_Settings and once into the
                 ' settings object of the active feature list. Both copies must stay in step,
                 ' because the feature list works from its own CSVSettings. A setter that changes
                 ' only one of them leaves the other with the old value.
                 Me._VM_CSVFeatures.CSVFeatures.CSVSettings.Firma = value
                 i_VM_Settings.Firma = value
+                OnPropertyChanged("Firma")
             End Set
         End Property
 
@@ -346,7 +346,7 @@ Namespace ViewModel
             Set(value As Common.ProcessINSFile.ProcessINSFile.oCSVSettings.ENUM_INSERTATMODE)
                 i_VM_Settings.InsertAtMode = value
                 Me._VM_CSVFeatures.CSVFeatures.CSVSettings.InsertAtMode = value
-                OnPropertyChanged("EnumInsertAtModeSource")
+                OnPropertyChanged("InsertAtMode")
             End Set
         End Property
 
@@ -474,7 +474,7 @@ Namespace ViewModel
             Set(value As Common.ProcessINSFile.ProcessINSFile.oCSVSettings.ENUM_INSERTATMODE)
                 i_VM_Settings.DimensionWriteAt = value
                 Me._VM_CSVFeatures.CSVFeatures.CSVSettings.DimensionWriteAtMode = value
-                OnPropertyChanged("DimensionWriteAtMode")
+                OnPropertyChanged("DimensionWriteAt")
             End Set
         End Property
 

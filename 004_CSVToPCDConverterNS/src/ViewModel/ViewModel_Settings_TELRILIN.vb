@@ -232,14 +232,12 @@ Namespace ViewModel
                 Return Me.SettingsPresenter.Firma
             End Get
             Set(ByVal value As Common.CommonEnumerations.ENUM_COMPANIES)
-                ' The change notice goes out before the new value is stored. A handler that reads
-                ' Firma at that moment still gets the previous company through the getter.
-                OnPropertyChanged("Firma")
                 ' The company is written both to CSVFeatures.CSVSettings and to the presenter. The
                 ' getter reads only the presenter, so the two stay in step only if every write
                 ' goes through this setter.
                 Me._VM_CSVFeatures.CSVFeatures.CSVSettings.Firma = value
                 SettingsPresenter.Firma = value
+                OnPropertyChanged("Firma")
             End Set
         End Property
 
