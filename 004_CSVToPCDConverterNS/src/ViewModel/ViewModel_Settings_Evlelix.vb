@@ -592,6 +592,7 @@ Namespace ViewModel
             Set(ByVal value As Boolean)
                 ' Stored only in the settings. The conversion's CSVSettings are not updated here.
                 i_VM_Settings.CreateDimensions = value
+                OnPropertyChanged(NameOf(CreateDimensions))
             End Set
         End Property
 

@@ -437,9 +437,9 @@ Namespace ViewModel
                 Return i_VM_Settings.CreateDimensions
             End Get
             Set(value As Boolean)
-                ' Like DimensionAxisForSurfaceVector, this writes only to i_VM_Settings and raises
-                ' no change notification.
+                ' Like DimensionAxisForSurfaceVector, this writes only to i_VM_Settings.
                 i_VM_Settings.CreateDimensions = value
+                OnPropertyChanged("CreateDimensions")
             End Set
         End Property
 

@@ -228,7 +228,7 @@ Namespace ViewModel
             End Get
             Set
                 SettingsPresenter.InsertAtMode = Value
-                OnPropertyChanged("EnumInsertAtModeSource")
+                OnPropertyChanged("InsertAtMode")
             End Set
         End Property
 
@@ -242,6 +242,7 @@ Namespace ViewModel
             End Get
             Set(ByVal Value As Boolean)
                 SettingsPresenter.CreateDimensions = Value
+                OnPropertyChanged("CreateDimensions")
             End Set
         End Property
 
@@ -259,7 +260,7 @@ Namespace ViewModel
             End Get
             Set
                 SettingsPresenter.DimensionWriteAt = Value
-                OnPropertyChanged("DimensionWriteAtMode")
+                OnPropertyChanged("DimensionWriteAt")
             End Set
         End Property
 

@@ -788,10 +788,10 @@ Namespace ViewModel
 
 			Set(value As Boolean)
 
-				' Like DimensionAxisForSurfaceVector, this reaches only the shared settings and
-				' raises no change.
+				' Like DimensionAxisForSurfaceVector, this reaches only the shared settings.
 				i_VM_Settings.CreateDimensions = value
 
+				OnPropertyChanged(NameOf(CreateDimensions))
 			End Set
 		End Property
 

@@ -440,10 +440,10 @@ Namespace ViewModel
                 Return Me.SettingsPresenter.CreateDimensions
             End Get
             Set(value As Boolean)
-                ' Unlike most setters here, this writes only to the presenter and raises no change
-                ' notice. CSVFeatures.CSVSettings keeps its old value until something else copies
-                ' it.
+                ' Unlike most setters here, this writes only to the presenter. CSVFeatures.CSVSettings
+                ' keeps its old value until something else copies it.
                 Me.SettingsPresenter.CreateDimensions = value
+                OnPropertyChanged("CreateDimensions")
             End Set
         End Property
 

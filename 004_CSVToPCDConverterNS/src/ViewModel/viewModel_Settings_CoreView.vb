@@ -398,6 +398,7 @@ Namespace ViewModel
             End Get
             Set(value As Boolean)
                 Me.i_VM_Settings.CreateDimensions = value
+                OnPropertyChanged("CreateDimensions")
             End Set
         End Property
 
