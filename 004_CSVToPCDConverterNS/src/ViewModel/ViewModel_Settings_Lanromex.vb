@@ -93,12 +93,12 @@ Namespace ViewModel
             End Get
             Set(value As ENUM_COMPANIES)
 
-                OnPropertyChanged(NameOf(Firma))
                 ' Needs _VM_CSVFeatures.CSVFeatures to be set. Otherwise the setter throws before
                 ' the shared presenter is updated.
                 _VM_CSVFeatures.CSVFeatures.CSVSettings.Firma = value
 
                 SettingsPresenter.Firma = value
+                OnPropertyChanged(NameOf(Firma))
             End Set
         End Property
 
@@ -224,7 +224,7 @@ Namespace ViewModel
             Set(value As oCSVSettings.ENUM_INSERTATMODE)
                 SettingsPresenter.InsertAtMode = value
                 _VM_CSVFeatures.CSVFeatures.CSVSettings.InsertAtMode = value
-                OnPropertyChanged(NameOf(EnumInsertAtModeSource))
+                OnPropertyChanged(NameOf(InsertAtMode))
             End Set
         End Property
 
@@ -325,6 +325,7 @@ Namespace ViewModel
             End Get
             Set(value As Boolean)
                 SettingsPresenter.CreateDimensions = value
+                OnPropertyChanged(NameOf(CreateDimensions))
             End Set
         End Property
 
@@ -359,7 +360,7 @@ Namespace ViewModel
                 SettingsPresenter.DimensionWriteAt = value
                 ' On the features' settings this value lives under DimensionWriteAtMode.
                 _VM_CSVFeatures.CSVFeatures.CSVSettings.DimensionWriteAtMode = value
-                OnPropertyChanged("DimensionWriteAtMode")
+                OnPropertyChanged(NameOf(DimensionWriteAt))
             End Set
         End Property
 
