@@ -149,10 +149,10 @@ Namespace ViewModel
 
 			End Get
 			Set(value As CommonEnumerations.ENUM_COMPANIES)
-				OnPropertyChanged(NameOf(Firma))
-
 				_VM_CSVFeatures.CSVFeatures.CSVSettings.Firma = value
 				i_VM_Settings.Firma = value
+
+				OnPropertyChanged(NameOf(Firma))
 			End Set
 		End Property
 
@@ -683,7 +683,7 @@ Namespace ViewModel
 
 				_VM_CSVFeatures.CSVFeatures.CSVSettings.InsertAtMode = value
 
-				OnPropertyChanged(NameOf(EnumInsertAtModeSource))
+				OnPropertyChanged(NameOf(InsertAtMode))
 			End Set
 		End Property
 		<ComponentModel.Browsable(False)>
@@ -831,7 +831,7 @@ Namespace ViewModel
 
 				_VM_CSVFeatures.CSVFeatures.CSVSettings.DimensionWriteAtMode = value
 
-				OnPropertyChanged("DimensionWriteAtMode")
+				OnPropertyChanged(NameOf(DimensionWriteAt))
 			End Set
 		End Property
 		<ComponentModel.Browsable(False)>
