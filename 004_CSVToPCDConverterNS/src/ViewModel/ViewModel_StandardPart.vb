@@ -171,8 +171,10 @@ Namespace ViewModel
                 ' instance.
                 Select Case TypToAdd
                     Case ENUM_NORMTEIL_TO_ADD.GEWINDE
-                        If Me.Normteil.Gewinde Is Nothing Then
-                            Me.Normteil.Gewinde = New Common.ProcessINSFile.ProcessINSFile.Gewinde
+                        If VM_StandartPart_Gewinde Is Nothing Then
+                            If Me.Normteil.Gewinde Is Nothing Then
+                                Me.Normteil.Gewinde = New Common.ProcessINSFile.ProcessINSFile.Gewinde
+                            End If
                             Dim val_Gewinde As ViewModel_StandartPart_Gewinde
                             With Me.Normteil
                                 val_Gewinde = New ViewModel_StandartPart_Gewinde(.Gewinde, Me)
@@ -855,10 +857,11 @@ Namespace ViewModel
                     ' String.Equals on two strings is ordinal and case-sensitive, so "M6" and "m6"
                     ' count as different parts, even though Option Compare Text makes the
                     ' propertyName test above case-insensitive. SingleOrDefault throws if the list
-                    ' already holds two parts with this ID. VorhandeneNormteileView must not be
-                    ' Nothing here.
-                    Dim IstSchonVorhanden = (From x As ViewModel_StandardPart In VorhandeneNormteileView
-                                             Where (String.Equals(ID, x.ID))).SingleOrDefault
+                    ' already holds two parts with this ID. Without VorhandeneNormteileView no
+                    ' existing part is found.
+                    Dim IstSchonVorhanden = If(VorhandeneNormteileView Is Nothing, Nothing,
+                                               (From x As ViewModel_StandardPart In VorhandeneNormteileView
+                                                Where (String.Equals(ID, x.ID))).SingleOrDefault)
 
                     ' Check if there is any error "ID.IsNullOrEmpty or = "*" 
                     If String.IsNullOrEmpty(value.ToString) Then
