@@ -194,7 +194,7 @@ Namespace ViewModel
         ''' </summary>
         Private Function GetFeatAndOpsForCsvFeatureId(csvFeatureId As String) As List(Of ViewModel_FeatureAndOperation)
             Return VM_CSVFeatures.VM_FeaturesAndOperationsInExecutionOrder.Where(
-                Function(x) (x.VM_CSVFeature IsNot Nothing AndAlso x.VM_CSVFeature.VM_StandardPart IsNot Nothing AndAlso String.Equals(x.ID, csvFeatureId))).ToList()
+                Function(x) (x.VM_CSVFeature IsNot Nothing AndAlso String.Equals(x.ID, csvFeatureId))).ToList()
         End Function
 
         ''' <summary>
@@ -760,7 +760,7 @@ Namespace ViewModel
 
                         Dim VM_BenötigtesNormteil As ViewModel_StandardPart = VM_BenötigteNormteile.SelectedItem
                         ' The lookup matches the feature-and-operation ID against FuerCSVFeature.
-                        ' Only entries that already have a VM_StandardPart are returned.
+                        ' Only entries that have a VM_CSVFeature are returned.
                         Dim VM_FeaturesAndOps As List(Of ViewModel_FeatureAndOperation) = GetFeatAndOpsForCsvFeatureId(VM_BenötigtesNormteil.FuerCSVFeature)
 
                         VM_NormteilToAdd.IsSelected = True
