@@ -38,9 +38,15 @@ Namespace ViewModel
             End Get
             Set(value As Gewinde)
                 _Gewinde = value
-                ' Only "Gewinde" is announced. Bindings to D, DA, T, S, Pitch and H are not told
-                ' that the replacement changed their values.
+                ' "Gewinde" and every dimension read from it are announced, so bindings to D, DA,
+                ' T, S, Pitch and H show the replacement's values.
                 OnPropertyChanged("Gewinde")
+                OnPropertyChanged("D")
+                OnPropertyChanged("DA")
+                OnPropertyChanged("T")
+                OnPropertyChanged("S")
+                OnPropertyChanged("Pitch")
+                OnPropertyChanged("H")
             End Set
         End Property
 
