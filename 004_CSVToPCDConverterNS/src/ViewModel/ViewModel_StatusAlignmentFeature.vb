@@ -214,13 +214,13 @@ Namespace ViewModel
                     Select Case value
                         Case ENUM_AUSRICHTFUNKTION.ENUM_FX
                             If Not CSVFeatureView.FeatureAndOprViewInAlignment Is Nothing Then CSVFeatureView.FeatureAndOprViewInAlignment.IsAln_X = True
-                            IsAln_X = True
+                            If Not IsAln_X Then IsAln_X = True
                         Case ENUM_AUSRICHTFUNKTION.ENUM_FY
                             If Not CSVFeatureView.FeatureAndOprViewInAlignment Is Nothing Then CSVFeatureView.FeatureAndOprViewInAlignment.IsAln_Y = True
-                            IsAln_Y = True
+                            If Not IsAln_Y Then IsAln_Y = True
                         Case ENUM_AUSRICHTFUNKTION.ENUM_FZ
                             If Not CSVFeatureView.FeatureAndOprViewInAlignment Is Nothing Then CSVFeatureView.FeatureAndOprViewInAlignment.IsAln_Z = True
-                            IsAln_Z = True
+                            If Not IsAln_Z Then IsAln_Z = True
                     End Select
                 End If
                 OnPropertyChanged("Ausrichtfunktion")
