@@ -33,7 +33,7 @@ Namespace ViewModel
         End Property
 
         ''' <summary>
-        ''' The owner must be set before the first insert. Both overrides write the flag on it.
+        ''' The owner must be set before the first insert. The overrides write the flag on it.
         ''' </summary>
         Public Sub New(ByRef curVM_FeaturesAndOperations As ViewModel_FeaturesAndOperationsInExecutionOrder)
             Try
@@ -81,6 +81,21 @@ Namespace ViewModel
             Catch ex As Exception
                 CustomMessageBox.Show(ex.Message,
                                   "ViewModel_WrittenPOEinstellPunkte - RemoveItem()",
+                                  MessageBoxButton.OK,
+                                  MessageBoxImage.Warning)
+            End Try
+        End Sub
+
+        Protected Overrides Sub ClearItems()
+            Try
+                ' After clearing the list is empty, so the flag is set to False.
+                MyBase.ClearItems()
+
+                VM_FeaturesAndOperations.IsPOWrittenEinstellpunktPresent = False
+
+            Catch ex As Exception
+                CustomMessageBox.Show(ex.Message,
+                                  "ViewModel_WrittenPOEinstellPunkte - ClearItems()",
                                   MessageBoxButton.OK,
                                   MessageBoxImage.Warning)
             End Try
