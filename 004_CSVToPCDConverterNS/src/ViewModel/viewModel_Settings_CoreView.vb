@@ -117,10 +117,10 @@ Namespace ViewModel
                 Return Me.i_VM_Settings.Firma
             End Get
             Set
-                OnPropertyChanged("Firma")
                 ' Company is written to both the active conversion and the stored settings.
                 Me.VM_CSVFeatures.CSVFeatures.CSVSettings.Firma = Value
                 Me.i_VM_Settings.Firma = Value
+                OnPropertyChanged("Firma")
 
             End Set
         End Property
