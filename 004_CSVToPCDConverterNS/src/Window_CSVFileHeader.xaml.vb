@@ -24,7 +24,7 @@ Partial Public Class Window_CSVFileHeader
             Me.LayoutDocument_Kopfdaten.Title = Me.i_VM_CSVFeatures.Localize.Title.Kopfdaten
             ' TryCast leaves the icon Nothing if the pack resource does not convert to an
             ' ImageSource. The window reuses the same icon.
-            Me.LayoutDocument_Kopfdaten.IconSource = TryCast(ImageSourceConverter.ConvertFromInvariantString("pack://application:,,/Images/CSV.png"), System.Windows.Media.ImageSource)
+            Me.LayoutDocument_Kopfdaten.IconSource = TryCast(ImageSourceConverter.ConvertFromInvariantString("pack://application:,,,/Images/CSV.png"), System.Windows.Media.ImageSource)
             Me.Icon = Me.LayoutDocument_Kopfdaten.IconSource
             Me.Title = Me.i_VM_CSVFeatures.Localize.Title.CSVDateiKopfdaten
         Catch ex As Exception
