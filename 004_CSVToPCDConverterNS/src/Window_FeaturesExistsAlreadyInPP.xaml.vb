@@ -48,7 +48,7 @@ Partial Public Class Window_FeaturesExistsAlreadyInPP
                 ' throws.
                 dlg.DefaultFileName = fiSource.Name.Substring(0, fiSource.Name.Length - 4) & "_FeaturesExistsAlreadyInPP.txt"
             End If
-            dlg.EnsureFileExists = True
+            dlg.EnsureFileExists = False
             dlg.Filters.Add(New Microsoft.WindowsAPICodePack.Dialogs.CommonFileDialogFilter(ViewModel.Services.MiscViewModelLocalization.GetString("CommonDialog_CSV_Filter"), "csv"))
             dlg.Filters.Add(Microsoft.WindowsAPICodePack.Dialogs.CommonFileDialogStandardFilters.TextFiles)
             If dlg.ShowDialog() = Microsoft.WindowsAPICodePack.Dialogs.CommonFileDialogResult.Ok Then
