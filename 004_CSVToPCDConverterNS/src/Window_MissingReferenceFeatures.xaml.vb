@@ -62,30 +62,33 @@ Public Class Window_MissingReferenceFeatures
             If (dlg.ShowDialog() = True) Then
                 streamWriter1 = New StreamWriter(dlg.FileName)
                 If streamWriter1 IsNot Nothing Then
-                    streamWriter1.WriteLine(
-                     "Feature ID".PadRight(18) + " | " +
-                     "Line #".PadRight(8) + " | " +
-                     "MST ID".PadRight(10) + " | " +
-                     "MST Line #".PadRight(12) + " | " +
-                     "Strategy".PadRight(10) + " | " +
-                     "Missing Reference Features")
-                    ' The header is 99 characters wide: 73 for the padded columns and separators,
-                    ' plus the 26-character last title. The rule line is 100.
-                    streamWriter1.WriteLine("".PadRight(100, "="c))
-
-                    ' Every feature listed here must have an MST. A Nothing MST throws, and the
-                    ' Catch below reports it.
-                    For Each miss As ProcessINSFile.ClsCSVFeature In m_AllCSVFeatures.MissingReferenceFeatures
+                    Try
                         streamWriter1.WriteLine(
-                        miss.CSVFeatureName.PadRight(18, " "c) + " | " +
-                        miss.LineNumberInCSVFile.ToString.PadRight(8) + " | " +
-                        miss.MST.MSTName.PadRight(10) + " | " +
-                        miss.MST.IndexOfLineInCSVFile.ToString.PadRight(12) + " | " +
-                        miss.MST.StrategyName.PadRight(10) + " | " +
-                        miss.MissingReferenceFeatures.IDs)
-                        miss = Nothing
-                    Next
-                    streamWriter1.Close()
+                         "Feature ID".PadRight(18) + " | " +
+                         "Line #".PadRight(8) + " | " +
+                         "MST ID".PadRight(10) + " | " +
+                         "MST Line #".PadRight(12) + " | " +
+                         "Strategy".PadRight(10) + " | " +
+                         "Missing Reference Features")
+                        ' The header is 99 characters wide: 73 for the padded columns and separators,
+                        ' plus the 26-character last title. The rule line is 100.
+                        streamWriter1.WriteLine("".PadRight(100, "="c))
+
+                        ' Every feature listed here must have an MST. A Nothing MST throws, and the
+                        ' Catch below reports it.
+                        For Each miss As ProcessINSFile.ClsCSVFeature In m_AllCSVFeatures.MissingReferenceFeatures
+                            streamWriter1.WriteLine(
+                            miss.CSVFeatureName.PadRight(18, " "c) + " | " +
+                            miss.LineNumberInCSVFile.ToString.PadRight(8) + " | " +
+                            miss.MST.MSTName.PadRight(10) + " | " +
+                            miss.MST.IndexOfLineInCSVFile.ToString.PadRight(12) + " | " +
+                            miss.MST.StrategyName.PadRight(10) + " | " +
+                            miss.MissingReferenceFeatures.IDs)
+                            miss = Nothing
+                        Next
+                    Finally
+                        streamWriter1.Close()
+                    End Try
 
                     ' This runs only after Close, so Notepad reads the flushed file. The quotes
                     ' keep a path with spaces as one argument.
