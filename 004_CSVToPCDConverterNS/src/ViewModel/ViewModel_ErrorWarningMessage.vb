@@ -276,7 +276,7 @@ Public Class ViewModel_ErrorWarningMessage
         End Get
         Set(ByVal value As String)
             _ErrorWarningMessage.AdditionalInformation = value
-            OnPropertyChanged("Description")
+            OnPropertyChanged("AdditionalInformation")
         End Set
     End Property
 
@@ -371,8 +371,9 @@ Public Class ViewModel_ErrorWarningMessage
         Catch ex As Exception
             Common.WpfCustomControlLib.CustomMessageBox.Show(ex.Message, FuncName, MessageBoxButton.OK, MessageBoxImage.Warning)
         Finally
-            ' Also runs after an exception, so deferred scrolling is always turned back on.
+            ' Also runs after an exception, so deferred scrolling and the arrow cursor are always restored.
             VM_CSVFeatures.DatagridSettingsView.IsDeferredScrollingEnabled = True
+            VM_CSVFeatures.VM_MainWindow.Cursor = Cursors.Arrow
         End Try
 
     End Sub
