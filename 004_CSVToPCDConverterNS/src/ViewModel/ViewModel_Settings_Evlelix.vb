@@ -330,7 +330,7 @@ Namespace ViewModel
         <Browsable(False)>
         Public Overloads Property IsWriteGroups As Boolean
             Get
-                Return False
+                Return i_VM_Settings.IsWriteGroups
             End Get
             Set(ByVal value As Boolean)
                 i_VM_Settings.IsWriteGroups = value
@@ -592,6 +592,7 @@ Namespace ViewModel
             Set(ByVal value As Boolean)
                 ' Stored only in the settings. The conversion's CSVSettings are not updated here.
                 i_VM_Settings.CreateDimensions = value
+                OnPropertyChanged(NameOf(CreateDimensions))
             End Set
         End Property
 
