@@ -5,8 +5,8 @@ Imports Common.WpfCustomControlLib
 Namespace ViewModel
 
     ''' <summary>
-    ''' Handlers and helpers of the commands in ViewModel_Commands.vb, .2.vb and .3.vb whose bodies
-    ''' were not found under any other name. Each one hands the work to the existing worker class.
+    ''' Handlers and helpers of the commands in ViewModel_Commands.vb, .FumAndFileCommands.vb and
+    ''' .ImportExportHandlers.vb. Writing and verifying go to the worker classes.
     ''' </summary>
     Partial Public Class ViewModel_Commands
 
