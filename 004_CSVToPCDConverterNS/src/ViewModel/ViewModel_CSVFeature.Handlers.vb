@@ -1,8 +1,8 @@
 Namespace ViewModel
 
     ''' <summary>
-    ''' Can-execute handlers of the commands declared in ViewModel_CSVFeature.7.vb whose bodies were
-    ''' not found under any other name.
+    ''' Can-execute handlers of the standard-part and write-button commands declared in
+    ''' ViewModel_CSVFeature.LookupsAndCommands.vb.
     ''' </summary>
     Partial Public Class ViewModel_CSVFeature
 
