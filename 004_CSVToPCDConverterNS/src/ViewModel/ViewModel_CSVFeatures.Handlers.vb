@@ -3,8 +3,8 @@ Imports Common.BasisKlassen.DateHelper
 Namespace ViewModel
 
     ''' <summary>
-    ''' Execute and can-execute handlers of the commands declared in ViewModel_CSVFeatures.2.vb
-    ''' whose bodies were not found under any other name.
+    ''' Execute and can-execute handlers of some of the commands declared in
+    ''' ViewModel_CSVFeatures.ToolCommands.vb.
     ''' </summary>
     Partial Public Class ViewModel_CSVFeatures
 
