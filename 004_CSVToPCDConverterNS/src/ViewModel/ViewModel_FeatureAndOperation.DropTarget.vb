@@ -4,7 +4,7 @@ Imports GongSolutions.Wpf.DragDrop.Utilities
 Namespace ViewModel
 
     ''' <summary>
-    ''' The members of IDropTarget besides DragOver and Drop (ViewModel_FeatureAndOperation.7.vb). A
+    ''' The members of IDropTarget besides DragOver and Drop (ViewModel_FeatureAndOperation.StatusAndAlignment.vb). A
     ''' row reacts to a drag only while it is over it, so entering, leaving and the drop hint change
     ''' nothing, as in ViewModel_ESF.
     ''' </summary>

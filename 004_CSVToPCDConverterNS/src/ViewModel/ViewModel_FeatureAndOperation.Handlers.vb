@@ -3,8 +3,7 @@ Imports System.Windows
 Namespace ViewModel
 
     ''' <summary>
-    ''' Handlers of Command_F9 (ViewModel_FeatureAndOperation.vb), which were not found under any
-    ''' other name.
+    ''' Handlers of Command_F9 (ViewModel_FeatureAndOperation.vb).
     ''' </summary>
     Partial Public Class ViewModel_FeatureAndOperation
 
