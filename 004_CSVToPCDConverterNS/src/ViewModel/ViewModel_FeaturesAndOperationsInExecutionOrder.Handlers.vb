@@ -1,8 +1,7 @@
 Namespace ViewModel
 
     ''' <summary>
-    ''' Command handlers of ViewModel_FeaturesAndOperationsInExecutionOrder.2.vb whose bodies were
-    ''' not found under any other name.
+    ''' Command handlers of ViewModel_FeaturesAndOperationsInExecutionOrder.Commands.vb.
     ''' </summary>
     Partial Public Class ViewModel_FeaturesAndOperationsInExecutionOrder
 
