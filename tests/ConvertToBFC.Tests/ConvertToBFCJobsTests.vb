@@ -5,7 +5,7 @@ Imports Common.CommonEnumerations
 Imports Common.ProcessINSFile.ProcessINSFile
 
 ''' <summary>
-''' Jobs 1 and 3 of ConvertToBFC. Its modules run on WPF (message boxes, window, cursors), which does
+''' The CSV import and the CoreView export of ConvertToBFC. Its modules run on WPF (message boxes, window, cursors), which does
 ''' not load under Mono, so these tests make the same library calls as Module_ImportCSV and
 ''' Module_ExportToCoreView do, in the same order.
 ''' </summary>
@@ -42,7 +42,7 @@ Public Class ConvertToBFCJobsTests
         "PT,SYM1_VC,250,0,100,0,0,1",
         "OPR,SYM1_VC,SYM,2,HOLE2_CA,HOLE3_CA"}
 
-    ''' <summary>Job 1 as Module_ImportCSV runs it: read each file, order, then planes first.</summary>
+    ''' <summary>The CSV import as Module_ImportCSV runs it: read each file, order, then planes first.</summary>
     Friend Shared Function ImportAsConvertToBFC(ByRef All As ClsCSVFeatures, ByRef IsReadWithoutError As Boolean) As ICSVFeatures
         Dim Worker As New BackgroundWorker
         Dim e As New DoWorkEventArgs(Nothing)
@@ -59,7 +59,7 @@ Public Class ConvertToBFCJobsTests
     End Function
 
     <Fact>
-    Public Sub Job1_ImportsTheFeatureFile_AndReportsTheMalformedLine()
+    Public Sub ImportsTheFeatureFile_AndReportsTheMalformedLine()
         Dim All As ClsCSVFeatures = Nothing
         Dim IsReadWithoutError As Boolean
         Dim Items = ImportAsConvertToBFC(All, IsReadWithoutError)
@@ -94,7 +94,7 @@ Public Class ConvertToBFCJobsTests
     End Sub
 
     <Fact>
-    Public Sub Job3_ExportsTheItemsToCoreView_AndListsTheUnsupported()
+    Public Sub ExportsTheItemsToCoreView_AndListsTheUnsupported()
         Dim All As ClsCSVFeatures = Nothing
         Dim Items = ImportAsConvertToBFC(All, False)
         Dim sFile As String = Path.GetTempFileName()
