@@ -3,7 +3,7 @@ Imports LambdaExpressionBuilder
 Imports LambdaExpressionBuilder.Common
 Imports LambdaExpressionBuilder.Generics
 
-''' <summary>Saving and loading a BitOnLayer filter (job "BitOnLayer filters", ViewModel_FilterBitOnLayerPane).</summary>
+''' <summary>Saving and loading a BitOnLayer filter (ViewModel_FilterBitOnLayerPane).</summary>
 Public Class FilterFileTests
 
     Public Class Item

@@ -57,7 +57,7 @@ Public Class CommandsWrapperTests
     Public Sub ReadingTheOpenPrograms_TheActiveProgramsWrapperHoldsItsCommands()
         Dim cmds As Commands = Nothing
         Dim pp = NewProgram(cmds)
-        ' As job 11 (ClsEinlesenMessprogramm) wraps the open programs: not asking for every program's commands.
+        ' As ClsEinlesenMessprogramm wraps the open programs: not asking for every program's commands.
         Dim wrapped = Common.PCDWrapper.ClsPPsWrapper.CreateAsync(False, pp.Parent, Nothing, CancellationToken.None).Result
         Assert.Equal("F2", wrapped.WrappedPPList.Single().WrappedCommands.Last().ID)
     End Sub

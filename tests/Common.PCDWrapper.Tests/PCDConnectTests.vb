@@ -69,7 +69,7 @@ Public Class PCDConnectTests
         IO.Directory.CreateDirectory(sDir)
         IO.File.WriteAllLines(sFile, {"TESASTAR_M HEAD", "  OFFSET 0 0 -50"})
         Try
-            ' As the probe file selection (job 59) reads it: the host described without arguments.
+            ' As the probe file selection reads it: the host described without arguments.
             Dim probe As New Common.MeasuredFeatures.ViewModel.Calculation.clsProbeData(New Common.PCDInfo.ClsPCDInfo())
             Assert.Equal({"OFFSET 0 0 -50"}, probe.LinesPerItemDictionary("TESASTAR_M HEAD").ToArray())
         Finally

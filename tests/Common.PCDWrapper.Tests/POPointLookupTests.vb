@@ -2,7 +2,7 @@ Imports Common.CommonEnumerations
 Imports Common.PCDWrapper.SharedClasses
 Imports PCDLRN
 
-''' <summary>The PO points the vector point writer leaves in a program are found again by the feature ID and company (jobs 33-35).</summary>
+''' <summary>The PO points the vector point writer leaves in a program are found again by the feature ID and company.</summary>
 Public Class POPointLookupTests
 
     Private Shared Function NewCommands() As Commands

@@ -5,7 +5,7 @@ Imports Common.ProcessINSFile.ProcessINSFile
 Imports IppDMSServiceLibraryNS.IppDmsNS
 Imports IppDMSServiceLibraryNS.IppDMSwh
 
-''' <summary>Reading an I++ DMS inspection plan into the feature list (job "Import IPP DMS", ClsImportIppDms).</summary>
+''' <summary>Reading an I++ DMS inspection plan into the feature list (ClsImportIppDms).</summary>
 Public Class IppDmsPlanReadingTests
 
     Public Sub New()

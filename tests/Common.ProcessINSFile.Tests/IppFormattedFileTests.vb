@@ -13,7 +13,7 @@ Public Class IppFormattedFileTests
     Private Shared ReadOnly FileA As String = Path.Combine(Path.GetDirectoryName(GetType(IppFormattedFileTests).Assembly.Location), "Data", "BMWIpp_A.csv")
     Private Shared ReadOnly FileB As String = Path.Combine(Path.GetDirectoryName(GetType(IppFormattedFileTests).Assembly.Location), "Data", "BMWIpp_B.csv")
 
-    ''' <summary>Job 1 (company BMW) and job 22: a file picked in the dialog.</summary>
+    ''' <summary>The import (company BMW) and the compare of two files: a file picked in the dialog.</summary>
     <Fact>
     Public Sub IppFile_EachLineIsAFeatureWithItsFieldsUnderTheHeaderNames()
         Dim All As New ClsCSVFeatures(New oCSVSettings With {.Firma = ENUM_COMPANIES.BMW})
@@ -35,7 +35,7 @@ Public Class IppFormattedFileTests
         Assert.Equal(Features, All.AllCSVFeaturesAndOperationsInExecutionOrder.Cast(Of ClsCSVFeature))
     End Sub
 
-    ''' <summary>Job 23: the internal file is the lines kept in the program's comment, here separated by ",".</summary>
+    ''' <summary>The compare with the plan kept in the program: the internal file is the lines kept in the program's comment, here separated by ",".</summary>
     <Fact>
     Public Sub IppLinesKeptInAComment_AreReadInsteadOfTheFile()
         Dim All As New ClsCSVFeatures(New oCSVSettings With {.Firma = ENUM_COMPANIES.BMW}) With {.ImportLinesFromCSVFileList = File.ReadAllLines(FileB).ToList()}

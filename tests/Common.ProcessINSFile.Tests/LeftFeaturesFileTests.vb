@@ -4,7 +4,7 @@ Imports Common.BasisKlassen.Messages
 Imports Common.CommonEnumerations
 Imports Common.ProcessINSFile.ProcessINSFile
 
-''' <summary>The CSV file with also the left features (job "Export CSV with left/right features", ClsCreateCSVFile).</summary>
+''' <summary>The CSV file with also the left features (ClsCreateCSVFile).</summary>
 Public Class LeftFeaturesFileTests
 
     Public Sub New()

@@ -77,7 +77,7 @@ Public Class VWFeaturesTests
     Public Sub SectionCutPlane_WrittenAsPlane_IsReadBackWithItsPointAndVector()
         Dim Cmds = New Application().PartPrograms.Add("t.prg").Commands
         Dim CSV As New ClsCSVFeature With {.CSVFeatureType = "PLN", .CSVFeatureName = "SCP1", .X = "10", .Y = "-20", .Z = "30", .I = "0", .J = "1", .K = "0"}
-        ' Written as the section cut planes (job 41) write it, read as the change manager reads a feature.
+        ' Written as the section cut planes write it, read as the change manager reads a feature.
         Dim Plane = New ClsSchreibeNachPCD(CSV).Feature.AutoPlane(Cmds.LastCommand)
         Dim VW As New ClsVWFeature(Plane)
         ClsVWFeature.Read_VWFeatureFromIsFeatureCmd(Nothing, VW, Nothing, Nothing, Nothing, Nothing, Plane, Nothing, Nothing)

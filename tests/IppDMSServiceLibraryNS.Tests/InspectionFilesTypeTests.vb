@@ -5,7 +5,7 @@ Imports T = Common.SerializableCommentClasses.IPP_DMS.ClsInspectionFiles.ENUM_IN
 Public Class InspectionFilesTypeTests
 
     ''' <summary>
-    ''' An IPP-DMS import stores IPPDMS; the DCA3+ export (job 51) tests ESF_VIEW and the IPP-DMS export IPP_DMS,
+    ''' An IPP-DMS import stores IPPDMS; the DCA3+ export tests ESF_VIEW and the IPP-DMS export IPP_DMS,
     ''' and a BMW CSV import stores CSV_BMW, which the BMW IPP export's gate tests as BMWIppMeasuredFeatures.
     ''' </summary>
     <Fact>
