@@ -386,7 +386,7 @@ Public Class ClsWritePOAlignmentFromCSVFile
             ' The loop counter is reset before the Alignment_S label. A GOTO back to Alignment_S
             ' therefore does not reset it, and the count survives restarts. It is reset again
             ' after the error label.
-            If i_VM_AlignmentFeatures.AlignmentType = 0 Then
+            If i_VM_AlignmentFeatures.AlignmentType = ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.VECTORBESTFIT Then
                 WriteToPCD.Write_FlowControlCommands.Schreibe_ASSIGNMENT(cmd, Label.Label_LoopCount, "0")
             End If
             cmd = WriteToPCD.Write_FlowControlCommands.Schreibe_LABEL_CMD(cmd, Label.Label_Alignment_S, Label.UidLabel_S)
@@ -415,7 +415,7 @@ Public Class ClsWritePOAlignmentFromCSVFile
             cmd = WriteToPCD.Write_FlowControlCommands.Schreibe_GOTO_COMMANDEx(cmd, Label.Label_Alignment_E)
             cmd = WriteToPCD.Write_FlowControlCommands.Schreibe_LABEL_CMD(cmd, Label.Label_Error, Label.UidLabel_ALG_Error)
 
-            If i_VM_AlignmentFeatures.AlignmentType = 0 Then
+            If i_VM_AlignmentFeatures.AlignmentType = ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.VECTORBESTFIT Then
                 WriteToPCD.Write_FlowControlCommands.Schreibe_ASSIGNMENT(cmd, Label.Label_LoopCount, "0")
             End If
             Cmds.InsertionPointAfter(cmd)
@@ -468,7 +468,7 @@ Public Class ClsWritePOAlignmentFromCSVFile
 
             Cmds.InsertionPointAfter(cmd)
             Dim ue1, ue2 As ClsUID
-            If i_VM_AlignmentFeatures.AlignmentType = 0 Then
+            If i_VM_AlignmentFeatures.AlignmentType = ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.VECTORBESTFIT Then
                 WriteToPCD.Write_FlowControlCommands.Schreibe_ASSIGNMENT(cmd, "WKS_LOOP_CNT", "0")
             End If
 
@@ -499,7 +499,7 @@ Public Class ClsWritePOAlignmentFromCSVFile
             cmd = WriteToPCD.Write_FlowControlCommands.Schreibe_GOTO_COMMANDEx(cmd, "WKS_ALIGNMENT_E")
             cmd = WriteToPCD.Write_FlowControlCommands.Schreibe_LABEL_CMD(cmd, "WKS_ERROR", Nothing)
 
-            If i_VM_AlignmentFeatures.AlignmentType = 0 Then
+            If i_VM_AlignmentFeatures.AlignmentType = ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.VECTORBESTFIT Then
                 WriteToPCD.Write_FlowControlCommands.Schreibe_ASSIGNMENT(cmd, "WKS_LOOP_CNT", "0")
             End If
 

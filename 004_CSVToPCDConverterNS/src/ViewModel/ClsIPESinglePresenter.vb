@@ -56,7 +56,7 @@ Public Class ClsIPESinglePresenter
             ' With no single element, the collections and views stay Nothing and
             ' VisibilityCalculationNominalElement is set to Collapsed.
             If IppDMSFeature.IPESingle Is Nothing Then
-                VisibilityCalculationNominalElement = 2
+                VisibilityCalculationNominalElement = Visibility.Collapsed
                 Exit Sub
             End If
 
@@ -110,7 +110,7 @@ Public Class ClsIPESinglePresenter
             Else
                 ' 2 is Visibility.Collapsed. It also applies when the element list exists but is
                 ' empty.
-                VisibilityCalculationNominalElement = 2
+                VisibilityCalculationNominalElement = Visibility.Collapsed
             End If
         Catch ex As Exception
             Dim sTitle = String.Format("{0} - Sub New()", ConstClassName)

@@ -442,7 +442,7 @@ Namespace ViewModel
 			Get
 				Dim bRet As Boolean
 				' True only when the alignment type is 0.
-				If VM_FeaturesAndOperationsInExecutionOrder IsNot Nothing AndAlso VM_FeaturesAndOperationsInExecutionOrder.VM_AlignmentFeatures.AlignmentType = 0 Then
+				If VM_FeaturesAndOperationsInExecutionOrder IsNot Nothing AndAlso VM_FeaturesAndOperationsInExecutionOrder.VM_AlignmentFeatures.AlignmentType = ViewModel_AlignmentFeatures.ENUM_ALIGNMENTTYPE.VECTORBESTFIT Then
 					bRet = True
 				Else
 					bRet = False

@@ -613,10 +613,10 @@ Namespace ViewModel
                                         Return False
                                     End If
                                     ' Without a loaded product structure, the pane is offered only
-                                    ' if the status for the inspection plan file is not 0.
+                                    ' if the status for the inspection plan file is not NOT_FOUND.
                                     If csvFeatures.ImportIppDms.IppDMSProductStructure Is Nothing AndAlso
                                        csvFeatures.ImportIppDms.GetProductStructureFileStatus(
-                                           {csvFeatures.ImportIppDms.FIInspectionPlan.FullName}.ToList) = 0 Then
+                                           {csvFeatures.ImportIppDms.FIInspectionPlan.FullName}.ToList) = ClsImportIppDms.ENUM_PRODUCT_STRUCTURE.NOT_FOUND Then
                                         Return False
                                     End If
                                     Return True
