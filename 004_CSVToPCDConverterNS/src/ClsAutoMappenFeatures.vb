@@ -156,7 +156,7 @@ Public Class ClsAutoMappenFeatures
       For Each pp_Feat As ViewModel_FeatureAndOperation In Me.VM_FeaturesInPP
         ' This refresh runs only after the whole loop, so every CSV row marked
         ' IsUseForMappingAlready above is reflected in all available-feature views at once.
-        CType(pp_Feat.VM_FeaturesToMap.CollectionView_AvailableFeaturesForMapping, ListCollectionView).Refresh()
+        pp_Feat.VM_FeaturesToMap.CollectionView_AvailableFeaturesForMapping.Refresh()
       Next
 
       ' err holds the success result, so True means the mapping completed.
@@ -278,7 +278,7 @@ Public Class ClsAutoMappenFeatures
 
       '' gemmapte Features im View updaten
       For Each pp_Feat As ViewModel_FeatureAndOperation In VM_FeaturesInPP
-        CType(pp_Feat.VM_FeaturesToMap.CollectionView_AvailableFeaturesForMapping, ListCollectionView).Refresh()
+        pp_Feat.VM_FeaturesToMap.CollectionView_AvailableFeaturesForMapping.Refresh()
       Next
 
     Catch ex As Exception
@@ -318,7 +318,7 @@ Public Class ClsAutoMappenFeatures
         If Not i_VM_CSVFeatures Is Nothing Then
           Dim VM_FeaturesInPP As ListCollectionView = CType(i_VM_CSVFeatures.VM_Mappen.CollectionView_FeaturesOnlyInPP, ListCollectionView)           ' gibt nur die verfügbaren Features aus dem PP zurück
           For Each feat As ViewModel_FeatureAndOperation In VM_FeaturesInPP
-            CType(feat.VM_FeaturesToMap.CollectionView_AvailableFeaturesForMapping, ListCollectionView).Refresh()
+            feat.VM_FeaturesToMap.CollectionView_AvailableFeaturesForMapping.Refresh()
           Next
           i_VM_PCD = i_VM_CSVFeatures.VM_PCD
           i_VM_MainWindow = i_VM_CSVFeatures.VM_MainWindow

@@ -163,7 +163,7 @@ Friend Class ClsBrowsePPForPOPoints
 
 				i_Cmd = i_Cmds.Item((i))
 
-				CType(sender, BackgroundWorker).ReportProgress(CInt(i * 100 \ i_Cmds.Count))
+				CType(sender, BackgroundWorker).ReportProgress(i * 100 \ i_Cmds.Count)
 
 				Select Case i_Cmd.Type
 

@@ -132,7 +132,7 @@ Partial Public Class ClsCompareModule
             ' Example: an ID of 7 gives "MP 7". When the command sits in the RPS alignment
             ' section, every occurrence of this text is removed from the trimmed CSV texts before
             ' comparing, because the program comment does not carry it.
-            Dim StrMasterPart As String = CStr(String.Format("MP {0}", VWFeature.ID))
+            Dim StrMasterPart As String = String.Format("MP {0}", VWFeature.ID)
             Dim Firma As ENUM_COMPANIES = CSVFeatureViewItem.CSVFeature.CSVSettings.Firma
 
             If Firma = ENUM_COMPANIES.BMW Then
@@ -595,7 +595,7 @@ End If
                         'TELRILIN_STANDARDPART
 
                         If CSVFeatureViewItem.VM_StandardPart IsNot Nothing Then
-                            Dim TELRILIN_STANDARDPART As String = CStr(CSVFeatureViewItem.VM_CSV_MST.GetParmValueByParamName("TELRILIN_STANDARDPART"))
+                            Dim TELRILIN_STANDARDPART As String = CSVFeatureViewItem.VM_CSV_MST.GetParmValueByParamName("TELRILIN_STANDARDPART")
                             ' A CSV value of "0" means no standard part is assigned. In that case
                             ' the program's part is adopted into the view from the list of
                             ' available parts instead of being flagged. Any other value is flagged

@@ -142,7 +142,7 @@ Friend Class ClsImportRange
 
                         Dim CurCell As Excel.Range = CType(.Cells(row, iColFunktionsmass), Excel.Range)
 
-                        If CBool(CType(CurCell, Excel.Range).MergeCells) Then
+                        If CBool(CurCell.MergeCells) Then
                             For Each MergedCell As Excel.Range In CurCell.MergeArea
                                 Dim Value_MergedCell As String = CType(MergedCell(1, 1), Excel.Range).Value
                                 If Not String.IsNullOrEmpty(Value_MergedCell) Then
@@ -156,20 +156,20 @@ Friend Class ClsImportRange
 
                         Dim ActWorksheet As Excel.Worksheet = CType(i_Range.Parent, Excel.Worksheet)
 
-                        Dim ActRange As Excel.Range = ActWorksheet.Range(.Cells(row, iColMesspunkt), .Cells(row + CType(CurCell, Excel.Range).MergeArea.Rows.Count - 1, iColMesspunkt))
+                        Dim ActRange As Excel.Range = ActWorksheet.Range(.Cells(row, iColMesspunkt), .Cells(row + CurCell.MergeArea.Rows.Count - 1, iColMesspunkt))
                         ' Every column range covers the rows merged in the Funktionsmaß cell.
                         ' A merge over rows 5–7 gives rows 5 to 7. An unmerged cell's
                         ' MergeArea is the cell itself, so that gives one row.
-                        Dim ActRangeMesspunkt As Excel.Range = ActWorksheet.Range(.Cells(row, iColMesspunkt), .Cells(row + CType(CurCell, Excel.Range).MergeArea.Rows.Count - 1, iColMesspunkt))
-                        Dim ActRangeToleranzgrenze As Excel.Range = ActWorksheet.Range(.Cells(row, iColToleranzgrenze), .Cells(row + CType(CurCell, Excel.Range).MergeArea.Rows.Count - 1, iColToleranzgrenze))
+                        Dim ActRangeMesspunkt As Excel.Range = ActWorksheet.Range(.Cells(row, iColMesspunkt), .Cells(row + CurCell.MergeArea.Rows.Count - 1, iColMesspunkt))
+                        Dim ActRangeToleranzgrenze As Excel.Range = ActWorksheet.Range(.Cells(row, iColToleranzgrenze), .Cells(row + CurCell.MergeArea.Rows.Count - 1, iColToleranzgrenze))
                         ' The directions take three columns, starting just right of the
                         ' tolerance column. This matches the three slots per row that
                         ' Get_ToleranzAusrichtungFromRange fills.
-                        Dim ActRangeToleranzAusrichtung As Excel.Range = ActWorksheet.Range(.Cells(row, iColToleranzausrichtung), .Cells(row + CType(CurCell, Excel.Range).MergeArea.Rows.Count - 1, iColToleranzausrichtung + 2))
-                        Dim ActRangeBenennung As Excel.Range = ActWorksheet.Range(.Cells(row, iColBenennung), .Cells(row + CType(CurCell, Excel.Range).MergeArea.Rows.Count - 1, iColBenennung))
-                        Dim ActRangeBemerkung As Excel.Range = ActWorksheet.Range(.Cells(row, iColBemerkung), .Cells(row + CType(CurCell, Excel.Range).MergeArea.Rows.Count - 1, iColBemerkung))
+                        Dim ActRangeToleranzAusrichtung As Excel.Range = ActWorksheet.Range(.Cells(row, iColToleranzausrichtung), .Cells(row + CurCell.MergeArea.Rows.Count - 1, iColToleranzausrichtung + 2))
+                        Dim ActRangeBenennung As Excel.Range = ActWorksheet.Range(.Cells(row, iColBenennung), .Cells(row + CurCell.MergeArea.Rows.Count - 1, iColBenennung))
+                        Dim ActRangeBemerkung As Excel.Range = ActWorksheet.Range(.Cells(row, iColBemerkung), .Cells(row + CurCell.MergeArea.Rows.Count - 1, iColBemerkung))
                         Dim ActRangeCpk As Excel.Range = Nothing
-                        If iColCpk > 0 Then ActRangeCpk = ActWorksheet.Range(.Cells(row, iColCpk), .Cells(row + CType(CurCell, Excel.Range).MergeArea.Rows.Count - 1, iColCpk))
+                        If iColCpk > 0 Then ActRangeCpk = ActWorksheet.Range(.Cells(row, iColCpk), .Cells(row + CurCell.MergeArea.Rows.Count - 1, iColCpk))
 
 
                         ' Prüfen ob es sich um eine Distanz handelt
@@ -180,7 +180,7 @@ Friend Class ClsImportRange
 
                             If iColElse(i) = 0 Then Exit For
                             Dim DistRange As Excel.Range = ActWorksheet.Range(.Cells(row, iColElse(i)),
-                                                                          .Cells(row + CType(CurCell, Excel.Range).MergeArea.Rows.Count - 1, iColElse(i)))
+                                                                          .Cells(row + CurCell.MergeArea.Rows.Count - 1, iColElse(i)))
                             strDistPoints = Get_ValuesFromRange(DistRange)
 
                             Dim IsOk As Boolean = True

@@ -170,7 +170,7 @@ Module Module_ChangeManager_Mappen
                     s2 &= msg & vbNewLine
                     s2 &= vbNewLine
                     s2 &= "      " & _Timespan.Hours.ToString().PadLeft(2, CChar("0")) & ":" & _Timespan.Minutes.ToString().PadLeft(2, CChar("0")) & ":" & _Timespan.Seconds.ToString().PadLeft(2, CChar("0"))
-                    Dim VM_List = CType(i_VM_MappedFeatures, ViewModel_FeaturesAndOperationsInExecutionOrder)
+                    Dim VM_List = i_VM_MappedFeatures
                     For Each VM_Feature_PP As ViewModel_FeatureAndOperation In VM_List
                         i_VM_CSVFeatures.VM_FeaturesAndOperationsInExecutionOrder.Remove(VM_Feature_PP)
                     Next

@@ -63,7 +63,7 @@ Namespace Common.Helper.UIBehaviours.ExpanderBehaviors
         Private Sub Save()
             If PersistGroupExpandedStateBehavior.IsPersistSuppressed OrElse String.IsNullOrEmpty(_FilePath) Then Exit Sub
             Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(_FilePath)))
-            Dim data = _States.ToDictionary(Function(kvp) CStr(kvp.Key.ToString()), Function(kvp) kvp.Value)
+            Dim data = _States.ToDictionary(Function(kvp) kvp.Key.ToString(), Function(kvp) kvp.Value)
             Using fs = File.Create(_FilePath)
                 Serializer.WriteObject(fs, data)
             End Using

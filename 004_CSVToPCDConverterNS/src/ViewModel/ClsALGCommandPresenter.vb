@@ -314,7 +314,7 @@ Namespace ViewModel
                 ' CSVFeatureInALGAlignmentViewList afterwards appear neither here nor in the
                 ' collection view built on it. OrderBy is stable, so equal IndexInList values keep
                 ' their insertion order.
-                CSVFeatureInALGAlignmentViewSortedList = CType(_CSVFeatureInALGAlignmentViewList, List(Of ClsCSVFeatureInAlignmentView))
+                CSVFeatureInALGAlignmentViewSortedList = _CSVFeatureInALGAlignmentViewList
 
 
                 ' The sorted copy is taken before Clear. Refilling the same collection instance

@@ -650,7 +650,7 @@ Namespace ViewModel
         .Message = $"{CSVFeaturesPresenter.Localize.Message.Activity_ErstelleListeMitElementenZumVergleich}..."}
 
         For Each FeatOrOprPresenter As ViewModel_FeatureAndOperation In WrappedFeatOrOPRS
-          AsyncWorker.ReportProgress(CInt(WrappedFeatOrOPRS.IndexOf(FeatOrOprPresenter) + 1), i_StatusBarInfo)
+          AsyncWorker.ReportProgress(WrappedFeatOrOPRS.IndexOf(FeatOrOprPresenter) + 1, i_StatusBarInfo)
           Dim WrappedCmd = Nothing
           Select Case CSVFeaturesPresenter.VM_CSVSettings.Firma
             Case ENUM_COMPANIES.Audi, ENUM_COMPANIES.BMW_LANROMEX, ENUM_COMPANIES.BMW

@@ -72,7 +72,7 @@ Namespace ViewModel
                 For Each _QCSingle In QCSingles
                     ' An element that is not a QCSingle makes CType throw, which ends construction
                     ' at this point with no groups built.
-                    _QCSingleViewList.Add(New ClsIppQCSinglePresenter(CType(_QCSingle, IppDMSServiceLibraryNS.IppDMSwh.QCSingle), _IppDMSFeatureView))
+                    _QCSingleViewList.Add(New ClsIppQCSinglePresenter(_QCSingle, _IppDMSFeatureView))
                 Next
                 SplitDuplicateQCSingles(_QCSingleViewList)
 

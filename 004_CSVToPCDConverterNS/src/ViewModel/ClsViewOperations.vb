@@ -44,7 +44,7 @@ Namespace ViewModel
         Public ReadOnly Property FeaturesAndOperationsView As ViewModel_FeaturesAndOperationsInExecutionOrder
             Get
                 ' Gives Nothing when no VM_CSVFeatures is set, so callers must check before use.
-                If CType(VM_CSVFeatures, ViewModel_CSVFeatures) IsNot Nothing Then
+                If VM_CSVFeatures IsNot Nothing Then
                     Return VM_CSVFeatures.VM_FeaturesAndOperationsInExecutionOrder
                 End If
 

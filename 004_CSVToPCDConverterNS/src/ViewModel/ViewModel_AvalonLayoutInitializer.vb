@@ -38,7 +38,7 @@ Public Class ViewModel_AvalonLayoutInitializer
                 anchorableToShow.AutoHideMinWidth = 280
                 anchorableToShow.AutoHideMinHeight = 280
 
-                CType(toolsPane, LayoutAnchorablePane).Children.Add(anchorableToShow)
+                toolsPane.Children.Add(anchorableToShow)
                 Return True
             End If
             ' With no ToolsPane in the layout, AvalonDock places the anchorable itself.

@@ -479,7 +479,7 @@ Namespace ViewModel
                                         ' the first one wins.
                                         Dim col = grid.Columns.FirstOrDefault(Function(c) c.SortMemberPath = sd.PropertyName)
                                         If col IsNot Nothing Then
-                                            col.SortDirection = CType(sd.Direction, ListSortDirection)
+                                            col.SortDirection = sd.Direction
                                         End If
                                     Next
 

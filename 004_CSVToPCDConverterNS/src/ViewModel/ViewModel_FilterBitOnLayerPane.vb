@@ -526,7 +526,7 @@ Namespace ViewModel
                                 ' replaced. It is restored last, after the new view has been
                                 ' filtered and sorted.
                                 VM_FeaturesAndOperations.CollectionView_FeatureAndOperation_StoreExpandedStatus()
-                                CollectionView_FeatureAndOperation = CType(New ListCollectionView(output), ListCollectionView)
+                                CollectionView_FeatureAndOperation = New ListCollectionView(output)
                                 VM_FeaturesAndOperations.Get_FilteredCollectionView()
                                 VM_FeaturesAndOperations.CollectionView_FeatureAndOperation_UpdateSorting()
                                 VM_FeaturesAndOperations.CollectionView_FeatureAndOperation_RestoreExpandedStatus()

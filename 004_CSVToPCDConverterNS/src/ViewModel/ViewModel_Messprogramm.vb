@@ -132,7 +132,7 @@ Namespace ViewModel
                 Dim OpenFrame_Command As ViewModel_TreeView_Base = Nothing
                 CType(ExternalPCDCommandsView, ViewModel_TreeView_Base).Children.Clear()
                 For Each _Value As ViewModel_TreeView_Base In tmpCommandList
-                    Select Case CType(_Value, ViewModel_TreeView_Base).wPCDCmd.Type
+                    Select Case _Value.wPCDCmd.Type
                         Case OBTYPE.FRAME_OPEN
                             OpenFrame_Command = _Value
                             CType(ExternalPCDCommandsView, ViewModel_TreeView_Base).Children.Add(_Value)

@@ -1007,7 +1007,7 @@ Namespace ViewModel
 						' Lower gets the negated value and Upper the value, both with three
 						' decimals in the current culture. For example, 0.25 gives "-0.250" and
 						' "0.250", or "-0,250" and "0,250" under a culture with a decimal comma.
-						Tol.Lower = CStr((-dValue).ToString("F3"))
+						Tol.Lower = (-dValue).ToString("F3")
 					End If
 					If Tol.IsUpperFromDefaultTolerance Then
 						Tol.Upper = dValue.ToString("F3")
