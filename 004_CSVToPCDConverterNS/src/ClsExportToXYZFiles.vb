@@ -249,8 +249,6 @@ Public Class ClsExportToXYZFiles
         Dim DirectoryName As String
         Dim locMethodeName As String = String.Format("{0} - {1}()", ConstClassName, "Write_CollectionViewGroupToXYZFile")
         Dim sw As StreamWriter
-        Dim bWriteFuMaindata As Boolean
-        Dim bFileIsOpen As Boolean
         Dim DI_XYZ As DirectoryInfo
         Dim FullFileName As String
 

@@ -239,8 +239,6 @@ Partial Public Class ClsWritePOAlignment
         ConstProcName = "ClsWritePOAlignmentFromCSVFile" & " - " & NameOf(Schreibe321AlignmentStruktur)
 
         Dim blnRetVal As Boolean = False
-        Dim uid_Alignment As Common.PCDWrapper.ClsUid
-        Dim uid_End As Common.PCDWrapper.ClsUid
 
         Try
             If cmd Is Nothing Then

@@ -131,7 +131,6 @@ Namespace ViewModel
                                                                                                                Throw New Exception($" CSVFeatureViewCollection Is Nothing")
                                                                                                            End If
                                                                                                            Dim Cmds As PCDLRN.Commands = VM_PCD.PCD.ActivePartProgram.Commands
-                                                                                                           Dim CSVFeature As Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature
                                                                                                            'Add all Elements to Commands-Collection
                                                                                                            For Each SingleCSVFeatureView In CSVFeatureViewCollection
                                                                                                                ' Each feature's own command does the writing. If
@@ -200,7 +199,6 @@ Namespace ViewModel
                     _Command_SchreibeAlleTieflochbohrungenFromButton = New RelayCommand.RelayCommand(Sub(obj As Object)
                                                                                                          Try
                                                                                                              Dim Cmds As PCDLRN.Commands = VM_PCD.PCD.ActivePartProgram.Commands
-                                                                                                             Dim CSVFeature As Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature
                                                                                                              'Add all Elements to Commands-Collection
                                                                                                              For Each SingleCSVFeatureView In TieflochbohrungCollection
                                                                                                                  SingleCSVFeatureView.Command_WriteTieflochbohrungFromButton.Execute(SingleCSVFeatureView)
