@@ -110,12 +110,12 @@ Module ApplicationStarter
     ''' </summary>
     Private Sub DoEvents()
         Dim Frame = New DispatcherFrame()
-        Dim bNVar = New DispatcherOperationCallback(Function(f)
-                                                        CType(f, DispatcherFrame).Continue = False
-                                                        Return Nothing
-                                                    End Function)
+        Dim ExitFrameCallback = New DispatcherOperationCallback(Function(f)
+                                                                    CType(f, DispatcherFrame).Continue = False
+                                                                    Return Nothing
+                                                                End Function)
 
-        Dispatcher.CurrentDispatcher.BeginInvoke(DispatcherPriority.Background, bNVar, Frame)
+        Dispatcher.CurrentDispatcher.BeginInvoke(DispatcherPriority.Background, ExitFrameCallback, Frame)
         Dispatcher.PushFrame(Frame)
     End Sub
 
@@ -222,15 +222,15 @@ Module ApplicationStarter
     ''' </summary>
     Public ReadOnly Property DirAppData() As String
         Get
-            Dim sImageDir = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & Path.DirectorySeparatorChar & "ApplicationRestartWPF"
+            Dim sAppDataDir = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & Path.DirectorySeparatorChar & "ApplicationRestartWPF"
             Try
-                If Not Directory.Exists(sImageDir) Then
-                    Directory.CreateDirectory(sImageDir)
+                If Not Directory.Exists(sAppDataDir) Then
+                    Directory.CreateDirectory(sAppDataDir)
                 End If
             Catch
             End Try
 
-            Return sImageDir
+            Return sAppDataDir
         End Get
     End Property
 
