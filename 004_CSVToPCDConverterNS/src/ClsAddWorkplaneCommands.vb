@@ -240,8 +240,8 @@ Friend Class ClsAddWorkplaneCommands
     Dim cstrCurrentMethod As String = $"{ConstClassName} - {NameOf(BwAsync_ProgressChanged_AddWorkplaneCommands)}"
     Try
       Dim StatusBarInfo As ClsStatusBarInfo = CType(e.UserState, ClsStatusBarInfo)
-      Dim sCurrDate As Date = Date.Now
-      Dim differ As TimeSpan = New TimeSpan(sCurrDate.Ticks() - i_Date1.Ticks())
+      Dim dtmCurrDate As Date = Date.Now
+      Dim differ As TimeSpan = New TimeSpan(dtmCurrDate.Ticks() - i_Date1.Ticks())
       ' Only the Hours, Minutes and Seconds parts are shown, e.g. 75 s gives "00:01:15"; whole
       ' days are dropped.
       Dim sTimer As String = differ.Hours.ToString.PadLeft(2, "0"c) & ":" & differ.Minutes.ToString.PadLeft(2, "0"c) & ":" & differ.Seconds.ToString.PadLeft(2, "0"c)

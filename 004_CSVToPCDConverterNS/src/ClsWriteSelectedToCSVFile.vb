@@ -274,7 +274,7 @@ Public Class ClsWriteSelectedToCSVFile
                     Dim sxPos As String = String.Empty
                     Dim syPos As String = String.Empty
                     Dim szPos As String = String.Empty
-                    Dim iVector As Double
+                    Dim dVector As Double
                     Dim jVector As Double
                     Dim kVector As Double
                     Dim oCSVFeature As ClsCSVFeature = Nothing
@@ -291,7 +291,7 @@ Public Class ClsWriteSelectedToCSVFile
                     End If
                     ' The unflipped normal is the starting point and is negated only when the
                     ' item is marked for flipping. Example: 0,0,1 marked becomes 0,0,-1.
-                    iVector = CDbl(oCSVFeature.IUnflipped)
+                    dVector = CDbl(oCSVFeature.IUnflipped)
                     ' Set for Normal Vector Unflipped
                     jVector = CDbl(oCSVFeature.JUnflipped) ' Set for Normal Vector Unflipped
                     kVector = CDbl(oCSVFeature.KUnflipped)
@@ -299,7 +299,7 @@ Public Class ClsWriteSelectedToCSVFile
                     syPos = oCSVFeature.Y
                     szPos = oCSVFeature.Z
                     If wND.IsMarkedForFlipVector = True Then
-                        iVector *= -1
+                        dVector *= -1
                         jVector *= -1
                         kVector *= -1
                     End If
@@ -307,7 +307,7 @@ Public Class ClsWriteSelectedToCSVFile
                     ' F7 gives seven decimals in the current culture. Example: "P1_PO 10 20 3
                     ' 0.0000000 0.0000000 -1.0000000". The positions are written as stored
                     ' strings, without reformatting.
-                    Dim sDimLocation As String = sDimName & sxPos & " " & syPos & " " & szPos & " " & iVector.ToString("F7") &
+                    Dim sDimLocation As String = sDimName & sxPos & " " & syPos & " " & szPos & " " & dVector.ToString("F7") &
                                                  " " & jVector.ToString("F7") & " " & kVector.ToString("F7")
                     SW.WriteLine(sDimLocation)
 

@@ -399,10 +399,10 @@ Return_Label:
             End If
 
             If _CadAccessViewModel.ProjectedPointView.CADResult = PCDLRN.ENUM_CAD_RESULT.cadNearestPointReturned Then
-                ' sFlange is the distance of the returned nearest point from the origin. A nearest
+                ' dFlange is the distance of the returned nearest point from the origin. A nearest
                 ' point of exactly (0,0,0) is not counted as a geometry miss.
-                Dim sFlange As Double = _CadAccessViewModel.ProjectedPointView.VektorPunkt.Point.ToVector.Lenght
-                If sFlange > 0D Then
+                Dim dFlange As Double = _CadAccessViewModel.ProjectedPointView.VektorPunkt.Point.ToVector.Lenght
+                If dFlange > 0D Then
                     'kein zielpunkt gefunden sondern Geometry Miss
                     msg = $"Result = {ENUM_RESULT_CICO.HIT_FOUND_BUT_GEOMETRY_MISS.ToString}"
                     Trace.WriteLine($"{msg}")

@@ -662,14 +662,14 @@ Public Class ViewModel_AvailableESFsTactileAndOptical
 
             If String.IsNullOrEmpty(MajorPart) OrElse String.IsNullOrEmpty(MinorPart) Then Return
 
-            Dim iMajorPart As Double = MajorPart
-            Dim iMinorPart As Double = MinorPart
+            Dim dMajorPart As Double = MajorPart
+            Dim dMinorPart As Double = MinorPart
 
             ' The handler returns while the version is older than 2021 or the PCD is not
             ' connected, so the timer keeps ticking and retries.
-            If iMajorPart < 2021 Then Return
+            If dMajorPart < 2021 Then Return
 
-            If iMajorPart = 2021 And iMinorPart = 2 Then
+            If dMajorPart = 2021 And dMinorPart = 2 Then
                 Stop
             End If
 

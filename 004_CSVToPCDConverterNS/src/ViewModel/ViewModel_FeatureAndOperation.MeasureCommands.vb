@@ -228,8 +228,8 @@ Partial Public Class ViewModel_FeatureAndOperation
             ' itself.
             FeatureAndOprView.CSVFeature.Hitpattern = New VWLochmessung.ClsHitPattern(Me.CSVFeature)
 
-            Dim strVWLochMessung = FeatureAndOprView.CSVFeature.Hitpattern.VWLochMessung
-            Dim NewHoleParameters = strVWLochMessung.MP
+            Dim oVWLochMessung = FeatureAndOprView.CSVFeature.Hitpattern.VWLochMessung
+            Dim NewHoleParameters = oVWLochMessung.MP
             ' Without measurement parameters no alignment pane is opened.
             If NewHoleParameters Is Nothing Then Exit Sub
 
@@ -302,8 +302,8 @@ Partial Public Class ViewModel_FeatureAndOperation
 
             FeatureAndOprView.CSVFeature.Hitpattern = New VWLochmessung.ClsHitPattern(Me.CSVFeature)
 
-            Dim strVWLochMessung = FeatureAndOprView.CSVFeature.Hitpattern.VWLochMessung
-            Dim NewHoleParameters = strVWLochMessung.MP
+            Dim oVWLochMessung = FeatureAndOprView.CSVFeature.Hitpattern.VWLochMessung
+            Dim NewHoleParameters = oVWLochMessung.MP
             If NewHoleParameters Is Nothing Then Exit Sub
 
             FeatureAndOprView.CSVFeature.Schreibe = New ProcessINSFile.ClsSchreibeNachPCD(FeatureAndOprView.CSVFeature)
@@ -331,7 +331,7 @@ Partial Public Class ViewModel_FeatureAndOperation
             ' The vector equality flag is copied only when the row's VM is a ViewModel_CSV_OPR.
             If FeatureAndOprView.CSVFeature.IsVWPlungedHole Then
                 Dim x = TryCast(FeatureAndOprView.VM, ViewModel_CSV_OPR)
-                If x IsNot Nothing Then x.VM_CSVFeature.IsFeatureVektorGleichDurchzugsVektor = strVWLochMessung.IsFeatureVektorGleichDurchzugsVektor
+                If x IsNot Nothing Then x.VM_CSVFeature.IsFeatureVektorGleichDurchzugsVektor = oVWLochMessung.IsFeatureVektorGleichDurchzugsVektor
             End If
 
             ' When edge points exist, they write the measurement instead of the parameters

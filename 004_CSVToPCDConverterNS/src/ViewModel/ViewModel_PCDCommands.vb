@@ -141,7 +141,7 @@ Namespace ViewModel
         ''' Viewmodel PCDComands Command By ID in einer Collection suchen.
         ''' </summary>
         Public Function Find_ByID(ByVal sID As String) As ViewModel_PCDCommand
-            Dim bRet As ViewModel_PCDCommand = Nothing
+            Dim RetCommand As ViewModel_PCDCommand = Nothing
             Dim vmpcdCommand As ViewModel_PCDCommand = Nothing
 
             Try
@@ -152,7 +152,7 @@ Namespace ViewModel
                     ' String.Equals is ordinal and case-sensitive. A Nothing sID matches a command
                     ' whose ID is Nothing.
                     If Not vmpcdCommand Is Nothing AndAlso String.Equals(sID, vmpcdCommand.ID) Then
-                        bRet = vmpcdCommand
+                        RetCommand = vmpcdCommand
                         Exit For
                     End If
                 Next
@@ -162,7 +162,7 @@ Namespace ViewModel
             End Try
 
             ' Returns Nothing when no command matches.
-            Return bRet
+            Return RetCommand
 
         End Function
 
