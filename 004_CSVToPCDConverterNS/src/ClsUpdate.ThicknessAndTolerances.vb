@@ -68,7 +68,7 @@ Partial Public Class ClsUpdate
 
               If .IsCmdIsDCCFeature Then
 
-                'use the normal x and y nominal- or actual -vector  #2955
+                'use the normal x and y nominal- or actual -vector
                 .PCDCmd.SetToggleString(3, ENUM_FIELD_TYPES.eFT_Dimension4, 0)
 
                 Dim defaultAffiliation = .PCDCmd.[GetToggleValue](ENUM_FIELD_TYPES.eFT_Dimension4, 1)
@@ -77,7 +77,7 @@ Partial Public Class ClsUpdate
 
               Else
 
-                'use the normal x and y nominal- or actual -vector  #2955
+                'use the normal x and y nominal- or actual -vector
                 .PCDCmd.SetToggleString(2, ENUM_FIELD_TYPES.eFT_Dimension4, 0)
 
                 Dim defaultAffiliation = .PCDCmd.[GetToggleValue](ENUM_FIELD_TYPES.eFT_Dimension4, 1)
@@ -197,7 +197,7 @@ Partial Public Class ClsUpdate
   ''' <param name="VM_CSVFeature">
   ''' </param>
   ''' <remarks>feature can be feature of verlauf or topologie
-  ''' toolkit can be add or subggon comman, they can not create at inittime #3431</remarks>
+  ''' toolkit can be add or subggon comman, they can not create at inittime</remarks>
   Private Sub Update_Toleranzen(VM_CSVFeature As ViewModel.ViewModel_CSVFeature,
                                 IsToolkitCommand As Boolean)
 
@@ -269,7 +269,7 @@ Partial Public Class ClsUpdate
 
           End Select
 
-        Else '...LOCATION (... this is location from gleitpunkte or from kontourpoint watch out #4436)
+        Else '...LOCATION (... this is location from gleitpunkte or from kontourpoint watch out)
 
           If .ChangeManagerLocationDimensionCommands.Count = 0 Then '... Dimension not exist, just create, dont change tolerances
 
@@ -370,7 +370,7 @@ Partial Public Class ClsUpdate
                 If .DIMENSION_START_LOCATION IsNot Nothing AndAlso
                ClsVerify.IsPCDCommandInActivePP(.DIMENSION_START_LOCATION.Parent, i_VM_CSVFeatures.VM_PCD.PCD.ActivePartProgram) Then
 
-                  If .DIMENSION_START_LOCATION Is Nothing OrElse Not .DIMENSION_START_LOCATION.ID.StartsWith("ESP") Then '#3577 this means the DIMENSION_LOCATIONCommand is OWN DIMENSION_LOCATIONCommand may be not from Espacio-Export
+                  If .DIMENSION_START_LOCATION Is Nothing OrElse Not .DIMENSION_START_LOCATION.ID.StartsWith("ESP") Then 'this means the DIMENSION_LOCATIONCommand is OWN DIMENSION_LOCATIONCommand may be not from Espacio-Export
 
                     Dim FertigeAchseMarkieren As ViewModel.ClsIppDMSFeaturePresenter = VM_CSVFeature.VM_FeatOrOPR.IppDmsFeatureView
 
@@ -568,7 +568,7 @@ Partial Public Class ClsUpdate
 
   End Function
 
-  ''' <summary>thi function will be call form FindPCDCmdieAndSetDataOfDimensionCommand(aus Klasse ClsTableDataOf_DMECommand) #4219
+  ''' <summary>thi function will be call form FindPCDCmdieAndSetDataOfDimensionCommand(aus Klasse ClsTableDataOf_DMECommand)
   ''' </summary>
   ''' <param name="VM_CSVFeature"></param>
   ''' <param name="VW_Feature"></param>

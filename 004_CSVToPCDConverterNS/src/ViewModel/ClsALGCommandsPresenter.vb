@@ -63,7 +63,7 @@ Namespace ViewModel
           Dim _ALGCommandView As New ClsALGCommandPresenter(_ALGCommand, _CSVFeaturesView, index, Me)
           ObservableCollection_ALGCommandPresenter.Add(_ALGCommandView)
           If _ALGCommands.IndexOf(_ALGCommand) = 0 Then
-            'issue892 Bearbeitung erzeugter Ausrichtungen und Bezugssysteme
+            'Bearbeitung erzeugter Ausrichtungen und Bezugssysteme
             SelectedItem = _ALGCommandView
             SelectedIndexCollection.Add(SelectedItem)
             If SelectedIndexCollection.Count = 1 Then
@@ -117,7 +117,7 @@ Namespace ViewModel
       End Get
       Set(ByVal value As ClsALGCommandPresenter)
         _SelectedItem = value
-        'issue892 Bearbeitung erzeugter Ausrichtungen und Bezugssysteme
+        'Bearbeitung erzeugter Ausrichtungen und Bezugssysteme
         _SelectedItem?.VerifyIfAlignmentIsValid()
         OnPropertyChanged("SelectedItem")
       End Set
