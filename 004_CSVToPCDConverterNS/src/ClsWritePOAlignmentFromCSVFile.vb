@@ -325,7 +325,6 @@ Public Class ClsWritePOAlignmentFromCSVFile
                 Dim ActiveTip = Cmd.ActiveTipCommand
                 ActiveTip.SetShankVector(LocTipShankVector.I, LocTipShankVector.J, LocTipShankVector.K)
 
-                '' BUG 3631 
                 Schreibe_DMISLikeToPP.Sub_AssignArm(Cmd, ENUM_ARMASSIGNMENT, False)
 
                 ' A new tip command with the same tip ID as Cmd's tip is removed again, so
@@ -341,7 +340,6 @@ Public Class ClsWritePOAlignmentFromCSVFile
             ' The default name is the feature name plus "_PO", for example RPS1 becomes RPS1_PO.
             ' For the two listed companies it is "_" plus the name, for example _RPS1.
             Dim POFeatureName As String = $"{CSVFeature.CSVFeatureName}_PO"
-            ' BUG 2798, 3088
             Select Case CSVFeature.CSVSettings.Firma
                 Case ENUM_COMPANIES.Prisarex, ENUM_COMPANIES.Ixdalor
                     POFeatureName = $"_{CSVFeature.CSVFeatureName}"
