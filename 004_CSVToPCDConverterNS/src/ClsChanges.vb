@@ -28,8 +28,7 @@ Public Class ClsChanges
         Try
             ' The file must contain the root element XMLSerialize writes for this type; otherwise
             ' Deserialize throws.
-            Dim CL As CSVToPCDConverter_NS.ClsChanges = CType(ser.Deserialize(sr), CSVToPCDConverter_NS.ClsChanges)
-            Return CL
+            Return CType(ser.Deserialize(sr), CSVToPCDConverter_NS.ClsChanges)
         Finally
             sr.Close()
         End Try

@@ -638,8 +638,7 @@ Public Class ClsSingleWritePOVectorPointFromCommand
     ''' Prüft, ob das ausgewählte Element verarbeitet werden kann.
     ''' </summary>
     Private Function ProcessSelectedItem() As Boolean
-        Dim ReturnValue As Boolean = False
-        Return ReturnValue
+        Return False
     End Function
 
 #End Region

@@ -89,8 +89,7 @@ Namespace Common.ExportToIGES
 
         ''' <summary>A real number with a decimal point.</summary>
         Private Shared Function R(_Value As Double) As String
-            Dim s As String = _Value.ToString("0.0##########", CultureInfo.InvariantCulture)
-            Return s
+            Return _Value.ToString("0.0##########", CultureInfo.InvariantCulture)
         End Function
 
     End Class

@@ -42,8 +42,7 @@ Public Class Converter_BooleanToIsEnabled
     ''' bindings.
     ''' </summary>
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim nni As Object = New NotImplementedException("Converter_BooleanToIsEnabled - ConvertBack()")
-        Return nni
+        Return New NotImplementedException("Converter_BooleanToIsEnabled - ConvertBack()")
     End Function
 #End Region 'Converter Convert ConvertBack
 End Class
@@ -86,8 +85,7 @@ Public Class Converter_BooleanToLayoutPaneVisibility
 
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim nni As Object = New NotImplementedException("Converter_BooleanToVisibility - ConvertBack()")
-        Return nni
+        Return New NotImplementedException("Converter_BooleanToVisibility - ConvertBack()")
     End Function
 End Class
 
@@ -183,8 +181,7 @@ Public Class Converter_BooleanToVisibility
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim nni As Object = New NotImplementedException("Converter_BooleanToVisibility - ConvertBack()")
-        Return nni
+        Return New NotImplementedException("Converter_BooleanToVisibility - ConvertBack()")
     End Function
 #End Region 'Converter Convert ConvertBack
 End Class
@@ -244,8 +241,7 @@ Public Class Converter_BooleanToVisibilityCollapsed
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim nni As Object = New NotImplementedException("Converter_BooleanToVisibilityCollapsed - ConvertBack()")
-        Return nni
+        Return New NotImplementedException("Converter_BooleanToVisibilityCollapsed - ConvertBack()")
     End Function
 #End Region 'Converter Convert ConvertBack
 End Class
@@ -286,8 +282,7 @@ Public Class Converter_BooleanToVisibilityHidden
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim nni As Object = New NotImplementedException("Converter_BooleanToVisibilityHidden - ConvertBack()")
-        Return nni
+        Return New NotImplementedException("Converter_BooleanToVisibilityHidden - ConvertBack()")
     End Function
 #End Region 'Converter Convert ConvertBack
 End Class
@@ -325,8 +320,7 @@ Public Class Converter_Btvc
     End Function
 
     Public Function ConvertBack(value As Object, targetType As System.Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim nni As Object = New NotImplementedException("Converter_BooleanToVisibility - ConvertBack()")
-        Return nni
+        Return New NotImplementedException("Converter_BooleanToVisibility - ConvertBack()")
     End Function
 #End Region 'Converter Convert ConvertBack
 End Class

@@ -34,8 +34,7 @@ Public Class Converter_ButtonWriteXMLVisibility
 
 
     Function ConvertBack(value As Object, targetTypes() As System.Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-        Dim outputBool As Object() = Nothing
-        Return outputBool
+        Return Nothing
     End Function
 End Class
 End Namespace

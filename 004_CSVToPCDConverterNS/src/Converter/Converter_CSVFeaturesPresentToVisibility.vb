@@ -55,8 +55,7 @@ Namespace Converter
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) _
                                                                                                         As Object Implements IValueConverter.ConvertBack
-            Dim retValue As Object = New NotImplementedException($"Converter_CSVFeaturesPresentToVisibility - ConvertBack()")
-            Return retValue
+            Return New NotImplementedException($"Converter_CSVFeaturesPresentToVisibility - ConvertBack()")
         End Function
     End Class
 End Namespace

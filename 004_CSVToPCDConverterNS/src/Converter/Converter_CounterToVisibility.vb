@@ -91,8 +91,7 @@ Namespace Converter
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) _
             As Object Implements IValueConverter.ConvertBack
-            Dim retValue As Object = New NotImplementedException($"Converter_CounterToVisibility - ConvertBack()")
-            Return retValue
+            Return New NotImplementedException($"Converter_CounterToVisibility - ConvertBack()")
 
         End Function
     End Class

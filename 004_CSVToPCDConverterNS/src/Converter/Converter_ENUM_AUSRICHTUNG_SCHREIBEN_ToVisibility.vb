@@ -35,8 +35,7 @@ Public Class Converter_ENUM_AUSRICHTUNG_SCHREIBEN_ToVisibility
     ''' The exception is handed back as the value, not thrown, so bind one-way only.
     ''' </summary>
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim nni As Object = New NotImplementedException("Converter_ENUM_AUSRICHTUNG_SCHREIBEN_ToVisibility - ConvertBack()")
-        Return nni
+        Return New NotImplementedException("Converter_ENUM_AUSRICHTUNG_SCHREIBEN_ToVisibility - ConvertBack()")
     End Function
 #End Region 'Converter Convert ConvertBack
 End Class

@@ -39,8 +39,7 @@ Namespace Converter
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) _
             As Object Implements IValueConverter.ConvertBack
-            Dim retValue As Object = New NotImplementedException($"Converter_EinstellpunkteSchreibenToVisibility - ConvertBack()")
-            Return retValue
+            Return New NotImplementedException($"Converter_EinstellpunkteSchreibenToVisibility - ConvertBack()")
         End Function
     End Class
 End Namespace

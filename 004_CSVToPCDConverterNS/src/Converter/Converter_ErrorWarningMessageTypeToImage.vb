@@ -89,8 +89,7 @@ Namespace Converter
         End Function
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-            Dim result As Object = New NotImplementedException(String.Format("{0} - {1}", NameOf(Converter_ErrorWarningMessageTypeToImage), NameOf(ConvertBack)))
-            Return result
+            Return New NotImplementedException(String.Format("{0} - {1}", NameOf(Converter_ErrorWarningMessageTypeToImage), NameOf(ConvertBack)))
         End Function
     End Class
 End Namespace

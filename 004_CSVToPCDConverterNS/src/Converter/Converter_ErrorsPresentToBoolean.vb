@@ -34,8 +34,7 @@ Namespace Converter
         End Function
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-            Dim result As Object = New NotImplementedException("Converter_ErrorsPresentToBoolean - ConvertBack()")
-            Return result
+            Return New NotImplementedException("Converter_ErrorsPresentToBoolean - ConvertBack()")
         End Function
     End Class
 End Namespace

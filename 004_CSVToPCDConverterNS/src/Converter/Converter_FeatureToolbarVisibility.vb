@@ -76,8 +76,7 @@ Namespace Converter
         End Function
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-            Dim result = New NotImplementedException("Converter_CSVFeaturesPresentToVisibility - ConvertBack()")
-            Return result
+            Return New NotImplementedException("Converter_CSVFeaturesPresentToVisibility - ConvertBack()")
         End Function
     End Class
 End Namespace

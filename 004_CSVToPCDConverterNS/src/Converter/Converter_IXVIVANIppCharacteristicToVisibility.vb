@@ -34,8 +34,7 @@ Public Class Converter_IXVIVANIppCharacteristicToVisibility
     ''' The exception is returned as the value, so this converter suits one-way bindings only.
     ''' </summary>
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim nni As Object = New NotImplementedException("Converter_IXVIVANIppCharacteristicToVisibility - ConvertBack()")
-        Return nni
+        Return New NotImplementedException("Converter_IXVIVANIppCharacteristicToVisibility - ConvertBack()")
     End Function
 #End Region 'Converter Convert ConvertBack
 End Class

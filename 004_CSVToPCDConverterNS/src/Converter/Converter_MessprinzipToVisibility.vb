@@ -48,8 +48,7 @@ Namespace Converter
         End Function
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
-            Dim ReturnValue As Object = New NotImplementedException("Converter_MessprinzipToVisibility - ConvertBack()")
-            Return ReturnValue
+            Return New NotImplementedException("Converter_MessprinzipToVisibility - ConvertBack()")
         End Function
     End Class
 End Namespace

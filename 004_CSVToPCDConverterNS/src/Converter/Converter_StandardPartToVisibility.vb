@@ -40,8 +40,7 @@ Public Class Converter_StandardPartToVisibility : Implements IValueConverter
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
 
-        Dim ConvertReturn As Object = New NotImplementedException("Converter_StandardPartToVisibility - ConvertBack()")
-        Return ConvertReturn
+        Return New NotImplementedException("Converter_StandardPartToVisibility - ConvertBack()")
 
     End Function
 End Class

@@ -44,8 +44,7 @@ Public Class Converter_StandardPart_Test : Implements IValueConverter
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
-        Dim ConvertRueckgabe As Object = New NotImplementedException("Converter_StandardPart_Test - ConvertBack()")
-        Return ConvertRueckgabe
+        Return New NotImplementedException("Converter_StandardPart_Test - ConvertBack()")
     End Function
 End Class
 End Namespace

@@ -122,8 +122,7 @@ Public Class ClsIPEAnglePresenter
     End Function
 
     Public Function IsChangeFeature() As Boolean
-        Dim Success As Boolean = False
-        Return Success
+        Return False
     End Function
 End Class
 End Namespace

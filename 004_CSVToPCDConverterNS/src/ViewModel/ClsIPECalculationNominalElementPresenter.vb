@@ -196,8 +196,7 @@ Public Class ClsIPECalculationNominalElementPresenter
     End Function
 
     Public Function IsChangeFeature() As Boolean
-        Dim Success As Boolean = False
-        Return Success
+        Return False
     End Function
 
 End Class

@@ -333,8 +333,7 @@ Namespace ViewModel
         End Function
 
         Public Shared Function IsFeatureOrVectorPointPresenFilter(de As ViewModel_FeatureAndOperation) As Boolean
-            Dim blnRetVal As Boolean = de.IsAlreadyPresentInPP OrElse de.IsVectorPointAlreadyPresentInPP
-            Return blnRetVal
+            Return de.IsAlreadyPresentInPP OrElse de.IsVectorPointAlreadyPresentInPP
         End Function
 
         Public Function IsMarkedChangeFeatureFilter(de As ViewModel_FeatureAndOperation) As Boolean
