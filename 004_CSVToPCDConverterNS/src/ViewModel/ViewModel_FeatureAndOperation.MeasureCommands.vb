@@ -59,8 +59,8 @@ Partial Public Class ViewModel_FeatureAndOperation
             ResetChangeStatus()
 
             'Find the corresponding mappen part to the ipe feature
-            If IPEUidMappen.PCDUidHi <> -1 AndAlso IPEUidMappen.PCDUidHi <> -1 Then
-                If IPEUidMappen IsNot Nothing AndAlso Not CSVFeaturesPresenter Is Nothing AndAlso Not CSVFeaturesPresenter.MappenItems Is Nothing Then
+            If IPEUidMappen IsNot Nothing AndAlso IPEUidMappen.PCDUidHi <> -1 AndAlso IPEUidMappen.PCDUidLo <> -1 Then
+                If Not CSVFeaturesPresenter Is Nothing AndAlso Not CSVFeaturesPresenter.MappenItems Is Nothing Then
                     Dim MappenItemList = CSVFeaturesPresenter.MappenItems.IPEMappedItemList
                     ' SingleOrDefault throws when two mapping items share the same Hi/Lo pair; the
                     ' Catch then shows the message and RemoveFeatureFromPCD below does not run.
