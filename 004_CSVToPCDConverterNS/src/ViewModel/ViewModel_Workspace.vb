@@ -1296,10 +1296,7 @@ Namespace ViewModel
                 End If
             End If
             System.IO.File.WriteAllText(fileToSave.FilePath, fileToSave.TextContent)
-            Dim fo = TryCast(Me.ActiveDocument, ViewModel_AvalonFile)
-            If (fo IsNot Nothing) Then
-                fo.IsDirty = False
-            End If
+            fileToSave.IsDirty = False
 
         End Sub
         Public Function FindPaneIndexByTitle(ByVal sSearchTitle As String) As Integer
