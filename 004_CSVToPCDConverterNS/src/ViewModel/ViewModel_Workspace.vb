@@ -1269,13 +1269,14 @@ Namespace ViewModel
             If fileToClose.IsDirty Then
                 Dim res = CustomMessageBox.Show(String.Format("Save changes for file '{0}'?", fileToClose.FileName),
                                     "AvalonDock MoveLinesPresenter App", MessageBoxButton.YesNoCancel)
-                ' Cancel keeps the document open; Yes saves before closing; No closes without
-                ' saving.
+                ' Cancel keeps the document open; Yes saves before closing, and a save that
+                ' leaves it unsaved keeps it open too; No closes without saving.
                 Select Case res
                     Case MessageBoxResult.Cancel
                         Return
                     Case MessageBoxResult.Yes
                         Save(fileToClose)
+                        If fileToClose.IsDirty Then Return
                 End Select
             End If
 
@@ -1293,6 +1294,8 @@ Namespace ViewModel
                 Dim dlg As New Microsoft.Win32.SaveFileDialog()
                 If dlg.ShowDialog().GetValueOrDefault() Then
                     fileToSave.FilePath = dlg.FileName
+                ElseIf fileToSave.FilePath Is Nothing Then
+                    Return
                 End If
             End If
             System.IO.File.WriteAllText(fileToSave.FilePath, fileToSave.TextContent)
