@@ -1293,7 +1293,11 @@ Namespace ViewModel
             If fileToSave.FilePath Is Nothing OrElse saveAsFlag Then
                 Dim dlg As New Microsoft.Win32.SaveFileDialog()
                 If dlg.ShowDialog().GetValueOrDefault() Then
+                    ' Setting FilePath reads an existing file into TextContent; the text being
+                    ' saved is put back so that it, not the old file, is written.
+                    Dim textToSave As String = fileToSave.TextContent
                     fileToSave.FilePath = dlg.FileName
+                    fileToSave.TextContent = textToSave
                 ElseIf fileToSave.FilePath Is Nothing Then
                     Return
                 End If
