@@ -156,11 +156,14 @@ Namespace ViewModel
 
                 CSVFeaturesPresenter.Messprogramm = messprogramm
 
-                ' The presenter is created once; an existing presenter is kept as is even after a
-                ' new read.
+                ' The presenter is created once; after a new read an existing presenter is pointed
+                ' at the new program and its views are rebuilt.
                 If CSVFeaturesPresenter.MessprogrammPresenter Is Nothing Then
                     CSVFeaturesPresenter.MessprogrammPresenter = New ClsAktivesMessprogrammPresenter(messprogramm)
                     Await CSVFeaturesPresenter.MessprogrammPresenter.InitializeAsync(Nothing)
+                ElseIf CSVFeaturesPresenter.MessprogrammPresenter.Messprogramm IsNot messprogramm Then
+                    CSVFeaturesPresenter.MessprogrammPresenter.Messprogramm = messprogramm
+                    CSVFeaturesPresenter.MessprogrammPresenter.Update()
                 End If
 
                 ' At most one active-program document is kept in the workspace; it is added only
