@@ -1061,8 +1061,9 @@ Namespace ViewModel
 
 
         ''' <summary>
-        ''' Resets the change state of the hole, geometric, rectangular hole, point and QC single
-        ''' views, then reports the remaining change state to the parent presenter.
+        ''' Resets the change state of the hole, geometric, rectangular hole, round hole, point,
+        ''' curve point and QC single views, then reports the remaining change state to the parent
+        ''' presenter.
         ''' </summary>
         Public Function ResetChangeStatus() As Boolean
             Dim Success As Boolean = False
@@ -1071,12 +1072,12 @@ Namespace ViewModel
                 If Me.IPEHoleView IsNot Nothing Then Me.IPEHoleView.ResetChangeStatus()
                 If Me.IPEGeometricView IsNot Nothing Then Me.IPEGeometricView.ResetChangeStatus()
                 If Me.IPERectangularHoleView IsNot Nothing Then Me.IPERectangularHoleView.ResetChangeStatus()
+                If Me.IPERoundHoleView IsNot Nothing Then Me.IPERoundHoleView.ResetChangeStatus()
                 If Me.IPEPointView IsNot Nothing Then Me.IPEPointView.ResetChangeStatus()
+                If Me.IPECurvePointView IsNot Nothing Then Me.IPECurvePointView.ResetChangeStatus()
                 If Me.QCSinglesView IsNot Nothing Then Me.QCSinglesView.ResetChangeStatus()
                 If Me.FeatureAndOperationPresenter IsNot Nothing Then
-                    ' The recomputation has to come after the resets. Sub-views that are not reset
-                    ' here, such as the round hole or curve point view, can still report a change
-                    ' and keep the flag set.
+                    ' The recomputation has to come after the resets.
                     Me.FeatureAndOperationPresenter.IsChangeFeature = Me.GetChangeStatus
                 End If
 
