@@ -225,6 +225,7 @@ Namespace ViewModel
 
                 FeaturesAndOprPresenter = _FeaturesAndOprPresenter
                 CSVFeaturesPresenter = FeaturesAndOprPresenter.VM_CSVFeatures
+                SettingsPresenter = CSVFeaturesPresenter.VM_CSVSettings
                 WorkspacePresenter = CSVFeaturesPresenter.VM_AvalonWorkspace
                 WritePCDCommands = New ClsWritePCDCommands(CSVFeaturesPresenter)
 
