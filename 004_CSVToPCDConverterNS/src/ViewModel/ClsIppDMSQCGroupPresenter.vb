@@ -65,7 +65,7 @@ Public Class ClsIppDMSQCGroupPresenter
                ' throwing on unknown keys.
                If IppDMSPlan.IPEGeometricDict.ContainsKey(oIPEReferencing.uuid) Then
                   If TypeOf IppDMSPlan.IPEGeometricDict(oIPEReferencing.uuid) Is IPE_Geometric Then
-                     IppDMSFeatureList.Add(New ClsIppDMSFeaturePresenter(_CSVFeature, _FeatureAndOperationView))
+                     IppDMSFeatureList.Add(New ClsIppDMSFeaturePresenter(IppDMSPlan.IPEGeometricDict(oIPEReferencing.uuid)))
                   End If
                End If
             Next
