@@ -1513,7 +1513,7 @@ Namespace ViewModel
 
         Dim FeatureToCompare As ClsVWFeature = CType(CSVFeaturesPresenter.UpdateCandidates.FindByFeatureID(VM_OPR.ID), ClsVWFeature)
 
-        If FeatureToCompare Is Nothing AndAlso FeatureToCompare.VWFeatureFromPPInRMeasList IsNot Nothing Then FeatureToCompare = CType(FeatureToCompare.VWFeatureFromPPInRMeasList.FindByFeatureID(VM_OPR.VM_Feature1.ID), ClsVWFeature)
+        If FeatureToCompare Is Nothing AndAlso VM_OPR.VM_Feature1?.VWFeature?.VWFeatureFromPPInRMeasList IsNot Nothing Then FeatureToCompare = CType(VM_OPR.VM_Feature1.VWFeature.VWFeatureFromPPInRMeasList.FindByFeatureID(VM_OPR.VM_Feature1.ID), ClsVWFeature)
 
         If FeatureToCompare Is Nothing Then
           Throw New Exception(String.Concat("Can't find distance dimension feature: ", VM_OPR.ID))
