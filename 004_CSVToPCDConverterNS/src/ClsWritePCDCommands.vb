@@ -1296,8 +1296,9 @@ Public Class ClsWritePCDCommands
                     NextReferencedFeatOrOpr = VM_FeaturesAndOperationsInExecutionOrder.FindByID(nextFeatOrOprID)
 
                     If NextReferencedFeatOrOpr IsNot Nothing Then
-                        If String.Equals(NextReferencedFeatOrOpr.ID, feature.ID) Then
-                            ' RMEAS references to itself
+                        If String.Equals(NextReferencedFeatOrOpr.ID, feature.ID) OrElse feature.ReferencedFeatAndOpr.IndexOf(NextReferencedFeatOrOpr) <> -1 Then
+                            ' RMEAS references to itself, or the chain comes back to a target it
+                            ' has already passed
                             IsCircularRMEASDetected = True
                             Exit While
                         Else
@@ -1324,8 +1325,8 @@ Public Class ClsWritePCDCommands
 
                             Else
                                 ' Catches only a two-step loop, where the target refers straight
-                                ' back to the starting feature. A direct self-reference is caught
-                                ' at the top of the loop.
+                                ' back to the starting feature. A direct self-reference and a loop
+                                ' among the targets are caught at the top of the loop.
                                 If String.Equals(feature.ID, NextReferencedFeatOrOpr.ID_TELRILIN_MEASURE_REF) Then
                                     ' Circular RMEAS
                                     IsCircularRMEASDetected = True
