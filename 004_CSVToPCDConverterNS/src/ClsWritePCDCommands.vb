@@ -1418,6 +1418,11 @@ ExitValidate_RMEASReferences:
 
                             If VM_CSVFeatures.VM_MissingRMEASFeatureAndOPR.IndexOf(NextReferencedFeatOrOpr) = -1 Then
                                 VM_CSVFeatures.VM_MissingRMEASFeatureAndOPR.Add(NextReferencedFeatOrOpr)
+                            Else
+                                ' Targets of earlier chains stopped the walk above, so this target
+                                ' was passed before in this chain: the chain loops
+                                IsCircularRMEASDetected = True
+                                Exit While
                             End If
 
                             If VM_CSVFeatures.VM_MissingRMEASFeatureAndOPR.IndexOf(NextReferencedFeatOrOpr) = -1 Then
