@@ -356,6 +356,18 @@ Public Class ClsChangeManagerUpdate
                         Else
                             '   Verschieben ...  und dann mit ATK ersetzen
 
+                            ' A standard-part exchange without an ATK replacement writes no new
+                            ' part, so the item is left here, before any command is changed, and
+                            ' stays marked.
+                            If VM_FeatOrOPR.IsMarkedToReplaceWithATKFeature = False AndAlso VM_FeatOrOPR.IsExChangeNormteil Then
+                                '   Neues Bauteil zu installieren.
+
+
+                                '   Die alte Norm ist noch vorhanden und erzeugt fehler Meldungen, weil die nicht mehr im 5 Bit ist.
+
+                                Continue For
+                            End If
+
                             '   Find Spaghetti code commands or according groups in PP
                             Dim Start_LabelCmd As PCDLRN.Command = Nothing
                             Dim End_LabelCmd As PCDLRN.Command = Nothing
@@ -437,18 +449,6 @@ Public Class ClsChangeManagerUpdate
                                     End Select
                                     '   VorhandenesFeature als die VWMP übernehmen
                                     CSVFeaturesPresenter.UpdateCandidates.Remove(LocOldVWFeature)
-                                Else
-                                    ' Continue For leaves this item here. The second copy, the
-                                    ' range removal, the removal of the two helper commands and
-                                    ' the flag resets do not run for it.
-                                    If VM_FeatOrOPR.IsExChangeNormteil Then
-                                        '   Neues Bauteil zu installieren.
-
-
-                                        '   Die alte Norm ist noch vorhanden und erzeugt fehler Meldungen, weil die nicht mehr im 5 Bit ist.
-
-                                        Continue For
-                                    End If
                                 End If
 
                                 Dim StartCmd2 As PCDLRN.Command = LocCmds.Item(VM_FeatOrOPR.ID)
