@@ -415,11 +415,13 @@ Partial Public Class ClsUpdate
         Try
             Dim VW As ClsVWFeature = VM_CSVFeature.VWFeature
             ' The nominal center comes from the view model X, Y and Z. For type 276 it is replaced
-            ' by the computed edge point.
+            ' by the computed edge point; without one the nominals stay as they are, as the
+            ' feature's own point does.
             Dim TheoCenter As New Point(VM_CSVFeature.X, VM_CSVFeature.Y, VM_CSVFeature.Z)
             Select Case VM_CSVFeature.VWFeature.PCDCmd.Type
                 Case CType(276, PCDLRN.OBTYPE)
                     TheoCenter = VM_CSVFeature.CSVFeature.Compute_EdgePointForBK_THEO
+                    If TheoCenter Is Nothing Then Return True
             End Select
             For Each VW_ChangeManagerLocationDimensionCommand As ChangeManager_LocationDimensionCommand In VW.ChangeManagerLocationDimensionCommands
                 If VW_ChangeManagerLocationDimensionCommand.DIMENSION_X_LOCATION IsNot Nothing Then

@@ -223,12 +223,12 @@ Partial Public Class ClsUpdate
                         cmdFeature.ReDraw()
                     ' Edge points are computed and written here without the laser or strategy
                     ' check above, to the same datasets the general case uses for theoretical (2)
-                    ' and target (27).
+                    ' and target (27). A missing edge point leaves its dataset as it is.
                     Case CType(276, OBTYPE)
                         Dim edgeTemp As Point = VM_CSVFeature.CSVFeature.Compute_EdgePointForBK_THEO
                         Dim edgeTargetTemp As Point = VM_CSVFeature.CSVFeature.Compute_EdgePointForBK_TARG
-                        VWFeature_.PCDFeatCmd.PutData(edgeTemp.ToPCDPointData, CType(0, FDATA_TYPES), CType(2, FDATA_DATASET), CType(13, FDATA_COORDSYS), "", CType(0, ENUM_PLANE_TYPE))
-                        VWFeature_.PCDFeatCmd.PutData(edgeTargetTemp.ToPCDPointData, CType(0, FDATA_TYPES), CType(27, FDATA_DATASET), CType(13, FDATA_COORDSYS), "", CType(0, ENUM_PLANE_TYPE))
+                        If edgeTemp IsNot Nothing Then VWFeature_.PCDFeatCmd.PutData(edgeTemp.ToPCDPointData, CType(0, FDATA_TYPES), CType(2, FDATA_DATASET), CType(13, FDATA_COORDSYS), "", CType(0, ENUM_PLANE_TYPE))
+                        If edgeTargetTemp IsNot Nothing Then VWFeature_.PCDFeatCmd.PutData(edgeTargetTemp.ToPCDPointData, CType(0, FDATA_TYPES), CType(27, FDATA_DATASET), CType(13, FDATA_COORDSYS), "", CType(0, ENUM_PLANE_TYPE))
                     Case Else
                         'Process Konturpunkt moves if any
                         If VWFeature_.ChangeManager_KonturPunktMoves IsNot Nothing AndAlso VWFeature_.ChangeManager_KonturPunktMoves.Count > 0 Then
