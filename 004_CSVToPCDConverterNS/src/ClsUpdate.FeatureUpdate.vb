@@ -207,6 +207,7 @@ Partial Public Class ClsUpdate
                     If Change_LocationDimension IsNot Nothing AndAlso
                     Change_LocationDimension.DIMENSION_T_LOCATION IsNot Nothing AndAlso
                     Change_LocationDimension.DIMENSION_RT_LOCATION Is Nothing AndAlso
+                    Change_LocationDimension.DIMENSION_START_LOCATION IsNot Nothing AndAlso
                     Not Change_LocationDimension.DIMENSION_START_LOCATION.ID.StartsWith("ESP") Then
 
                         If ClsVerify.IsPCDCommandInActivePP(Change_LocationDimension.DIMENSION_START_LOCATION, i_VM_CSVFeatures.VM_PCD.PCD.ActivePartProgram) Then

@@ -62,9 +62,9 @@ Partial Public Class ClsUpdate
             If Not VWFeature_.PCDCmd.IsFeature Then Return False
             featCmd = VWFeature_.PCDCmd.FeatureCommand
             For Each ccmd In VWFeature_.ChangeManagerLocationDimensionCommands
-                ' Dimensions whose location command is not in the active part program are left
-                ' unchanged.
-                If Not ClsVerify.IsPCDCommandInActivePP(ccmd.DIMENSION_START_LOCATION.Parent, i_VM_CSVFeatures.VM_PCD.PCD.ActivePartProgram) Then Continue For
+                ' Dimensions without a location command, or whose location command is not in
+                ' the active part program, are left unchanged.
+                If ccmd.DIMENSION_START_LOCATION Is Nothing OrElse Not ClsVerify.IsPCDCommandInActivePP(ccmd.DIMENSION_START_LOCATION.Parent, i_VM_CSVFeatures.VM_PCD.PCD.ActivePartProgram) Then Continue For
                 If ccmd.DIMENSION_START_LOCATION IsNot Nothing Then
                     Dim PT As Command = ccmd.DIMENSION_START_LOCATION.Parent
                     Dim PT_Commands As Commands = PT.Parent
