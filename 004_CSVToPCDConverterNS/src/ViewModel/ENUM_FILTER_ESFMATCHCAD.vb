@@ -13,7 +13,7 @@ Namespace ViewModel
     ''' <summary>
     ''' AUS is pinned to 0, so an unset filter has this value. The members after it take 1 to 3.
     ''' </summary>
-    <FriendlyEnumValues.LocalizableDescription("ENUM_MERKMALACHSE_D3", GetType(ResourceCSVConverter))>
+    <FriendlyEnumValues.LocalizableDescription("ENUM_FILTER_AUS", GetType(ResourceCSVConverter))>
     AUS = 0
 
     <FriendlyEnumValues.LocalizableDescription("ENUM_FILTER_ESFFEATURETYPE", GetType(ResourceCSVConverter))>
