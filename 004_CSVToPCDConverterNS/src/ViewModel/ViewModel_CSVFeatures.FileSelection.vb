@@ -421,7 +421,6 @@ Namespace ViewModel
                         VM_CSVSettingsNORRALOR.ClearProbeOffset()
                         VM_CSVSettingsNORRALOR.ResolutionBAxis = objProbeData.ProbeHead.AutojointB.Resulution
                         VM_CSVSettingsNORRALOR.InkrementB = VM_CSVSettingsNORRALOR.ResolutionBAxis * CInt(VM_CSVSettingsNORRALOR.MultiplikantInkrementB)
-                        VM_CSVSettingsNORRALOR.InkrementB = VM_CSVSettingsNORRALOR.ResolutionBAxis
                         If Tip_T1A0B0 IsNot Nothing Then
                             TipXYZ = Tip_T1A0B0.XYZ
                             ' The arm point is the tip XYZ reported for the A0B0 orientation. The
