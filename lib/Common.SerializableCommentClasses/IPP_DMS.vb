@@ -35,7 +35,7 @@ Namespace Common.SerializableCommentClasses.IPP_DMS
             CSV_From_IPPDMS = CSV_BMW
             BMWIppMeasuredFeatures = CSV_BMW
             ' The I++ DMS plan (IPEs, product structure; its CSV-features-only import stores it the same way): the IPP-DMS
-            ' export, the DMS calculation split, the embedded-import check and the DCA3+ export of the IPE map table.
+            ' export, the DMS calculation split and the DCA3+ export of the IPE map table.
             IPP_DMS = IPPDMS
             IppDmsCSVFeaturesOnly = IPPDMS
             DMS = IPPDMS

@@ -29,9 +29,7 @@ Namespace ViewModel
                                                                         Dim proc As String = String.Format("{0} - {1}", ConstClassName, "Command_ImportImbedded")
                                                                         Try
                                                                             ' The accessor is created on first execution and
-                                                                            ' reused afterwards. The can-execute check reads its
-                                                                            ' InspectionFilesType, so that check depends on
-                                                                            ' whether an import has already run.
+                                                                            ' reused afterwards.
                                                                             If AccessTheInspectionFilesComment Is Nothing Then
                                                                                 AccessTheInspectionFilesComment = New ClsAccessTheInspectionFilesCommentCommand(Me)
                                                                             End If
@@ -53,15 +51,6 @@ Namespace ViewModel
                                                                                       ' program is accessible and has an active part
                                                                                       ' program.
                                                                                       If VM_PCD IsNot Nothing AndAlso VM_PCD.IsPPAccessible AndAlso VM_PCD.PCD IsNot Nothing AndAlso VM_PCD.PCD.ActivePartProgram IsNot Nothing AndAlso ClsGiveMe.InspectionFileCommentFromMR(VM_PCD.PCD.ActivePartProgram.Commands) IsNot Nothing Then
-                                                                                          ' This runs inside the can-execute check, not the
-                                                                                          ' execute handler, so IsLastImportIPPDms is cleared
-                                                                                          ' whenever command state is re-evaluated while an
-                                                                                          ' IPPDMS accessor exists. Before the first import
-                                                                                          ' the accessor is Nothing and this branch is
-                                                                                          ' skipped.
-                                                                                          If AccessTheInspectionFilesComment IsNot Nothing AndAlso AccessTheInspectionFilesComment.InspectionFilesType = Common.SerializableCommentClasses.IPP_DMS.ClsInspectionFiles.ENUM_INPECTIONFILES_TYPE.IPPDMS Then
-                                                                                              VM_CSVSettings.IsLastImportIPPDms = False
-                                                                                          End If
                                                                                           IsImportImbeddedPossible = True
                                                                                           Return True
                                                                                       End If

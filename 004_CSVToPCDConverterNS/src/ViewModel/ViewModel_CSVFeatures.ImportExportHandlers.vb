@@ -133,8 +133,8 @@ Namespace ViewModel
                                                        ConstClassName,
                                                        "Command_WriteImbeddedInspectionFiles")
             Try
-                ' A new instance replaces the stored one on every write, and later CanExecute
-                ' checks and the embedded type check read this new instance.
+                ' A new instance replaces the stored one on every write, and the embedded import
+                ' and its type check read this new instance.
                 AccessTheInspectionFilesComment = New ClsAccessTheInspectionFilesCommentCommand(Me)
                 AccessTheInspectionFilesComment.WriteImbeddedInspectionFilesToFolder()
 
@@ -147,16 +147,11 @@ Namespace ViewModel
         'True If the active partprogram contains an imbeddded file
         Private Function OnCanExecute_ImportEmbedded() As Boolean
             ' This is reset first so that every False result also leaves IsImportImbeddedPossible
-            ' False. The method runs on each command requery, so these property changes happen
+            ' False. The method runs on each command requery, so this property change happens
             ' whenever the command state is checked, not only on import.
             IsImportImbeddedPossible = False
             If (VM_PCD IsNot Nothing) AndAlso (VM_PCD.IsPPAccessible) AndAlso (VM_PCD.PCD IsNot Nothing) AndAlso (VM_PCD.PCD.ActivePartProgram IsNot Nothing) AndAlso
                 (ClsGiveMe.InspectionFileCommentFromMR(VM_PCD.PCD.ActivePartProgram.Commands) IsNot Nothing) Then
-                ' An embedded inspection file source clears the flag that marks the last import as
-                ' an IPP DMS import.
-                If (AccessTheInspectionFilesComment IsNot Nothing) AndAlso (AccessTheInspectionFilesComment.InspectionFilesType = Common.SerializableCommentClasses.IPP_DMS.ClsInspectionFiles.ENUM_INPECTIONFILES_TYPE.Embedded) Then
-                    VM_CSVSettings.IsLastImportIPPDms = False
-                End If
                 IsImportImbeddedPossible = True
                 Return True
             End If
