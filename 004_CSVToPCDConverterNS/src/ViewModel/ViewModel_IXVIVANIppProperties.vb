@@ -944,22 +944,20 @@ Public Class ViewModel_IXVIVANIppProperties
             Try
                 Select Case sType
                     Case "ABS"
-                        If AxisLetterCSV = "KRE" Then
-                            Select Case AxisLetterCSV
-                                Case "1"
-                                    AxisLetter = "D"
-                                Case "2"
-                                    AxisLetter = "X"
-                                Case "3"
-                                    AxisLetter = "Y"
-                                Case "4"
-                                    AxisLetter = "Z"
-                                Case "5"
-                                    AxisLetter = "A"
-                                Case "6"
-                                    AxisLetter = "B"
-                            End Select
-                        End If
+                        Select Case AxisLetterCSV
+                            Case "1"
+                                AxisLetter = "D"
+                            Case "2"
+                                AxisLetter = "X"
+                            Case "3"
+                                AxisLetter = "Y"
+                            Case "4"
+                                AxisLetter = "Z"
+                            Case "5"
+                                AxisLetter = "A"
+                            Case "6"
+                                AxisLetter = "B"
+                        End Select
                     Case "BPT", "FPT", "KPT"
                         If AxisLetterCSV = "1" Then
                             AxisLetter = "RT"
