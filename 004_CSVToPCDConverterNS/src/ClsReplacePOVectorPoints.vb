@@ -372,7 +372,9 @@ Public Class ClsReplacePOVectorPoints
                     End If
                     CSVFeature.AssignWrappedPOPointCommand(i_Cmd)
                     If SchreibeCSVFeature.Schreibe_CSVFeature(item, CSVFeature, i_Cmd, True, Nothing, progress) = False Then
-                        End
+                        ' Ends the run; the Finally blocks below still remove the saved alignment
+                        ' and restore the group and IsWriteTip, and the caller shows the message.
+                        Throw New Exception($"Feature {CSVFeature.ID} could not be written")
                     End If
                     CSVFeature.IsInReplaceByFeatureMode = False
                     ' PC-DMIS is hidden while the RPS alignment command is updated. It is shown
