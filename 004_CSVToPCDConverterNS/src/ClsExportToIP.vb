@@ -299,8 +299,9 @@ Public Class ClsExportToIP
                     oIPCmds.IPCommands.Add(oPCDmisCMD)
 
                     ' The feature and dimension commands are appended to oIPCmds after the header
-                    ' command, in export order.
+                    ' command, in export order, and the whole list is then written to the file.
                     CreateTheIPCommands(IPCmds:=oIPCmds)
+                    oIPCmds.WriteIP(oStreamWriter)
 
                 Case Else
                     ' An unknown company stops before any line is written. The file the caller
@@ -314,7 +315,7 @@ Public Class ClsExportToIP
             Throw
         Finally
             ' Closes the writer on every path. This includes the LANROMEX and IPLAN branch, which does
-            ' not write through it, and the unsupported-company exception. Closing it again after
+            ' not close it itself, and the unsupported-company exception. Closing it again after
             ' the normal close above is allowed for a StreamWriter.
             If oStreamWriter IsNot Nothing Then oStreamWriter.Close()
         End Try

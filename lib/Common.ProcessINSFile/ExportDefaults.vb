@@ -37,10 +37,24 @@ Namespace Common.ProcessINSFile
     ''' <summary>An inspection plan: its commands in order, the header command (EMSIPlanPCDIP) first.</summary>
     Public Class EMSIPlan
         Public Property IPCommands As New List(Of EMSIPlanCommand)
+
+        ''' <summary>
+        ''' Writes the plan as an IP file: each command on a line of its own, in order, the units
+        ''' (always millimetres) after the header command, and ENDIP last.
+        ''' </summary>
+        Public Sub WriteIP(sw As StreamWriter)
+            For Each Cmd In IPCommands
+                sw.WriteLine(Cmd.IPLine() & ";")
+                If TypeOf Cmd Is EMSIPlanPCDIP Then sw.WriteLine("UNITS/MM;")
+            Next
+            sw.WriteLine("ENDIP;")
+        End Sub
     End Class
 
     ''' <summary>A command of an inspection plan.</summary>
     Public MustInherit Class EMSIPlanCommand
+        ''' <summary>The command's line in an IP file, without the closing ";".</summary>
+        Public MustOverride Function IPLine() As String
     End Class
 
     ''' <summary>The header of a plan: its name and version.</summary>
@@ -48,6 +62,10 @@ Namespace Common.ProcessINSFile
         Inherits EMSIPlanCommand
         Public Property Text As String
         Public Property Version As Integer
+
+        Public Overrides Function IPLine() As String
+            Return $"PCDIP/{{{Text}}},{Version}"
+        End Function
     End Class
 
     ''' <summary>A nominal feature: name, position, vector and material thickness.</summary>
@@ -65,6 +83,17 @@ Namespace Common.ProcessINSFile
         Protected Sub New(strTEXT As String, strX As String, strY As String, strZ As String, strI As String, strJ As String, strK As String, strThickness As String)
             TEXT = strTEXT : X = strX : Y = strY : Z = strZ : I = strI : J = strJ : K = strK : Thickness = strThickness
         End Sub
+
+        ''' <summary>"POINT/{name},x,y,z,i,j,k,…,thickness": the type from the class name, the values of Sizes before the thickness.</summary>
+        Public Overrides Function IPLine() As String
+            Dim Values = {X, Y, Z, I, J, K}.Concat(Sizes()).Concat({If(String.IsNullOrEmpty(Thickness), "0", Thickness)})
+            Return $"{Me.GetType().Name.Substring("EMSIPlanFeat".Length)}/{{{TEXT}}},{String.Join(",", Values)}"
+        End Function
+
+        ''' <summary>The values that follow the vector: the second vector, then the sizes.</summary>
+        Protected Overridable Function Sizes() As String()
+            Return {}
+        End Function
     End Class
 
     ''' <summary>A nominal feature with a second vector (I1, J1, K1).</summary>
@@ -79,6 +108,10 @@ Namespace Common.ProcessINSFile
             MyBase.New(strTEXT, strX, strY, strZ, strI, strJ, strK, strThickness)
             I1 = strI1 : J1 = strJ1 : K1 = strK1
         End Sub
+
+        Protected Overrides Function Sizes() As String()
+            Return {I1, J1, K1}
+        End Function
     End Class
 
     Public Class EMSIPlanFeatPOINT
@@ -118,6 +151,10 @@ Namespace Common.ProcessINSFile
             MyBase.New(strTEXT, strX, strY, strZ, strI, strJ, strK, strThickness)
             DIA = strDIA
         End Sub
+
+        Protected Overrides Function Sizes() As String()
+            Return {DIA}
+        End Function
     End Class
 
     Public Class EMSIPlanFeatSPHERE
@@ -127,6 +164,10 @@ Namespace Common.ProcessINSFile
             MyBase.New(strTEXT, strX, strY, strZ, strI, strJ, strK, strThickness)
             DIA = strDIA
         End Sub
+
+        Protected Overrides Function Sizes() As String()
+            Return {DIA}
+        End Function
     End Class
 
     Public Class EMSIPlanFeatCYLINDER
@@ -137,6 +178,10 @@ Namespace Common.ProcessINSFile
             MyBase.New(strTEXT, strX, strY, strZ, strI, strJ, strK, strThickness)
             DIA = strDIA : Height = strHeight
         End Sub
+
+        Protected Overrides Function Sizes() As String()
+            Return {DIA, Height}
+        End Function
     End Class
 
     Public Class EMSIPlanFeatCONE
@@ -148,6 +193,10 @@ Namespace Common.ProcessINSFile
             MyBase.New(strTEXT, strX, strY, strZ, strI, strJ, strK, strThickness)
             D1 = strD1 : D2 = strD2 : Me.H = strH
         End Sub
+
+        Protected Overrides Function Sizes() As String()
+            Return {D1, D2, H}
+        End Function
     End Class
 
     Public Class EMSIPlanFeatPOLYGON
@@ -159,6 +208,10 @@ Namespace Common.ProcessINSFile
             MyBase.New(strTEXT, strX, strY, strZ, strI, strJ, strK, strI1, strJ1, strK1, strThickness)
             Radius = strRadius : NumbEdges = strNumbEdges
         End Sub
+
+        Protected Overrides Function Sizes() As String()
+            Return MyBase.Sizes().Concat({Radius, NumbEdges}).ToArray()
+        End Function
     End Class
 
     Public Class EMSIPlanFeatELLIPSE
@@ -170,6 +223,10 @@ Namespace Common.ProcessINSFile
             MyBase.New(strTEXT, strX, strY, strZ, strI, strJ, strK, strI1, strJ1, strK1, strThickness)
             RadiusX = strRadiusX : RadiusY = strRadiusY
         End Sub
+
+        Protected Overrides Function Sizes() As String()
+            Return MyBase.Sizes().Concat({RadiusX, RadiusY}).ToArray()
+        End Function
     End Class
 
     ''' <summary>A slot with square ends.</summary>
@@ -182,6 +239,10 @@ Namespace Common.ProcessINSFile
             MyBase.New(strTEXT, strX, strY, strZ, strI, strJ, strK, strI1, strJ1, strK1, strThickness)
             Width = strWidth : Length = strLength
         End Sub
+
+        Protected Overrides Function Sizes() As String()
+            Return MyBase.Sizes().Concat({Width, Length}).ToArray()
+        End Function
     End Class
 
     ''' <summary>A slot with round ends.</summary>
@@ -194,6 +255,10 @@ Namespace Common.ProcessINSFile
             MyBase.New(strTEXT, strX, strY, strZ, strI, strJ, strK, strI1, strJ1, strK1, strThickness)
             Width = strWidth : Length = strLength
         End Sub
+
+        Protected Overrides Function Sizes() As String()
+            Return MyBase.Sizes().Concat({Width, Length}).ToArray()
+        End Function
     End Class
 
     ''' <summary>A feature of a type given by name, with a third vector (I2, J2, K2).</summary>
@@ -215,6 +280,10 @@ Namespace Common.ProcessINSFile
             FeatureName = strFeatureName : Type = strType
             X = strX : Y = strY : Z = strZ : I = strI : J = strJ : K = strK : I2 = strI2 : J2 = strJ2 : K2 = strK2
         End Sub
+
+        Public Overrides Function IPLine() As String
+            Return $"{Type}/{{{FeatureName}}},{String.Join(",", X, Y, Z, I, J, K, I2, J2, K2)}"
+        End Function
     End Class
 
     ''' <summary>A toleranced axis of a dimension.</summary>
@@ -248,6 +317,11 @@ Namespace Common.ProcessINSFile
             ID = strID : FeatureName = strFeatureName
             AxisSlots = If(_Axes, {})
         End Sub
+
+        ''' <summary>"LOCATION/{id},{feature},axis,upper,lower,…" over the axes the dimension checks.</summary>
+        Public Overrides Function IPLine() As String
+            Return $"LOCATION/{{{ID}}},{{{FeatureName}}},{String.Join(",", Axes.Select(Function(a) $"{a.Axis},{a.PositiveTolerance},{a.NegativeTolerance}"))}"
+        End Function
     End Class
 #End Region
 
