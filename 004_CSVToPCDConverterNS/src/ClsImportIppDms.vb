@@ -334,6 +334,7 @@ Public Class ClsImportIppDms
                     End Sub)
             ' pr was created on the UI thread, so Progress(Of T) posts its reports back to that
             ' thread. Inside Task.Run the UI is touched only through pr and the Dispatcher.
+            Dim IsReadFailed As Boolean = False
             Await Task.Run(
                 Sub()
                     Try
@@ -460,13 +461,15 @@ Public Class ClsImportIppDms
                         Dim ex1 As Exception = ex ' Capture a copy of ex for use in the lambda.  
                         ' An exception in the background work ends here, so the awaited task never
                         ' faults. The message box is shown on the UI thread, Invoke blocks this
-                        ' worker until the box is closed, and the code after the Await still runs.
+                        ' worker until the box is closed, and the import stops after the Await.
+                        IsReadFailed = True
                         Application.Current.Dispatcher.Invoke(
                             Sub()
                                 CustomMessageBox.Show(ex1.Message, MethodName, MessageBoxButton.OK, MessageBoxImage.Warning)
                             End Sub)
                     End Try
                 End Sub)
+            If IsReadFailed Then Return
 
             CSVFeaturesPresenter.VM_CSVSettings.IsLastImportIPPDms = True
             Dim statusMessage As StatusFeatures = Me.CSVFeaturesPresenter.CSVFeatures.StatusFeatures
