@@ -367,8 +367,9 @@ Public Class ClsExportToXYZFiles
                         sw.WriteLine("XYZIJK METRIC")
 
                         ' PointsCollection only decides whether this file is created; the
-                        ' records come from item.Items again, so the VWMP and feature-type
-                        ' filters are repeated here to keep both passes in step.
+                        ' records come from item.Items again, so the VWMP, feature-type and
+                        ' calculated-element filters are repeated here to keep both passes in
+                        ' step.
                         For Each curItem As ViewModel_FeatureAndOperation In item.Items
 
                             Dim sPunktName As String = String.Empty
@@ -409,6 +410,9 @@ Public Class ClsExportToXYZFiles
                                         Case (curItem.FeatureType.ToUpper(InvariantCulture) = "MESSELEMENT")
 
                                         Case Else
+
+                                            If curItem.CSVFeature IsNot Nothing AndAlso curItem.CSVFeature.IppDmsFeature IsNot Nothing AndAlso
+                                               curItem.CSVFeature.IppDmsFeature.IPESingle.CalculatedElement Then Continue For
 
                                             Dim X As String = String.Empty
                                             Dim Y As String = String.Empty
