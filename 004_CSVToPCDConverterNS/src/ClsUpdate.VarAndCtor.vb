@@ -95,12 +95,12 @@ Partial Public Class ClsUpdate
                             If Not targCmd Is Nothing Then
                                 Select Case targCmd.Type
                                     Case PCDLRN.OBTYPE.obLINE, PCDLRN.OBTYPE.obPOINT
-                                        If Not targCmd.FeatureCommand.PutData(wPCDPointData) Then
+                                        If Not targCmd.FeatureCommand.PutData(wPCDPointData, PCDLRN.FDATA_TYPES.FDATA_DISTANCE, PCDLRN.FDATA_DATASET.FD_NOMINAL) Then
                                         End If
                                         targCmd.ReDraw()
                                         ' The circle is rewritten, evaluated and redrawn after
                                         ' each matching target, so this runs up to twice.
-                                        If Not myVWFeature.PCDFeatCmd.PutData(wPCDPointData, PCDLRN.FDATA_TYPES.FDATA_XYZ) Then
+                                        If Not myVWFeature.PCDFeatCmd.PutData(wPCDPointData, PCDLRN.FDATA_TYPES.FDATA_DISTANCE) Then
                                         End If
                                         myVWFeature.PCDFeatCmd.Evaluate()
                                         myVWFeature.PCDCmd.ReDraw()
@@ -204,9 +204,8 @@ Partial Public Class ClsUpdate
                                 If Not targCmd Is Nothing Then
                                     Select Case targCmd.Type
                                         Case PCDLRN.OBTYPE.obLINE, PCDLRN.OBTYPE.obPOINT
-                                            ' Here targets receive the length as a nominal.
-                                            ' Update_VAR1 writes the target's default data
-                                            ' instead.
+                                            ' Here targets receive the length as a nominal,
+                                            ' as Update_VAR1 writes the size.
                                             If Not targCmd.FeatureCommand.PutData(wPCDPointData, PCDLRN.FDATA_TYPES.FDATA_LENGTH, PCDLRN.FDATA_DATASET.FD_NOMINAL) Then
                                             End If
                                             targCmd.ReDraw()
