@@ -164,13 +164,13 @@ Public Class ViewModel_ErrorWarningMessage
     End Property
 
     ''' <summary>
-    ''' Returns NONE when no message is wrapped. Otherwise it reads StatusFeature.Status, which
-    ''' requires a StatusFeature.
+    ''' Returns NONE when no message is wrapped or the message has no StatusFeature. Otherwise it
+    ''' reads StatusFeature.Status.
     ''' </summary>
     Public ReadOnly Property ErrorWarningMessageStatus() As Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS
         Get
             Dim _Status As Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS = Common.ProcessINSFile.ProcessINSFile.ENUM_STATUS.NONE
-            If Not Me.ErrorWarningMessage Is Nothing Then
+            If Not Me.ErrorWarningMessage Is Nothing AndAlso Not Me.ErrorWarningMessage.StatusFeature Is Nothing Then
                 Return Me.ErrorWarningMessage.StatusFeature.Status
             End If
             Return _Status
