@@ -626,10 +626,10 @@ Namespace ViewModel
                                                                                                   Return False
                                                                                               End If
 
-                                                                                              ' Enabled only while no item named SCP_SquareSlot is
+                                                                                              ' Enabled only while no item named SCP_ConstSet is
                                                                                               ' in the program. A missing program wrapper disables
                                                                                               ' it.
-                                                                                              Return If(WCommandsPCD.ItemInPP(sSectionCutPlaneSlotId) Is Nothing, True, False)
+                                                                                              Return If(WCommandsPCD.ItemInPP(sSectionCutPlaneConstSet) Is Nothing, True, False)
 
 
                                                                                           End Function)
