@@ -590,8 +590,8 @@ Return_Label:
     End Property
 
     ''' <summary>
-    ''' Removes the command recorded in UidWrittenCommand and relies on the CanExecute check having
-    ''' found it.
+    ''' Removes the command recorded in UidWrittenCommand, which the CanExecute check requires to be
+    ''' set. When its UID no longer resolves, nothing is removed and the cursor is still restored.
     ''' </summary>
     Private Sub Write_Command_DeleteVectorPoint(VectorPoint As Math.WAI.VectorPoint)
         SwitchTheCursor(Cursors.Wait)
@@ -599,7 +599,7 @@ Return_Label:
         Trace.WriteLine($"{msg}")
 
         Dim _cmd = UidWrittenCommand.FindCommandFromUid()
-        _cmd.Remove()
+        If _cmd IsNot Nothing Then _cmd.Remove()
 
         msg = $"Command_DeleteVectorPoint Done at : {GetFormattedTime()}"
         Trace.WriteLine($"{msg}")

@@ -130,8 +130,9 @@ Namespace ViewModel
               SwitchTheCursor(Cursors.Wait)
 
               ' Uses the list captured by the can-execute check that enabled this command.
+              ' A point whose command is already gone is skipped.
               For Each Point In WrittenPoints
-                Point.FindCommandFromUid.Remove
+                Point.FindCommandFromUid?.Remove()
               Next
 
               SwitchTheCursor(Cursors.Arrow)
