@@ -27,7 +27,8 @@ Partial Public Class ClsImportCSV
     ''' <summary>
     ''' Async import of the CSV/INS files for the MVVM pattern.
     ''' Uses the async/await pattern instead of a BackgroundWorker - no Dispatcher deadlock.
-    ''' Awaits Task.Yield() to let the UI render before the files are read and processed.
+    ''' Awaits Task.Yield() to let the UI render, then reads and processes the files on a pool
+    ''' thread (Task.Run), so the status-bar cancel button and the progress updates keep working.
     ''' </summary>
     Public Async Function ImportTheCSVFilesAsync(VM_Workspace As ViewModel_Workspace,
                                                  CSVFileNames() As String,
@@ -110,13 +111,14 @@ Partial Public Class ClsImportCSV
                                     })
 
                     ' Progress captured the UI context when it was constructed, so
-                    ' ApplyStatusBarUpdate always runs on the UI thread. The continuation after
-                    ' the yield is posted back to that context, so ExecuteReadAndProcessCore also
-                    ' runs on the UI thread.
+                    ' ApplyStatusBarUpdate always runs on the UI thread, also for the reports that
+                    ' ExecuteReadAndProcessCore makes from the pool thread below.
                     Await Task.Yield()
 
-                    ' Do the heavy work, passing cancellation token
-                    ExecuteReadAndProcessCore(CSVFeatures, CompareCSVFeaturesList, cts.Token, progress)
+                    ' Do the heavy work on a pool thread, passing cancellation token, so the UI
+                    ' thread stays free for the cancel button and the progress updates. The code
+                    ' after the Await runs on the UI thread again.
+                    Await Task.Run(Sub() ExecuteReadAndProcessCore(CSVFeatures, CompareCSVFeaturesList, cts.Token, progress), cts.Token)
 
                     isSuccess = True
 

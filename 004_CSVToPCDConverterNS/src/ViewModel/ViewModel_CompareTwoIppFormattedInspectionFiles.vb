@@ -237,6 +237,9 @@ Namespace ViewModel
                 ' TryCast gives Nothing if the converter returns anything that is not an
                 ' ImageSource.
                 Me.IconSource = TryCast(SourceConverter.ConvertFromInvariantString("pack://application:,,,/Images/Compare.png"), ImageSource)
+                ' Frozen, because the CSV import builds this view model on a pool thread and the
+                ' pane shows the icon on the UI thread.
+                Me.IconSource?.Freeze()
 
             Catch exc As Exception
                 ' Constructor errors are only shown, never rethrown, so the caller always receives
