@@ -594,10 +594,10 @@ Public Class ClsWritePCDCommands
             Else
                 result = TaskDialog.Show(dialog)
 
-                ' Closing the dialog or choosing the mark-features button stops the write, and the
-                ' write-features button allows it. Any other outcome leaves IsWriteRMEASFeatures
-                ' unchanged.
-                If result.Result = TaskDialogSimpleResult.Close Then
+                ' Cancelling or closing the dialog (Cancel, Escape, close box) or choosing the
+                ' mark-features button stops the write, and the write-features button allows it.
+                ' Any other outcome (OK) leaves IsWriteRMEASFeatures unchanged.
+                If result.Result = TaskDialogSimpleResult.Close OrElse result.Result = TaskDialogSimpleResult.Cancel Then
                     VM_CSVFeatures.IsWriteRMEASFeatures = False
 
                 Else
