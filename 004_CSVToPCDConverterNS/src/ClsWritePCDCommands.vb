@@ -833,7 +833,7 @@ Public Class ClsWritePCDCommands
             ' Closing the dialog and the unmark button both give ONLY_UNMARK_UNSUPPORTED_FEATURES,
             ' which makes WritePCDCommandsAsync stop. Only the write button lets the write go on
             ' without these features.
-            If result.Result = TaskDialogSimpleResult.Close Then
+            If result.Result = TaskDialogSimpleResult.Close OrElse result.Result = TaskDialogSimpleResult.Cancel Then
                 UnsupportedFeaturesMode = ENUM_UNSUPPORTED_FEATURES.ONLY_UNMARK_UNSUPPORTED_FEATURES
             Else
                 Select Case result.CommandButtonResult
@@ -915,7 +915,7 @@ Public Class ClsWritePCDCommands
             Dim result As TaskDialogResult = Nothing
             result = TaskDialog.Show(dialog)
 
-            If result.Result = TaskDialogSimpleResult.Close Then
+            If result.Result = TaskDialogSimpleResult.Close OrElse result.Result = TaskDialogSimpleResult.Cancel Then
                 UnsupportedFeaturesMode = ENUM_UNSUPPORTED_FEATURES.ONLY_UNMARK_UNSUPPORTED_FEATURES
             Else
                 Select Case result.CommandButtonResult
@@ -986,7 +986,7 @@ Public Class ClsWritePCDCommands
             Dim result As TaskDialogResult = Nothing
             result = TaskDialog.Show(dialog)
 
-            If result.Result = TaskDialogSimpleResult.Close Then
+            If result.Result = TaskDialogSimpleResult.Close OrElse result.Result = TaskDialogSimpleResult.Cancel Then
                 UnsupportedFeaturesMode = ENUM_UNSUPPORTED_FEATURES.ONLY_UNMARK_UNSUPPORTED_FEATURES
             Else
                 Select Case result.CommandButtonResult
@@ -1058,7 +1058,7 @@ Public Class ClsWritePCDCommands
             Dim result As TaskDialogResult = Nothing
             result = TaskDialog.Show(dialog)
 
-            If result.Result = TaskDialogSimpleResult.Close Then
+            If result.Result = TaskDialogSimpleResult.Close OrElse result.Result = TaskDialogSimpleResult.Cancel Then
                 UnsupportedFeaturesMode = ENUM_UNSUPPORTED_FEATURES.ONLY_UNMARK_UNSUPPORTED_FEATURES
             Else
                 Select Case result.CommandButtonResult
