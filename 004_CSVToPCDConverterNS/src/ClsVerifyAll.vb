@@ -160,17 +160,19 @@ Public Class ClsVerifyAll
 
     ' Build verification caches for O(1) lookups instead of O(n) list traversals
     Private Sub BuildVerificationCaches(ByVal listToVerify As List(Of ViewModel_FeatureAndOperation))
-        ' New instances are built on every run, so IDs from an earlier run do not remain. Features
-        ' with a null ID are skipped. For duplicate IDs, TryAdd keeps the first entry.
+        ' New instances are built on every run, so IDs from an earlier run do not remain. They are
+        ' filled from the alignment features view model, so Step 2 finds only the features that
+        ' are in that list. Features with a null ID are skipped. For duplicate IDs, TryAdd keeps
+        ' the first entry.
         Try
             ' Build ID-to-Feature dictionary for quick lookups
             FeaturesWithStatusAlignmentViewById = New Dictionary(Of String, ViewModel_FeatureAndOperation)
             AlignmentFeatureIdSet = New HashSet(Of String)
             EinstellpunktIdSet = New HashSet(Of String)
 
-            ' Build ID dictionary
-            For Each featureVM In listToVerify
-                If featureVM.ID IsNot Nothing Then
+            ' Build ID dictionary from the alignment features
+            For Each featureVM In CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.VM_AlignmentFeatures
+                If featureVM.ID IsNot Nothing AndAlso featureVM.StatusAlignmentFeatureView IsNot Nothing Then
                     FeaturesWithStatusAlignmentViewById.TryAdd(featureVM.ID, featureVM)
                 End If
             Next
