@@ -161,20 +161,26 @@ Public Class ClsVerifyAll
     ' Build verification caches for O(1) lookups instead of O(n) list traversals
     Private Sub BuildVerificationCaches(ByVal listToVerify As List(Of ViewModel_FeatureAndOperation))
         ' New instances are built on every run, so IDs from an earlier run do not remain. They are
-        ' filled from the alignment features view model, so Step 2 finds only the features that
-        ' are in that list. Features with a null ID are skipped. For duplicate IDs, TryAdd keeps
-        ' the first entry.
+        ' filled from the alignment features and Einstellpunkte view models, so Steps 2 and 3 find
+        ' only the features that are in those lists. Features with a null ID are skipped. For
+        ' duplicate IDs, TryAdd keeps the first entry.
         Try
             ' Build ID-to-Feature dictionary for quick lookups
             FeaturesWithStatusAlignmentViewById = New Dictionary(Of String, ViewModel_FeatureAndOperation)
             AlignmentFeatureIdSet = New HashSet(Of String)
             EinstellpunktIdSet = New HashSet(Of String)
 
-            ' Build ID dictionary from the alignment features
+            ' Build ID dictionary and ID set from the alignment features
             For Each featureVM In CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.VM_AlignmentFeatures
+                If featureVM.ID IsNot Nothing Then AlignmentFeatureIdSet.Add(featureVM.ID)
                 If featureVM.ID IsNot Nothing AndAlso featureVM.StatusAlignmentFeatureView IsNot Nothing Then
                     FeaturesWithStatusAlignmentViewById.TryAdd(featureVM.ID, featureVM)
                 End If
+            Next
+
+            ' Build ID set from the Einstellpunkte
+            For Each featureVM In CSVFeaturesPresenter.VM_FeaturesAndOperationsInExecutionOrder.VM_Einstellpunkte
+                If featureVM.ID IsNot Nothing Then EinstellpunktIdSet.Add(featureVM.ID)
             Next
         Catch ex As Exception
             Trace.WriteLine($"Error building caches: {ex.Message}")
